@@ -1,0 +1,6 @@
+Imports System.Net
+
+''' <summary>
+''' State comes back as Object; handlers must cast it themselves.
+''' </summary>
+Public Delegate Sub UploadCompleteDel(ByVal statusCode As HttpStatusCode, ByVal state As Object)

@@ -1,0 +1,510 @@
+Option Strict Off
+Option Explicit On
+
+Imports System.IO
+Imports System.Drawing.Imaging
+Imports System.Windows.Forms
+Imports LibBrabeTro
+Imports LibBrabeTro.ClsGlobal
+Imports LibBrabeTro.clsGrafics
+
+Partial Public Class UCPBox
+    Inherits System.Windows.Forms.UserControl
+
+    'verwendete Klassen
+    Public Class PictureSelectedEventArgs
+        Inherits EventArgs
+        Public r As Rectangle
+        Public img As Image
+
+        ''' <summary>
+        ''' r holds a copy of the rectangle, while img refers to the same Image object.
+        ''' </summary>
+        Public Sub New(ByRef pr As Rectangle, ByRef pImg As Image)
+            r = pr
+            img = pImg
+        End Sub
+    End Class
+
+    Public Event PicSelected(ByVal Sender As Object, ByRef e As PictureSelectedEventArgs)
+    Public Event SelectionReset(ByVal Sender As Object, ByVal e As EventArgs)
+    Public Event StartViewer(ByVal sender As Object, ByVal e As EventArgs)
+    Public Event PBMouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+
+    Private _SizeMode As PictureBoxSizeMode = PictureBoxSizeMode.Zoom
+    Private _Scale As Single = 1.0F
+    Private _blnFit As Boolean
+    Private _SrollRight, _ScrollDown As Integer
+    Private _Application As Microsoft.VisualBasic.ApplicationServices.WindowsFormsApplicationBase
+    Private m_StartPoint, last_StartPoint As Point
+    Private m_HoverPoint As Point
+    Private m_MovePoint As Point
+    Private M_SizePoint As Point
+    Private m_EndPoint, last_EndPoint As Point
+    Private Loc_x As Integer
+    Private Loc_y As Integer
+    Private r As Rectangle
+    Private rLast As Rectangle
+    Private rLeftUpper As Rectangle
+    Private rRightUpper As Rectangle
+    Private rMiddleUpper As Rectangle
+    Private rMiddleLower As Rectangle
+    Private rLeftLower As Rectangle
+    Private rRightLower As Rectangle
+    Private rMiddleLeft As Rectangle
+    Private rMiddleRight As Rectangle
+
+    Private ileft As Integer
+    Private itop As Integer
+    Private iwidth As Integer
+    Private iheight As Integer
+    Private PenColor As System.Drawing.Color
+    Private _blnDontRaiseEvent As Boolean
+    Private _blnSel As Boolean
+    Private _dblRelation As Double
+    Private _blnMove As Boolean
+    Private blnMouseMove As Boolean
+    Private blnMouseUp As Boolean
+    Private _path As String
+    Private LastE As System.Windows.Forms.MouseEventArgs
+    Private _FSMode As Boolean
+    Private _PicCompression As Long
+    Private _Stream As FileStream
+    Private _blnDrawCircle As Boolean
+
+    Public Delegate Sub SetImageCallback(ByVal img As Image)
+
+#Region "Porperties"
+    Public Overrides Property Anchor() As System.Windows.Forms.AnchorStyles
+        Set(value As System.Windows.Forms.AnchorStyles)
+            MyBase.Anchor = value
+        End Set
+        Get
+            Return MyBase.Anchor
+        End Get
+    End Property
+
+    Public Property Stream() As FileStream
+        Set(ByVal value As FileStream)
+            _Stream = value
+        End Set
+
+        Get
+            Return _Stream
+        End Get
+    End Property
+
+    Public Property XYRelation() As Double
+        Set(ByVal Value As Double)
+            _dblRelation = Value
+        End Set
+        Get
+            Return _dblRelation
+        End Get
+    End Property
+    Public Property PicCompression() As Long
+        Set(ByVal Value As Long)
+            _PicCompression = Value
+        End Set
+        Get
+            ' A stored 0 counts as unset: the getter returns 95 and keeps it, so a caller who sets
+            ' 0 reads back 95.
+            If _PicCompression = 0 Then
+                _PicCompression = 95
+            End If
+            Return _PicCompression
+        End Get
+    End Property
+
+    Public Property path() As String
+        Get
+            Return _path
+        End Get
+        Set(ByVal Value As String)
+            _path = Value
+            'Sets the path member variable 
+        End Set
+    End Property
+
+    Public Property DrawCircle() As Boolean
+        Set(ByVal Value As Boolean)
+            _blnDrawCircle = Value
+            'Sets the circle drawing mode
+        End Set
+        Get
+            Return _blnDrawCircle
+        End Get
+    End Property
+
+    Public Property FullScreenMode() As Boolean
+        Set(ByVal Value As Boolean)
+            ' Entering full-screen mode clears any selection before mouse input is ignored.
+            If Value = True Then ResetSelectionAndRefresh()
+            _FSMode = Value
+        End Set
+        Get
+            Return _FSMode
+        End Get
+    End Property
+
+    Public Function Edit() As Bitmap
+        ' The editor form is disposed after EditBitmap returns. Its result is handed back without
+        ' being shown here, and a non-Bitmap image makes the cast throw.
+        Using frm As New frmEdit
+            frm.Application = _Application
+            Return frm.EditBitmap(CType(Pbox.Image, Bitmap))
+        End Using
+    End Function
+
+    Public Sub Save(Optional ByVal FileName As String = vbNullString)
+        Dim strExt As String
+        Dim imageCI As ImageCodecInfo
+        Dim params As EncoderParameters
+        Dim enc1 As Encoder
+        Dim ep1 As EncoderParameter
+        Dim blnJpeg As Boolean
+
+        ' With no name given, the last path is reused. If _path is empty too, the call throws
+        ' before any file is touched.
+        If String.IsNullOrEmpty(FileName) Then
+            FileName = _path
+        End If
+        ' The extension is lowercased so ".JPG" and ".Jpeg" match the cases below.
+        strExt = System.IO.Path.GetExtension(FileName).ToLower()
+
+        imageCI = Nothing
+        params = Nothing
+
+        Dim ImageFormat As System.Drawing.Imaging.ImageFormat
+
+        Select Case strExt
+
+            Case ".jpg", ".jpeg", ".jpe"
+                ImageFormat = System.Drawing.Imaging.ImageFormat.Jpeg
+            Case ".tif", ".tiff"
+                ImageFormat = System.Drawing.Imaging.ImageFormat.Tiff
+            Case ".bmp"
+                ImageFormat = System.Drawing.Imaging.ImageFormat.Bmp
+            Case ".png"
+                ImageFormat = System.Drawing.Imaging.ImageFormat.Png
+            Case ".gif"
+                ImageFormat = System.Drawing.Imaging.ImageFormat.Gif
+            Case ".wmf"
+                ImageFormat = System.Drawing.Imaging.ImageFormat.Wmf
+            Case ".ico"
+                ImageFormat = System.Drawing.Imaging.ImageFormat.Icon
+            Case Else
+                Throw New System.ApplicationException("Unknown Image Format!")
+        End Select
+
+        ' Only JPEG gets an encoder parameter. Every other format is written by the default
+        ' encoder for that ImageFormat.
+        If ImageFormat Is System.Drawing.Imaging.ImageFormat.Jpeg Then
+            imageCI = clsGrafics.GetEncoderByExt(strExt)
+            If imageCI Is Nothing Then
+                Throw New System.ApplicationException("Unknown Image Format!")
+            End If
+
+            enc1 = System.Drawing.Imaging.Encoder.Quality
+            params = New EncoderParameters(1)
+
+            ' PicCompression goes through the getter, so an unset value saves at quality 95. The
+            ' Long type matches the 64-bit value the JPEG quality encoder parameter expects.
+            ep1 = New EncoderParameter(enc1, PicCompression)
+            params.Param(0) = ep1
+            blnJpeg = True
+        End If
+
+        Try
+            If Pbox.Image IsNot Nothing Then
+                If DirectoryExists(System.IO.Path.GetDirectoryName(FileName)) = False Then
+                    System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(FileName))
+                End If
+                If blnJpeg Then
+                    Pbox.Image.Save(FileName, imageCI, params)
+                Else
+                    Pbox.Image.Save(FileName, ImageFormat)
+                End If
+
+                ' _path is updated only after a successful write, so a later Save() without a name
+                ' targets the last file saved.
+                _path = FileName
+            Else
+                ' With no image nothing is written and _path stays unchanged.
+                MsgBox(GetLang("NoPicture", "Kein Bild vorhanden!", Me))
+            End If
+        Catch ex As Exception
+            ' Only a zero-length file left by a failed write is deleted. The error is rethrown
+            ' wrapped, with the file name in the message.
+            If File.Exists(FileName) AndAlso FileLen(FileName) = 0 Then File.Delete(FileName)
+            Throw New System.ApplicationException("Error saving Image " + FileName, ex)
+        End Try
+
+    End Sub
+
+    Private Sub Pbox_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Pbox.DoubleClick
+
+        ' The sender is the inner PictureBox, not this control.
+        RaiseEvent StartViewer(Pbox, New EventArgs)
+
+    End Sub
+#End Region
+    Private Sub Pbox_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Pbox.MouseUp
+        ' While in full-screen mode, releasing the mouse neither selects nor stops the scroll
+        ' timers.
+        If _FSMode = True Then Exit Sub
+
+        PenColor = Color.Red
+        _blnDontRaiseEvent = False
+        ' A selection now counts as present and events may be raised again.
+        _blnSel = True
+
+        If e.Button = MouseButtons.Left Then
+            m_EndPoint = e.Location
+            gStatus = "UCPbox_Pbox_MouseUp.MouseButtonLeft"
+
+            blnMouseUp = True
+        End If
+
+        tScroll.Enabled = False
+        tScroll2.Enabled = False
+
+        Pbox.Invalidate(True)
+
+    End Sub
+
+    ''' <summary>
+    ''' This normalizes the drag so the width and height are never negative. Start (50,80) and end
+    ''' (20,100) give left 20, width 30, top 80, height 20.
+    ''' </summary>
+    Private Sub GetRectCoordFromStartEnd()
+        ileft = Math.Min(m_StartPoint.X, m_EndPoint.X)
+        iwidth = Math.Abs(m_StartPoint.X - m_EndPoint.X)
+        itop = Math.Min(m_StartPoint.Y, m_EndPoint.Y)
+        iheight = Math.Abs(m_StartPoint.Y - m_EndPoint.Y)
+    End Sub
+    Public Property Application() As Microsoft.VisualBasic.ApplicationServices.WindowsFormsApplicationBase
+        Get
+            Return _Application
+        End Get
+        Set(ByVal Value As Microsoft.VisualBasic.ApplicationServices.WindowsFormsApplicationBase)
+            _Application = Value
+        End Set
+    End Property
+
+    Public Property Scale() As Single
+        Set(ByVal Value As Single)
+            ' Fit mode is cleared first. Otherwise ScalePicture would call Fit and the new scale
+            ' would be ignored.
+            _blnFit = False
+            _Scale = Value
+            SizeMode = PictureBoxSizeMode.Zoom
+            ScalePicture()
+        End Set
+        Get
+            Return _Scale
+        End Get
+    End Property
+
+    Private Sub ScalePicture()
+        Dim newWidth As Integer
+        Dim newHeight As Integer
+        Dim blnDidSet As Boolean = False
+
+        ' AutoScroll is off while Pbox is resized and is turned back on only if it was on. The fit
+        ' branch returns early and leaves it off.
+        If Me.AutoScroll Then
+            Me.AutoScroll = False
+            blnDidSet = True
+        End If
+
+        If _blnFit Then
+            Fit()
+            Exit Sub
+        End If
+        If Not Pbox.Image Is Nothing Then
+            ResetSelection()
+            ' Option Strict Off rounds the Single product to Integer. An image 1000 px wide at
+            ' scale 0.5 gives 500.
+            newWidth = Pbox.Image.Width * _Scale
+            newHeight = Pbox.Image.Height * _Scale
+            Pbox.Width = newWidth
+            Pbox.Height = newHeight
+            ' A smaller picture is centred. A client 410 wide with Pbox 200 wide gives Left 105.
+            If Pbox.Width < Me.Width Then
+                Pbox.Left = (ClientRectangle.Width - Pbox.Width) \ 2
+            Else
+                Pbox.Left = 0
+            End If
+            If Pbox.Height < Me.Height Then
+                Pbox.Top = (ClientRectangle.Height - Pbox.Height) \ 2
+            Else
+                Pbox.Top = 0
+            End If
+        End If
+        If blnDidSet Then
+            Me.AutoScroll = True
+        End If
+    End Sub
+    Private Sub SetScale()
+        Dim ScaleWidth As Double
+        Dim ScaleHeight As Double
+
+        If Pbox.Image Is Nothing Then Exit Sub
+        ' The smaller ratio is taken so the whole image fits. A 410×425 control with an 820×1700
+        ' image gives 0.5 and 0.25, so 0.25. Only _Scale is set here; Pbox is not resized.
+        ScaleWidth = Me.Width / Pbox.Image.Width
+        ScaleHeight = Me.Height / Pbox.Image.Height
+        If ScaleWidth < ScaleHeight Then
+            _Scale = ScaleWidth
+        Else
+            _Scale = ScaleHeight
+        End If
+    End Sub
+    Private Sub SetMinScroll()
+
+        If Not Pbox.Image Is Nothing Then
+            ' One scroll step is a fiftieth of the client size. A height of 425 gives 8.5, which
+            ' CInt rounds to 8. A result of 0 keeps the previous vertical step.
+            HorizontalScroll.SmallChange = (ClientRectangle.Width / 50)
+            VerticalScroll.SmallChange = If(CInt(ClientRectangle.Height / 50) > 0, CInt(ClientRectangle.Height / 50), VerticalScroll.SmallChange)
+        End If
+
+    End Sub
+    Public Sub Fit()
+        Dim ScaleWidth As Double
+        Dim ScaleHeight As Double
+        _blnFit = True
+        AutoScroll = False
+        ResetSelection()
+        ' Fit mode stays set even with no image, so the next resize calls Fit again.
+        If Pbox.Image Is Nothing Then Exit Sub
+        ScaleWidth = ClientRectangle.Width / Pbox.Image.Width
+        ScaleHeight = ClientRectangle.Height / Pbox.Image.Height
+        SizeMode = PictureBoxSizeMode.Zoom
+        If ScaleWidth < ScaleHeight Then
+            _Scale = ScaleWidth
+        Else
+            _Scale = ScaleHeight
+        End If
+        ' Pbox fills the client area and Zoom does the scaling. _Scale only records the effective
+        ' factor.
+        Pbox.Bounds = ClientRectangle
+    End Sub
+
+    Public Sub ResetSelectionAndRefresh()
+        ResetSelection()
+        Pbox.Invalidate()
+    End Sub
+
+    Public Sub pboxUpdate()
+
+        ScalePicture()
+
+    End Sub
+
+    Public Property Image() As Image
+        Set(ByVal Value As Image)
+            SetImage(Value)
+        End Set
+        Get
+            Return Pbox.Image
+        End Get
+    End Property
+
+    Private Sub SetImage(ByVal img As Image)
+        ' Calls from other threads are marshalled to the UI thread with a blocking Invoke.
+        If Me.InvokeRequired Then
+            Dim d As New SetImageCallback(AddressOf SetImage)
+            Me.Invoke(d, New Object() {img})
+        Else
+            ResetSelection()
+            Pbox.Image = img
+            ' Stream is closed on every image change, including Nothing. The caller must not use
+            ' it after assigning Image.
+            If Not _Stream Is Nothing Then
+                _Stream.Close()
+                _Stream.Dispose()
+                _Stream = Nothing
+            End If
+            If Not img Is Nothing Then
+                ' SetScale only computes _Scale and does not move or resize Pbox.
+                SetScale()
+                SetMinScroll()
+            End If
+        End If
+    End Sub
+
+    Public Property SizeMode() As PictureBoxSizeMode
+        Get
+            Return _SizeMode
+        End Get
+        Set(ByVal Value As PictureBoxSizeMode)
+            _SizeMode = Value
+            Pbox.SizeMode = Value
+        End Set
+    End Property
+
+    Private Sub ucZoomPictureBox_Resize(ByVal sender As Object, ByVal e As EventArgs) _
+      Handles MyBase.Resize
+        'The resize event handler
+        ScalePicture()
+
+    End Sub
+
+    Public Sub New()
+
+        ' This call is required by the Windows Form Designer.
+        InitializeComponent()
+
+        ' These are wired here rather than with Handles. Adding Handles for them as well would run
+        ' them twice.
+        AddHandler Pbox.Paint, AddressOf Pbox_Paint
+        AddHandler Pbox.MouseMove, AddressOf Pbox_MouseMove
+        AddHandler Pbox.MouseDown, AddressOf Pbox_MouseDown
+    End Sub
+
+    Private Sub UCPBox_Scroll(ByVal sender As Object, ByVal e As System.Windows.Forms.ScrollEventArgs) Handles Me.Scroll
+        ' Control and children are repainted so the selection overlay is redrawn at the new scroll
+        ' position.
+        Invalidate(True)
+    End Sub
+
+    ''' <summary>
+    ''' This runs once per enable. It moves the scrollbars by the pending offsets, clamped to
+    ''' Minimum..Maximum, then starts tScroll2 to replay the last mouse move.
+    ''' </summary>
+    Private Sub tScroll_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tScroll.Tick
+
+        If HorizontalScroll.Value + _SrollRight > HorizontalScroll.Maximum Then
+            HorizontalScroll.Value = HorizontalScroll.Maximum
+        ElseIf HorizontalScroll.Value + _SrollRight < HorizontalScroll.Minimum Then
+            HorizontalScroll.Value = HorizontalScroll.Minimum
+        Else
+            HorizontalScroll.Value += _SrollRight
+        End If
+        If VerticalScroll.Value + _ScrollDown > VerticalScroll.Maximum Then
+            VerticalScroll.Value = VerticalScroll.Maximum
+        ElseIf VerticalScroll.Value + _ScrollDown < VerticalScroll.Minimum Then
+            VerticalScroll.Value = VerticalScroll.Minimum
+        Else
+            VerticalScroll.Value += _ScrollDown
+        End If
+        tScroll.Enabled = False
+        tScroll2.Enabled = True
+
+
+    End Sub
+
+    ''' <summary>
+    ''' This replays the last mouse position once so the selection follows the scrolled view, then
+    ''' stops.
+    ''' </summary>
+    Private Sub tScroll2_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tScroll2.Tick
+        If Not LastE Is Nothing Then
+            Pbox_MouseMove(sender, LastE)
+
+        End If
+        tScroll2.Enabled = False
+    End Sub
+End Class

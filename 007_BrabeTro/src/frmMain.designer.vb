@@ -1,0 +1,50 @@
+Partial Class frmMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents FoldersToolStripButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ListViewToolStripButton As System.Windows.Forms.ToolStripDropDownButton
+    Friend WithEvents DetailsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents LargeIconsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SplitContainer As System.Windows.Forms.SplitContainer
+    Friend WithEvents StatusStrip As System.Windows.Forms.StatusStrip
+    Friend WithEvents TSSLbl As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents ToolTip As System.Windows.Forms.ToolTip
+    Friend WithEvents PageSetupDialog1 As System.Windows.Forms.PageSetupDialog
+    Friend WithEvents PrintDialog1 As System.Windows.Forms.PrintDialog
+    Friend WithEvents PrintDocument1 As System.Drawing.Printing.PrintDocument
+    Friend WithEvents cmnuB As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents btnDirUp As System.Windows.Forms.ToolStripButton
+    Friend WithEvents btnDelete As System.Windows.Forms.ToolStripButton
+    Friend WithEvents cdlg1 As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents sbpbar1 As System.Windows.Forms.ToolStripProgressBar
+    Friend WithEvents cmnuBHide As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents Help As System.Windows.Forms.HelpProvider
+    Friend WithEvents clsTV As prjFTP.clsFTPFolderTreeview
+    Friend WithEvents cmnuCopyMove As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents cmnuCopy As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents cmnuMove As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents cmnuCopyMoveCancel As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuStrip As System.Windows.Forms.MenuStrip
+    Friend WithEvents FileToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents NewToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OpenToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuGetPicturesFromCamera As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuTwain As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuTwainSelectSource As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuTwainAcquire As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuSave As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuSaveAs As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuSaveAll As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator14 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuSearch As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuSearchReplace As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuPrintOptions As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PrintToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuPageSetup As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuSetMarginsToHardMargin As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PrintPreviewToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator13 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuImportLang As System.Windows.Forms.ToolStripMenuItem
+End Class
