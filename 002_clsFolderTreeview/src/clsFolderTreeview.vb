@@ -1221,7 +1221,7 @@ addDummy:
         gStatus = "clsFolderTreeview.clsTVDragDrop Start"
         Try
             n = Me.HitTest(Me.PointToClient(New Point(e.X, e.Y))).Node
-            StartTime = Timer
+            StartTime = DateAndTime.Timer
             CopySuccessful = False
             ' Tells clsTVItemDrag that the drop landed here.
             blnDropped = True
@@ -1236,16 +1236,16 @@ addDummy:
                         ' Files go to the folder of the node under the pointer.
                         DestPath = n.Name
 
-                        CopyMove = enumCopyMove.NotSet
+                        CopyMove = enumCopyMove.undefined
                         cmnuCopyMove.Show(Me, Me.PointToClient(New Point(e.X, e.Y)))
                         ' Pumps messages until a menu handler sets CopyMove, the app shuts down or
                         ' 10 seconds have passed since StartTime. Timer counts seconds since
-                        ' midnight. On timeout CopyMove stays NotSet, and the Case Else below
+                        ' midnight. On timeout CopyMove stays undefined, and the Case Else below
                         ' reports no effect.
-                        While CopyMove = enumCopyMove.NotSet
+                        While CopyMove = enumCopyMove.undefined
                             DoEvents(0)
                             If gShutdown Then Return
-                            If Timer - StartTime > 10 Then
+                            If DateAndTime.Timer - StartTime > 10 Then
                                 Exit While
                             End If
                         End While
@@ -1284,14 +1284,14 @@ addDummy:
                         If i IsNot Nothing AndAlso i.Width > 0 AndAlso i.Height > 0 Then
                             DestPath = n.Name
 
-                            CopyMove = enumCopyMove.NotSet
+                            CopyMove = enumCopyMove.undefined
                             cmnuCopyMove.Show(Me, Me.PointToClient(New Point(e.X, e.Y)))
                             ' This wait shares StartTime with the file wait above, so both waits
                             ' together get at most 10 seconds.
-                            While CopyMove = enumCopyMove.NotSet
+                            While CopyMove = enumCopyMove.undefined
                                 DoEvents(0)
                                 If gShutdown Then Return
-                                If Timer - StartTime > 10 Then
+                                If DateAndTime.Timer - StartTime > 10 Then
                                     Exit While
                                 End If
                             End While

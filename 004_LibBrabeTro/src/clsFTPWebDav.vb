@@ -1565,6 +1565,7 @@ Public Class clsFTPWebDav
         Enum ExtFileType
             undefined = 0
             Normal = 1
+            File = Normal
             HiddenDirectory = 2
             Navigator = 3
             Directory = 4

@@ -113,6 +113,7 @@ Partial Public Class ClsGlobal
     Const ClassName As String = "ClsGlobal"
     Public Enum enumCopyMove
         undefined
+        None = undefined
         copy
         move
         link
@@ -597,9 +598,9 @@ Partial Public Class ClsGlobal
         While SourceMenuItems.Count > 0
             Dim NewMenuItem As ToolStripItem = SourceMenuItems.Item(0)
             gStatus = "ClsGlobal.InitCMenu Add Menu: " & NewMenuItem.Name
-            ' A ToolStripItem belongs to only one collection at a time. Adding it to
-            ' DestMenuItems takes it out of SourceMenuItems, which lowers
-            ' SourceMenuItems.Count and ends the loop. Always reading index 0 depends on this.
+            ' The item is taken out of SourceMenuItems before it is added to DestMenuItems,
+            ' which lowers SourceMenuItems.Count and ends the loop.
+            SourceMenuItems.RemoveAt(0)
             DestMenuItems.Add(NewMenuItem)
         End While
         gStatus = "ClsGlobal.InitCMenu Finished"
@@ -677,10 +678,10 @@ Partial Public Class ClsGlobal
             ' characters stay as they are.
             If result.Length > 2 Then
                 If result.Substring(0, 1) = "&" Then
-                    If result.Substring(1, 1).ToUpper <> result.Substring(1, 1) Then
+                    If Char.IsLower(result(1)) Then
                         result = result.Substring(0, 1) & result.Substring(1, 1).ToUpper & result.Substring(2)
                     End If
-                ElseIf result.Substring(0, 1).ToUpper <> result.Substring(0, 1) Then
+                ElseIf Char.IsLower(result(0)) Then
                     result = result.Substring(0, 1).ToUpper & result.Substring(1)
                 End If
             End If
@@ -1151,6 +1152,16 @@ Partial Public Class ClsGlobal
     End Function
 
     Public Delegate Function DirectoryExistsDelegate(ByVal Path As String) As Boolean
+    ''' <summary>
+    ''' DirExists runs through the delegate, so a network path that does not answer within
+    ''' TimeOut milliseconds counts as missing instead of blocking the caller.
+    ''' </summary>
+    Public Shared Function DirectoryExists(ByVal Path As String, Optional ByVal TimeOut As Integer = 5000) As Boolean
+        Dim d As New DirectoryExistsDelegate(AddressOf DirExists)
+        Dim ar As IAsyncResult = d.BeginInvoke(Path, Nothing, Nothing)
+        If Not ar.AsyncWaitHandle.WaitOne(TimeOut) Then Return False
+        Return d.EndInvoke(ar)
+    End Function
     ''' <summary>
     ''' Any exception counts as the folder not existing.
     ''' </summary>
@@ -1681,9 +1692,9 @@ Partial Public Class ClsGlobal
 
     Public Shared Function AutoPlayHandler(ByVal Name As String, ByVal path As String, ByVal blnRemove As Boolean, Optional ByVal blnExternal As Boolean = False) As Boolean
         gStatus = "ClsGlobal.AutoPlayHandler Start"
-        ' The version is compared as text. Below 6 the class and handler go under machine-wide
-        ' keys, which need administrator rights; from 6 on they go under the per-user hive.
-        If My.Computer.Info.OSVersion < "6" Then
+        ' Below version 6 the class and handler go under machine-wide keys, which need
+        ' administrator rights; from 6 on they go under the per-user hive.
+        If Environment.OSVersion.Version.Major < 6 Then
             If My.User.IsInRole(BuiltInRole.Administrator) Then
                 Try
                     If Not blnRemove Then

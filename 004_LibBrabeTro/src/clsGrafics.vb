@@ -517,7 +517,7 @@ Public Class clsGrafics
        ByRef LVitem As ListViewItem, _
        ByRef pImg As Image, _
         ByRef Size As Size, _
-        ByVal length As Long, _
+        Optional ByVal length As Long = 0, _
        Optional ByVal FileName As String = Nothing, _
        Optional ByVal Number As Integer = -1, _
        Optional ByVal isFolder As Boolean = False, _
@@ -764,7 +764,7 @@ Public Class clsGrafics
     ''' Adds separate offsets to red, green and blue, each clamped to 0 to 255. An offset
     ''' outside -255 to 255 returns False without changing the image.
     ''' </summary>
-    Public Shared Function Color(ByVal b As Bitmap, ByVal red As Integer, ByVal green As Integer, ByVal blue As Integer) As Boolean
+    Public Shared Function AdjustColor(ByVal b As Bitmap, ByVal red As Integer, ByVal green As Integer, ByVal blue As Integer) As Boolean
         Dim NewBlue, NewRed, NewGreen As Integer
         Dim Threshold(2, 255) As Byte
         If (red < -255) OrElse (red > 255) Then Return False
@@ -1263,7 +1263,7 @@ Public Class clsGrafics
                         End Try
 
                         If blnNoWriteLVItem = False Then
-                            ClsGlobal.AddToUndo(Filename, uFILE, ClsGlobal.GetLang("Change", "Ändern", "general"), clsUndo.EnumActionType.eAction_Change, Nothing, Nothing, Nothing, False, Nothing, "")
+                            ClsGlobal.AddToUndo(Filename, uFILE, ClsGlobal.GetLang("Change", "Ändern", "general"), clsUndo.EnumActionType.Change, Nothing, Nothing, Nothing, False, Nothing, "")
                         End If
 
                     Catch ex As Exception

@@ -615,9 +615,8 @@ Public Class frmSRFiles
         ' For example, the language "English" gives BrabeTroEnglish.chm, and German
         ' gives BrabeTro.chm.
         Help.HelpNamespace = "BrabeTro" & If(ClsGlobal.Language(True) = "Deutsch", ".", ClsGlobal.Language(True) & ".") & "chm"
-        ' German uses RegexSyntax.xml. Other languages add the language name passed in to the file
-        ' name.
-        oReg.Load(Path.Combine(My.Application.Info.DirectoryPath, "RegexSyntax" & If(ClsGlobal.Language(True) = "Deutsch", "", Language) & ".xml"))
+        ' German uses RegexSyntax.xml. Other languages add the language name to the file name.
+        oReg.Load(Path.Combine(My.Application.Info.DirectoryPath, "RegexSyntax" & If(ClsGlobal.Language(True) = "Deutsch", "", ClsGlobal.Language(True)) & ".xml"))
         Dim myNode As XmlElement = oReg.Item("root")
         Dim c As String
         Dim s As String, myTIP As ToolStripItem

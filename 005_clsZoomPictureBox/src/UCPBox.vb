@@ -507,4 +507,240 @@ Partial Public Class UCPBox
         End If
         tScroll2.Enabled = False
     End Sub
+
+#Region "Selection"
+    Private _blnSize As Boolean
+    Private _SizeLockX, _SizeLockY As Boolean
+    Private Const GripSize As Integer = 6
+    Private Const ScrollBorder As Integer = 20
+
+    ''' <summary>
+    ''' Clears the selection and its grips. SelectionReset is raised only when a selection was there.
+    ''' </summary>
+    Public Sub ResetSelection()
+        Dim blnHadSelection As Boolean = _blnSel OrElse Not r.IsEmpty
+        r = Rectangle.Empty
+        rLast = Rectangle.Empty
+        SetGrips()
+        _blnSel = False
+        _blnMove = False
+        _blnSize = False
+        blnMouseUp = False
+        m_StartPoint = Point.Empty
+        m_EndPoint = Point.Empty
+        If blnHadSelection Then RaiseEvent SelectionReset(Me, EventArgs.Empty)
+    End Sub
+
+    ''' <summary>
+    ''' Shows a local picture (kept open in Stream) or one from an FTP or WebDAV server.
+    ''' </summary>
+    Public Shadows Sub Load(ByVal path As String, Optional ByVal LVItem As ListViewItem = Nothing, Optional ByVal ftpProps As clsFTPWebDav.FTPProps = Nothing)
+        Dim img As Image
+        Dim fs As FileStream = Nothing
+        If ftpProps IsNot Nothing Then
+            img = clsFTPWebDav.DownloadImage(ftpProps)
+        Else
+            fs = New FileStream(path, FileMode.Open, FileAccess.Read, FileShare.ReadWrite Or FileShare.Delete)
+            img = Drawing.Image.FromStream(fs, clsGrafics.UseEmbeddedColorProfile)
+        End If
+        ' SetImage closes the previous stream, so the new one is kept only afterwards.
+        SetImage(img)
+        _Stream = fs
+        _path = path
+        ScalePicture()
+    End Sub
+
+    ''' <summary>
+    ''' The area of Pbox where its image is drawn, for the current SizeMode.
+    ''' </summary>
+    Private Function GetImageRect() As RectangleF
+        Dim img As Image = Pbox.Image
+        If img Is Nothing Then Return RectangleF.Empty
+        Dim cs As Size = Pbox.ClientSize
+        Select Case Pbox.SizeMode
+            Case PictureBoxSizeMode.Zoom
+                Dim s As Single = Math.Min(CSng(cs.Width / img.Width), CSng(cs.Height / img.Height))
+                Return New RectangleF((cs.Width - img.Width * s) / 2, (cs.Height - img.Height * s) / 2, img.Width * s, img.Height * s)
+            Case PictureBoxSizeMode.StretchImage
+                Return New RectangleF(0, 0, cs.Width, cs.Height)
+            Case PictureBoxSizeMode.CenterImage
+                Return New RectangleF((cs.Width - img.Width) \ 2, (cs.Height - img.Height) \ 2, img.Width, img.Height)
+            Case Else
+                Return New RectangleF(0, 0, img.Width, img.Height)
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' The selection in pixels of the image.
+    ''' </summary>
+    Private Function GetImageSelection() As Rectangle
+        Dim ir As RectangleF = GetImageRect()
+        If ir.Width <= 0 OrElse ir.Height <= 0 OrElse r.IsEmpty Then Return Rectangle.Empty
+        Dim fx As Double = Pbox.Image.Width / ir.Width
+        Dim fy As Double = Pbox.Image.Height / ir.Height
+        Dim x1 As Integer = CInt(Math.Round((r.Left - ir.X) * fx))
+        Dim y1 As Integer = CInt(Math.Round((r.Top - ir.Y) * fy))
+        Dim x2 As Integer = CInt(Math.Round((r.Right - ir.X) * fx))
+        Dim y2 As Integer = CInt(Math.Round((r.Bottom - ir.Y) * fy))
+        Return Rectangle.Intersect(Rectangle.FromLTRB(x1, y1, x2, y2), New Rectangle(0, 0, Pbox.Image.Width, Pbox.Image.Height))
+    End Function
+
+    Private Sub SetGrips()
+        If r.IsEmpty Then
+            rLeftUpper = Rectangle.Empty : rRightUpper = Rectangle.Empty : rMiddleUpper = Rectangle.Empty : rMiddleLower = Rectangle.Empty
+            rLeftLower = Rectangle.Empty : rRightLower = Rectangle.Empty : rMiddleLeft = Rectangle.Empty : rMiddleRight = Rectangle.Empty
+            Exit Sub
+        End If
+        Dim h As Integer = GripSize \ 2
+        Dim xm As Integer = r.Left + r.Width \ 2
+        Dim ym As Integer = r.Top + r.Height \ 2
+        rLeftUpper = New Rectangle(r.Left - h, r.Top - h, GripSize, GripSize)
+        rRightUpper = New Rectangle(r.Right - h, r.Top - h, GripSize, GripSize)
+        rMiddleUpper = New Rectangle(xm - h, r.Top - h, GripSize, GripSize)
+        rMiddleLower = New Rectangle(xm - h, r.Bottom - h, GripSize, GripSize)
+        rLeftLower = New Rectangle(r.Left - h, r.Bottom - h, GripSize, GripSize)
+        rRightLower = New Rectangle(r.Right - h, r.Bottom - h, GripSize, GripSize)
+        rMiddleLeft = New Rectangle(r.Left - h, ym - h, GripSize, GripSize)
+        rMiddleRight = New Rectangle(r.Right - h, ym - h, GripSize, GripSize)
+    End Sub
+
+    ''' <summary>
+    ''' Builds r from m_StartPoint and m_EndPoint: square for a circle, else kept at XYRelation
+    ''' (long side / short side) when that is set, and clipped to the image.
+    ''' </summary>
+    Private Sub SetSelectionFromPoints()
+        GetRectCoordFromStartEnd()
+        If _blnDrawCircle Then
+            iwidth = Math.Max(iwidth, iheight)
+            iheight = iwidth
+        ElseIf _dblRelation > 0 Then
+            If iwidth >= iheight Then
+                iheight = CInt(iwidth / _dblRelation)
+            Else
+                iwidth = CInt(iheight / _dblRelation)
+            End If
+        End If
+        ' The selection grows away from the start point in the direction of the drag.
+        If m_EndPoint.X < m_StartPoint.X Then ileft = m_StartPoint.X - iwidth
+        If m_EndPoint.Y < m_StartPoint.Y Then itop = m_StartPoint.Y - iheight
+        r = Rectangle.Intersect(New Rectangle(ileft, itop, iwidth, iheight), Rectangle.Round(GetImageRect()))
+    End Sub
+
+    Private Sub Pbox_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
+        If _FSMode OrElse e.Button <> MouseButtons.Left OrElse Pbox.Image Is Nothing Then Exit Sub
+        blnMouseUp = False
+        _blnMove = False
+        _blnSize = False
+        _SizeLockX = False
+        _SizeLockY = False
+        If Not r.IsEmpty Then
+            ' A grip resizes from the opposite corner or edge; inside the selection it is moved.
+            If rLeftUpper.Contains(e.Location) Then
+                m_StartPoint = New Point(r.Right, r.Bottom) : M_SizePoint = New Point(r.Left, r.Top) : _blnSize = True
+            ElseIf rRightUpper.Contains(e.Location) Then
+                m_StartPoint = New Point(r.Left, r.Bottom) : M_SizePoint = New Point(r.Right, r.Top) : _blnSize = True
+            ElseIf rLeftLower.Contains(e.Location) Then
+                m_StartPoint = New Point(r.Right, r.Top) : M_SizePoint = New Point(r.Left, r.Bottom) : _blnSize = True
+            ElseIf rRightLower.Contains(e.Location) Then
+                m_StartPoint = New Point(r.Left, r.Top) : M_SizePoint = New Point(r.Right, r.Bottom) : _blnSize = True
+            ElseIf rMiddleUpper.Contains(e.Location) Then
+                m_StartPoint = New Point(r.Left, r.Bottom) : M_SizePoint = New Point(r.Right, r.Top) : _blnSize = True : _SizeLockX = True
+            ElseIf rMiddleLower.Contains(e.Location) Then
+                m_StartPoint = New Point(r.Left, r.Top) : M_SizePoint = New Point(r.Right, r.Bottom) : _blnSize = True : _SizeLockX = True
+            ElseIf rMiddleLeft.Contains(e.Location) Then
+                m_StartPoint = New Point(r.Right, r.Top) : M_SizePoint = New Point(r.Left, r.Bottom) : _blnSize = True : _SizeLockY = True
+            ElseIf rMiddleRight.Contains(e.Location) Then
+                m_StartPoint = New Point(r.Left, r.Top) : M_SizePoint = New Point(r.Right, r.Bottom) : _blnSize = True : _SizeLockY = True
+            ElseIf r.Contains(e.Location) Then
+                _blnMove = True
+                m_MovePoint = e.Location
+                rLast = r
+            End If
+        End If
+        If Not _blnMove AndAlso Not _blnSize Then
+            ' A new selection starts here; the old one is dropped.
+            ResetSelection()
+            m_StartPoint = e.Location
+        End If
+        ' No event is raised while the mouse is down; Pbox_MouseUp clears this again.
+        _blnDontRaiseEvent = True
+        m_EndPoint = If(_blnSize, M_SizePoint, e.Location)
+        PenColor = Color.White
+    End Sub
+
+    Private Sub Pbox_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs)
+        RaiseEvent PBMouseMove(sender, e)
+        If _FSMode OrElse Pbox.Image Is Nothing Then Exit Sub
+        m_HoverPoint = e.Location
+        If e.Button <> MouseButtons.Left Then
+            If rLeftUpper.Contains(e.Location) OrElse rRightLower.Contains(e.Location) Then
+                Pbox.Cursor = Cursors.SizeNWSE
+            ElseIf rRightUpper.Contains(e.Location) OrElse rLeftLower.Contains(e.Location) Then
+                Pbox.Cursor = Cursors.SizeNESW
+            ElseIf rMiddleUpper.Contains(e.Location) OrElse rMiddleLower.Contains(e.Location) Then
+                Pbox.Cursor = Cursors.SizeNS
+            ElseIf rMiddleLeft.Contains(e.Location) OrElse rMiddleRight.Contains(e.Location) Then
+                Pbox.Cursor = Cursors.SizeWE
+            ElseIf r.Contains(e.Location) Then
+                Pbox.Cursor = Cursors.SizeAll
+            Else
+                Pbox.Cursor = Cursors.Default
+            End If
+            Exit Sub
+        End If
+        If Not _blnDontRaiseEvent Then Exit Sub
+        LastE = e
+        blnMouseMove = True
+
+        ' Near an edge of the visible area the view scrolls; tScroll2 then replays this move.
+        Dim p As Point = Me.PointToClient(Pbox.PointToScreen(e.Location))
+        _SrollRight = If(p.X > ClientSize.Width - ScrollBorder, ScrollBorder, If(p.X < ScrollBorder, -ScrollBorder, 0))
+        _ScrollDown = If(p.Y > ClientSize.Height - ScrollBorder, ScrollBorder, If(p.Y < ScrollBorder, -ScrollBorder, 0))
+        If AutoScroll AndAlso (_SrollRight <> 0 OrElse _ScrollDown <> 0) Then tScroll.Enabled = True
+
+        If _blnMove Then
+            Dim ir As Rectangle = Rectangle.Round(GetImageRect())
+            Dim x As Integer = Math.Max(ir.Left, Math.Min(ir.Right - rLast.Width, rLast.X + e.X - m_MovePoint.X))
+            Dim y As Integer = Math.Max(ir.Top, Math.Min(ir.Bottom - rLast.Height, rLast.Y + e.Y - m_MovePoint.Y))
+            r = New Rectangle(x, y, rLast.Width, rLast.Height)
+        Else
+            m_EndPoint = New Point(If(_SizeLockX, M_SizePoint.X, e.X), If(_SizeLockY, M_SizePoint.Y, e.Y))
+            SetSelectionFromPoints()
+        End If
+        SetGrips()
+        Pbox.Invalidate()
+    End Sub
+
+    ''' <summary>
+    ''' Draws the selection (rectangle or circle) with its grips. After a mouse-up it raises
+    ''' PicSelected with the selection in image pixels and a copy of that part of the image.
+    ''' </summary>
+    Private Sub Pbox_Paint(ByVal sender As Object, ByVal e As PaintEventArgs)
+        If Not r.IsEmpty Then
+            Using pen As New Pen(If(PenColor.IsEmpty, Color.Red, PenColor))
+                pen.DashStyle = Drawing2D.DashStyle.Dash
+                If _blnDrawCircle Then e.Graphics.DrawEllipse(pen, r)
+                e.Graphics.DrawRectangle(pen, r)
+            End Using
+            For Each g As Rectangle In New Rectangle() {rLeftUpper, rRightUpper, rMiddleUpper, rMiddleLower, rLeftLower, rRightLower, rMiddleLeft, rMiddleRight}
+                e.Graphics.FillRectangle(Brushes.White, g)
+                e.Graphics.DrawRectangle(Pens.Black, g)
+            Next
+        End If
+        If blnMouseUp AndAlso Not _blnDontRaiseEvent Then
+            blnMouseUp = False
+            _blnMove = False
+            _blnSize = False
+            Dim ri As Rectangle = GetImageSelection()
+            Dim img As Image = Nothing
+            If ri.Width > 1 AndAlso ri.Height > 1 Then
+                img = New Bitmap(ri.Width, ri.Height)
+                Using g As Graphics = Graphics.FromImage(img)
+                    g.DrawImage(Pbox.Image, New Rectangle(0, 0, ri.Width, ri.Height), ri, GraphicsUnit.Pixel)
+                End Using
+            End If
+            RaiseEvent PicSelected(Me, New PictureSelectedEventArgs(ri, img))
+        End If
+    End Sub
+#End Region
 End Class

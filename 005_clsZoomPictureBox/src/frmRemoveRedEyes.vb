@@ -3,7 +3,7 @@ Public Class frmRemoveRedEyes
   Implements IFrmLang
 	Dim _OriginalBitmap As Bitmap
 	Dim _SourceBitmap As Bitmap
-	Public Property Application() As Microsoft.VisualBasic.ApplicationServices.WindowsFormsApplicationBase Implements LibBrabeTro.IFrmLang.Application
+	Public Property Application() As Microsoft.VisualBasic.ApplicationServices.WindowsFormsApplicationBase
 		Get
 			Return _Application
 		End Get
@@ -17,7 +17,7 @@ Public Class frmRemoveRedEyes
 		If Language <> "" Then ClsGlobal.Language = Language
 
 		ClsGlobal.InitLang(Me)
-		Help.HelpNamespace = "BrabeTro" + IIf(ClsGlobal.Language = "Deutsch", "", ClsGlobal.Language + ".") + "chm"
+		Help.HelpNamespace = "BrabeTro" + IIf(ClsGlobal.Language = "Deutsch", "", ClsGlobal.Language) + ".chm"
 	End Sub
   Dim h As Histogram
   Dim hc As HistCorr
