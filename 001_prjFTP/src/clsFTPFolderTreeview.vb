@@ -44,6 +44,10 @@ Public Class clsFTPFolderTreeview
             _blnCut = value
         End Set
     End Property
+    ''' <summary>
+    ''' While set, the list view skips pasting a copied folder.
+    ''' </summary>
+    Public Property blnInterrupt As Boolean
 
     ''' <summary>
     ''' ListView1 where subsequent items like copy etc should be copied to
@@ -135,7 +139,7 @@ Public Class clsFTPFolderTreeview
                         e.Node.Tag = OtherFTP
                         e.Node.Name = OtherFTP.Credentials.UserName & "@" & OtherFTP.FullUri.ToString
                         LibBrabeTro.clsFTPWebDav.RenameFile(ftp, e.Label)
-                        ClsGlobal.AddToUndo(ftp.Clone, OtherFTP, GetLang("Rename", "Umbenennen", Me), clsUndo.EnumActionType.RenameDirOrFile, Nothing, "", Nothing, False, Nothing, "")
+                        ClsGlobal.AddToUndo(ftp.Clone, OtherFTP, GetLang("Rename", "Umbenennen", Me), clsUndo.EnumActionType.Rename, Nothing, "", Nothing, False, Nothing, "")
                         ftp.Folder = e.Label
                         ClsGlobal.RemoveFromRedo(n)
                     Catch ex As Exception
@@ -179,7 +183,7 @@ Public Class clsFTPFolderTreeview
             If ftp Is Nothing AndAlso Not e.Data.GetDataPresent(GetType(FTPProps)) Then
                 MyBase.clsTVDragDrop(sender, e)
             Else
-                StartTime = Timer
+                StartTime = DateAndTime.Timer
                 b = False
                 m_iScrollDir = 0
                 TimerTVScroll.Enabled = False
@@ -190,13 +194,13 @@ Public Class clsFTPFolderTreeview
                         If files.Length > 0 Then
                             destPath = tn.Name
                             'is the destination on an FTP, then a upload has to be done
-                            CopyMove = ClsGlobal.enumCopyMove.NoAnswer
+                            CopyMove = ClsGlobal.enumCopyMove.undefined
                             cmnuCopyMove.Show(Me, PointToClient(New Point(e.X, e.Y)))
 
-                            Do While CopyMove = ClsGlobal.enumCopyMove.NoAnswer
+                            Do While CopyMove = ClsGlobal.enumCopyMove.undefined
                                 DoEvents(0)
                                 If gShutdown Then Exit Sub
-                                If Timer - StartTime > 10 Then Exit Do 'wait max 10 seconds for an answer about copy or move
+                                If DateAndTime.Timer - StartTime > 10 Then Exit Do 'wait max 10 seconds for an answer about copy or move
                             Loop
                             Select Case CopyMove
                                 Case ClsGlobal.enumCopyMove.Copy
@@ -248,8 +252,8 @@ Public Class clsFTPFolderTreeview
                                             lvFTP.Move(lvItem.FTPProps, newftp, True, Nothing, False, False)
                                         ElseIf dropUri.Scheme = Uri.UriSchemeFile Then
                                             lvFTP.UploadFile(sfn, ftp.ServerUri, ftp.Folder, ftp.Credentials, ftp.Passive, True, False)
-                                            If yna <> dlgYesNoAlways.enumYesNoAlways.Always AndAlso
-                                                yna <> dlgYesNoAlways.enumYesNoAlways.NoAlways Then
+                                            If yna <> dlgYesNoAlways.enumYesNoAlways.alwaysyes AndAlso
+                                                yna <> dlgYesNoAlways.enumYesNoAlways.alwaysno Then
                                                 dlg = New dlgYesNoAlways
                                                 Try
                                                     yna = dlg.Alert(String.Format(GetLang("ReallyDelete", "Möchten Sie wirklich die Datei {0} löschen?", Me), sfn))
@@ -257,7 +261,7 @@ Public Class clsFTPFolderTreeview
                                                     dlg.Dispose()
                                                 End Try
                                             End If
-                                            If yna = dlgYesNoAlways.enumYesNoAlways.NoAlways OrElse yna = dlgYesNoAlways.enumYesNoAlways.Yes Then 'No of presedence Flag set
+                                            If yna = dlgYesNoAlways.enumYesNoAlways.alwaysyes OrElse yna = dlgYesNoAlways.enumYesNoAlways.yes Then
                                                 Try
                                                     RaiseEvent DeleteDirOrFile(sender, New DeleteDirOrFileEventArgs(sfn, undo))
                                                 Catch ex As Exception
@@ -278,13 +282,13 @@ Public Class clsFTPFolderTreeview
                     ElseIf e.Data.GetDataPresent(GetType(FTPProps)) Then
                         If ftp Is Nothing Then
                             destPath = tn.Name
-                            CopyMove = ClsGlobal.enumCopyMove.NoAnswer
+                            CopyMove = ClsGlobal.enumCopyMove.undefined
                             cmnuCopyMove.Show(Me, PointToClient(New Point(e.X, e.Y)))
 
-                            Do While CopyMove = ClsGlobal.enumCopyMove.NoAnswer
+                            Do While CopyMove = ClsGlobal.enumCopyMove.undefined
                                 DoEvents(0)
                                 If gShutdown Then Exit Sub
-                                If Timer - StartTime > 10 Then Exit Do 'wait max 10 seconds for an answer about copy or move
+                                If DateAndTime.Timer - StartTime > 10 Then Exit Do 'wait max 10 seconds for an answer about copy or move
                             Loop
 
                             InsertDataObject(e.Data, CopyMove, destPath)
@@ -293,12 +297,12 @@ Public Class clsFTPFolderTreeview
                             Dim ftps As List(Of FTPProps)
                             ftps = CType(e.Data.GetData(GetType(FTPProps)), List(Of FTPProps))
 
-                            CopyMove = ClsGlobal.enumCopyMove.NoAnswer
+                            CopyMove = ClsGlobal.enumCopyMove.undefined
                             cmnuCopyMove.Show(Me, PointToClient(New Point(e.X, e.Y)))
-                            Do While CopyMove = ClsGlobal.enumCopyMove.NoAnswer
+                            Do While CopyMove = ClsGlobal.enumCopyMove.undefined
                                 DoEvents(0)
                                 If gShutdown Then Exit Sub
-                                If Timer - StartTime > 10 Then Exit Do 'wait max 10 seconds for an answer about copy or move
+                                If DateAndTime.Timer - StartTime > 10 Then Exit Do 'wait max 10 seconds for an answer about copy or move
                             Loop
 
                             yna = dlgYesNoAlways.enumYesNoAlways.Cancel
@@ -307,7 +311,7 @@ Public Class clsFTPFolderTreeview
                                 Case ClsGlobal.enumCopyMove.Copy, ClsGlobal.enumCopyMove.Move
                                     For Each subFtp As FTPProps In ftps
                                         If CopyMove = ClsGlobal.enumCopyMove.Move Then
-                                            If yna <> dlgYesNoAlways.enumYesNoAlways.Always AndAlso yna <> dlgYesNoAlways.enumYesNoAlways.NoAlways Then
+                                            If yna <> dlgYesNoAlways.enumYesNoAlways.alwaysyes AndAlso yna <> dlgYesNoAlways.enumYesNoAlways.alwaysno Then
                                                 dlg = New dlgYesNoAlways
                                                 Try
                                                     If subFtp.File <> "" Then
@@ -319,7 +323,7 @@ Public Class clsFTPFolderTreeview
                                                     dlg.Dispose()
                                                 End Try
                                             End If
-                                            If yna = dlgYesNoAlways.enumYesNoAlways.NoAlways OrElse yna = dlgYesNoAlways.enumYesNoAlways.Yes Then 'No of presedence Flag set
+                                            If yna = dlgYesNoAlways.enumYesNoAlways.alwaysyes OrElse yna = dlgYesNoAlways.enumYesNoAlways.yes Then
 
                                                 lvFTP.Move(subFtp, ftp, True, Nothing, False, False)
                                             End If
@@ -346,13 +350,13 @@ Public Class clsFTPFolderTreeview
                             If Not dragImage Is Nothing AndAlso dragImage.Width > 0 AndAlso dragImage.Height > 0 Then
                                 destPath = tn.Name
                                 'is the destination on an FTP, then a upload has to be done
-                                CopyMove = ClsGlobal.enumCopyMove.NoAnswer
+                                CopyMove = ClsGlobal.enumCopyMove.undefined
                                 cmnuCopyMove.Show(Me, PointToClient(New Point(e.X, e.Y)))
 
-                                Do While CopyMove = ClsGlobal.enumCopyMove.NoAnswer
+                                Do While CopyMove = ClsGlobal.enumCopyMove.undefined
                                     DoEvents(0)
                                     If gShutdown Then Exit Sub
-                                    If Timer - StartTime > 10 Then Exit Do 'wait max 10 seconds for an answer about copy or move
+                                    If DateAndTime.Timer - StartTime > 10 Then Exit Do 'wait max 10 seconds for an answer about copy or move
                                 Loop
                                 Dim ftpCopy As FTPProps = ftp.Clone
                                 Select Case CopyMove
@@ -567,7 +571,7 @@ Public Class clsFTPFolderTreeview
                             tnFTP = _tvFTP.Nodes.Add(axFTP.Credentials.UserName & "@" & strFTP, axFTP.Credentials.UserName & "@" & strFTP)
                         End If
                         tnFTP.Tag = axFTP
-                        tnFTP.Name = strFTP
+                        tnFTP.Name = axFTP.Credentials.UserName & "@" & strFTP
                         tnFTP.ImageKey = "INTERNET"
                         tnFTP.SelectedImageKey = "INTERNET"
 
@@ -720,7 +724,7 @@ Public Class clsFTPFolderTreeview
                         ClsGlobal.AddToUndo(IO.Path.Combine(path, ftp.GetFile), "", ClsGlobal.GetLang("Create", "Erstellen", "general"), clsUndo.EnumActionType.Create, lvFTP.SelLVItem, lvFTP.SelImagePath, Nothing, False, Nothing, "")
                     End If
                     If CopyMove = ClsGlobal.enumCopyMove.Move Then
-                        If yna <> dlgYesNoAlways.enumYesNoAlways.Always AndAlso yna <> dlgYesNoAlways.enumYesNoAlways.NoAlways Then
+                        If yna <> dlgYesNoAlways.enumYesNoAlways.alwaysyes AndAlso yna <> dlgYesNoAlways.enumYesNoAlways.alwaysno Then
                             Dim dlg As New dlgYesNoAlways
                             Dim strTmp As String
                             Try
@@ -734,7 +738,7 @@ Public Class clsFTPFolderTreeview
                                 dlg.Dispose()
                             End Try
                         End If
-                        If yna = dlgYesNoAlways.enumYesNoAlways.NoAlways OrElse yna = dlgYesNoAlways.enumYesNoAlways.Yes Then 'No of presedence Flag set
+                        If yna = dlgYesNoAlways.enumYesNoAlways.alwaysyes OrElse yna = dlgYesNoAlways.enumYesNoAlways.yes Then
                             lvFTP.Delete(ftp, Nothing)
                         End If
                     End If
@@ -828,7 +832,7 @@ Public Class clsFTPFolderTreeview
                         If Not RegExTotal.Match(searchDir).Success Then
 
                             Dim extInfo As New clsFTPWebDav.ExtFileInfo(searchDir)
-                            If extInfo.Name.Substring(0, 1) = "." OrElse extInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.File OrElse extInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.Exe Then
+                            If extInfo.Name.Substring(0, 1) = "." OrElse extInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.Normal Then
                                 IsElaborateDir = True
                                 disElaborate = True
                             Else
@@ -1148,7 +1152,7 @@ Public Class clsFTPFolderTreeview
                 End If
             ElseIf Not DoneFirst AndAlso Clipboard.GetDataObject.GetDataPresent(DataFormats.Bitmap, True) Then
                 'paste image into the list box
-                CopyMove = ClsGlobal.enumCopyMove.NoAnswer
+                CopyMove = ClsGlobal.enumCopyMove.undefined
                 CopiedBitMap = CType(Clipboard.GetDataObject().GetData(DataFormats.Bitmap, True), Bitmap)
                 If CopiedBitMap IsNot Nothing AndAlso CopiedBitMap.Width > 0 AndAlso CopiedBitMap.Height > 0 Then
                     Dim drpprops As FTPProps = DirProps.Clone

@@ -51,7 +51,7 @@ Partial Public Class clsPictureFTPListview
             If Not blnPrompt AndAlso LVitemTagProps.Img Is Nothing Then
                 'no Image to save
                 gStatus = "clsPictureFTPListview.SaveLVItem Exit Function" : Return strRet
-            ElseIf LVitemTagProps.Img IsNot Nothing OrElse LVFtpItem.FTPProps.extFileInfo.FileType = ExtFileInfo.ExtFileType.Server Then
+            ElseIf LVitemTagProps.Img IsNot Nothing OrElse LVFtpItem.FTPProps.extFileInfo.FileType = ExtFileInfo.ExtFileType.Normal Then
                 'We need to save this Image
             Else : gStatus = "clsPictureFTPListview.SaveLVItem Exit Function" : Return strRet
             End If
@@ -70,7 +70,7 @@ retry:
                 gStatus = "clsPictureFTPListview.SaveLVItem Init cdlg2"
 
                 LVItem.EnsureVisible()
-                LVItem.BackColor = Color.Aqua
+                LVItem.BackColor = Drawing.Color.Aqua
 
                 gStatus = "clsPictureFTPListview.SaveLVItemShow File-Dialog "
                 Using cdlg2 As New dlgFTPSave
@@ -181,7 +181,7 @@ FTPUril.Scheme <> Uri.UriSchemeHttps Then
                                 If _colUnsavedItems.Contains(strFileName) Then
                                     gStatus = "clsPictureFTPListview.SaveLVItem Remove OldName From Unsaved " & strFileName
                                     _colUnsavedItems.Remove(strFileName)
-                                    LVItem.BackColor = Color.White
+                                    LVItem.BackColor = Drawing.Color.White
                                     RemoveByKey(strFileName)
                                 Else : gStatus = "clsPictureFTPListview.SaveLVItemUnsavedItem " & strFileName & " not found!"
                                     gLog.WriteEntry(gStatus)
@@ -189,7 +189,7 @@ FTPUril.Scheme <> Uri.UriSchemeHttps Then
 
                                 ' The list is refreshed only when the target is the folder
                                 ' currently shown.
-                                If Path = Me.path Then
+                                If OldFTPProps.Credentials.UserName & "@" & Path = Me.path Then
                                     InsertLVItem(OldFTPProps, False, True, True, Nothing, Nothing, False, True)
                                 End If
                                 AddToUndo(OldFTPProps, bakpath, GetLang("Change", "Ändern"), clsUndo.EnumActionType.Change, LVItem, Path, , , LVitemTagProps.Img)
@@ -210,7 +210,7 @@ FTPUril.Scheme <> Uri.UriSchemeHttps Then
                                 ' backup just before.
                                 LibBrabeTro.clsFTPWebDav.Copy(LVFtpItem.FTPProps, OldFTPProps, True)
                                 blnSaved = True
-                                AddToUndo(OldFTPProps, bakpath, GetLang("Change", "Ändern"), clsUndo.EnumActionType.Copied, LVItem, Path)
+                                AddToUndo(OldFTPProps, bakpath, GetLang("Change", "Ändern"), clsUndo.EnumActionType.Copy, LVItem, Path)
                                 strRet = strFileName
 
                                 OldFTPProps.extFileInfo = FileExistsExt(OldFTPProps)
@@ -249,7 +249,7 @@ FTPUril.Scheme <> Uri.UriSchemeHttps Then
                             blnSaved = True
                             ' The undo step carries the image only when the item itself was
                             ' renamed to the target.
-                            AddToUndo(OldFTPProps, Nothing, GetLang("Create", "Erstellen"), clsUndo.EnumActionType.Created, LVItem, Path, , , _
+                            AddToUndo(OldFTPProps, Nothing, GetLang("Create", "Erstellen"), clsUndo.EnumActionType.Create, LVItem, Path, , , _
                                       If(blnMovedFile, Nothing, LVitemTagProps.Img), tLVItemName)
                             strRet = strFileName
 

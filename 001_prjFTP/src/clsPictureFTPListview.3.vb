@@ -43,7 +43,7 @@ Inherits ucPictureListview
               If img Is Nothing Then
 
 
-                If (Not FTPProps.extFileInfo Is Nothing AndAlso FTPProps.extFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.Pic) OrElse _
+                If (Not FTPProps.extFileInfo Is Nothing AndAlso FTPProps.extFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.Normal) OrElse _
                    (Not FTPProps.File = "") Then
 
                   gStatus = "clsPictureFTPListview.DrawLVItem GetthumbsofftpProps"
@@ -164,7 +164,7 @@ Inherits ucPictureListview
     RaiseEvent DeleteLVItems(Sender, e)
   End Sub
 
-    Function UpdateLVItem(ByVal FTPProps As clsFTPWebDav.FTPProps, Optional ByVal OldF As String = "", Optional ByVal isFolder As Boolean = False, Optional ByVal isFile As Boolean = False) As System.Windows.Forms.ListViewItem
+    Overloads Function UpdateLVItem(ByVal FTPProps As clsFTPWebDav.FTPProps, Optional ByVal OldF As String = "", Optional ByVal isFolder As Boolean = False, Optional ByVal isFile As Boolean = False) As System.Windows.Forms.ListViewItem
         gStatus = "clsPictureFTPListview.UpdateLVItem Start"
 
         ' Extensions are dot-delimited with a trailing dot, so searching Ext & "." matches whole
@@ -188,16 +188,16 @@ Inherits ucPictureListview
         ' List controls must be touched on the UI thread, so the call is re-run there.
         If InvokeRequired Then
             Dim d As New UpdateFTPLVItemCallBack(AddressOf UpdateLVItem)
-            Return Invoke(d, New Object() {FileName, OldF})
+            Return Invoke(d, New Object() {FTPProps, OldF})
         End If
 
-        Ext = Path.GetExtension(Fil).ToLower
+        Ext = IO.Path.GetExtension(Fil).ToLower
 
         SetStatusLabel(GetLang("Update", "Update Datei ", "general") & FileName)
 
         If Ext <> "" AndAlso _
            Not FTPProps.extFileInfo Is Nothing AndAlso _
-           FTPProps.extFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.Pic Then
+           FTPProps.extFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.Normal Then
 
             ' The raw extension counts only while raw files are shown. Anything else not in the
             ' list is handled as a non-picture.
@@ -417,7 +417,7 @@ CheckFolder:
 
     End Function
 
-    Function InsertLVItem(ByRef Img As Image, ByVal ftpProps As clsFTPWebDav.FTPProps, Optional ByVal sort As Boolean = False, Optional ByVal UpdateVCache As Boolean = True, Optional ByVal blnLoadIfvisible As Boolean = False, Optional ByRef LargeImage As Image = Nothing, Optional ByRef SmallImage As Image = Nothing, Optional ByVal F As String = Nothing, Optional ByVal blnNoMultiTask As Boolean = False) As ListViewItem
+    Overloads Function InsertLVItem(ByRef Img As Image, ByVal ftpProps As clsFTPWebDav.FTPProps, Optional ByVal sort As Boolean = False, Optional ByVal UpdateVCache As Boolean = True, Optional ByVal blnLoadIfvisible As Boolean = False, Optional ByRef LargeImage As Image = Nothing, Optional ByRef SmallImage As Image = Nothing, Optional ByVal F As String = Nothing, Optional ByVal blnNoMultiTask As Boolean = False) As ListViewItem
         gStatus = "clsPictureFTPListview.InsertLVItemImg Start"
 
         Dim Ext As String
@@ -438,8 +438,8 @@ CheckFolder:
         Dim blnMultiThread As Boolean = _blnMultiThread
         _blnMultiThread = False
 
-        Ext = Path.GetExtension(F).ToLower
-        Fil = Path.GetFileName(F)
+        Ext = IO.Path.GetExtension(F).ToLower
+        Fil = IO.Path.GetFileName(F)
 
         ' Insertion happens only for a key not yet in the list. In regular mode a checked key
         ' blocks it, and in virtual mode a selected key does. Otherwise Nothing is returned.

@@ -8,7 +8,7 @@ Imports LibBrabeTro.ClsGlobal
 Partial Public Class clsPictureFTPListview
     Inherits PictureListView.ucPictureListview
 
-    Public Function InsertLVItem(ByVal FTPProps As FTPProps, Optional ByVal sort As Boolean = False, Optional ByVal UpdateVCache As Boolean = True, Optional ByVal blnLoadIfvisible As Boolean = False, Optional ByRef LargeImage As System.Drawing.Image = Nothing, Optional ByRef SmallImage As System.Drawing.Image = Nothing, Optional ByVal blnIsDirectory As Boolean = False, Optional ByVal blnIsFile As Boolean = False) As ListViewItem
+    Public Overloads Function InsertLVItem(ByVal FTPProps As FTPProps, Optional ByVal sort As Boolean = False, Optional ByVal UpdateVCache As Boolean = True, Optional ByVal blnLoadIfvisible As Boolean = False, Optional ByRef LargeImage As System.Drawing.Image = Nothing, Optional ByRef SmallImage As System.Drawing.Image = Nothing, Optional ByVal blnIsDirectory As Boolean = False, Optional ByVal blnIsFile As Boolean = False) As ListViewItem
         gStatus = "clsPictureFTPListview.InsertLVItemFTP Start"
         Dim i As Integer
         Dim FullFilePath As String
@@ -51,7 +51,7 @@ Partial Public Class clsPictureFTPListview
                     ' AndAlso binds tighter than OrElse, so this reads as (not a directory and
                     ' flagged as a file) or (extFileInfo says File).
                     If blnIsDirectory = False AndAlso blnIsFile _
-                        OrElse FTPProps.extFileInfo IsNot Nothing AndAlso FTPProps.extFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.File Then
+                        OrElse FTPProps.extFileInfo IsNot Nothing AndAlso FTPProps.extFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.Normal Then
 
                         ' Entries that match RegExThumb, have no extension, are not in the list,
                         ' or report a size of 0 or less are skipped, and Nothing is returned.
@@ -132,7 +132,7 @@ Partial Public Class clsPictureFTPListview
                                     myItem.ImageIndex = LargeImageList.Images.Count - 1
                                 End If
 
-                                AddLVSubItems(myItem)
+                                AddLVSubItems(myItem, Nothing)
                                 SetLVToolTipText(myItem)
                                 If blnLoadIfvisible AndAlso _LoadPicsOnScroll = False AndAlso Me.VirtualMode = False AndAlso
                                        Me.ClientRectangle.IntersectsWith(myItem.Bounds) Then
@@ -150,7 +150,7 @@ Partial Public Class clsPictureFTPListview
                                 End If
                             End If
                         End If
-                    ElseIf blnIsDirectory OrElse FTPProps.extFileInfo IsNot Nothing AndAlso FTPProps.extFileInfo.FileType <> clsFTPWebDav.ExtFileInfo.ExtFileType.File Then
+                    ElseIf blnIsDirectory OrElse FTPProps.extFileInfo IsNot Nothing AndAlso FTPProps.extFileInfo.FileType <> clsFTPWebDav.ExtFileInfo.ExtFileType.Normal Then
                         gStatus = "clsPictureFTPListview.InsertLVItemFTP InsertDirectory"
                         ' Folders matching RegExBak are skipped, and the function returns Nothing.
                         If RegExBak.IsMatch(strName) Then Exit Function
@@ -175,7 +175,7 @@ Partial Public Class clsPictureFTPListview
                         Catch
                             myItem.ImageIndex = 0
                         End Try
-                        AddLVSubItems(myItem)
+                        AddLVSubItems(myItem, Nothing)
                         SetLVToolTipText(myItem)
 
                         ' Folders are always appended, whatever the value of sort.
@@ -208,7 +208,7 @@ Partial Public Class clsPictureFTPListview
                                 SmallImageList.Images.Add(SmallImage)
                                 myItem.ImageIndex = LargeImageList.Images.Count - 1
                             End If
-                            AddLVSubItems(myItem)
+                            AddLVSubItems(myItem, Nothing)
                             SetLVToolTipText(myItem)
                             If Me.VirtualMode Then
                                 _myCache.Add(myItem)
@@ -234,7 +234,7 @@ Partial Public Class clsPictureFTPListview
     ''' <param name="LVItem"></param>
     ''' <param name="fsi"></param>
     ''' <remarks></remarks>
-    Public Overrides Sub AddLVSubItems(ByRef LVItem As ListViewItem, Optional ByVal fsi As FileInfo = Nothing)
+    Public Overrides Sub AddLVSubItems(ByRef LVItem As ListViewItem, ByVal fsi As IO.FileInfo)
         If TypeOf LVItem Is FTPLVItem Then
             Dim ftpItem As FTPLVItem = CType(LVItem, FTPLVItem)
             Dim strName As String = ftpItem.FTPProps.File
@@ -429,11 +429,11 @@ Partial Public Class clsPictureFTPListview
                         End If
                         If RegExTotal.Match(strLine).Success = False Then
                             extInfo = New clsFTPWebDav.ExtFileInfo(strLine)
-                            If Me.ShowSubFolders OrElse extInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.File Then
+                            If Me.ShowSubFolders OrElse extInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.Normal Then
                                 ' Names starting with "." are skipped, which also drops "." and
                                 ' "..".
                                 If extInfo.Name.Substring(0, 1) <> "." Then
-                                    If extInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.File Then
+                                    If extInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.Normal Then
                                         newProps = New clsFTPWebDav.FTPProps(ftpProps.ServerUri, extInfo.Name, ftpProps.Folder, ftpProps.Credentials, ftpProps.Passive, ftpProps.ReadOnly, extInfo)
                                     Else
                                         newProps = New clsFTPWebDav.FTPProps(CreateNewURI(ftpProps.ServerUri, "/" & ftpProps.Folder), "", extInfo.Name, ftpProps.Credentials, ftpProps.Passive, ftpProps.ReadOnly, extInfo)
@@ -533,7 +533,7 @@ Partial Public Class clsPictureFTPListview
                 MyCache.Add(myItem)
             End If
             ' Cyan marks unsaved pictures.
-            myItem.BackColor = Color.Cyan
+            myItem.BackColor = Drawing.Color.Cyan
             If StatusProgressbar IsNot Nothing Then
                 StatusProgressbar.Value += 1
             End If
@@ -574,7 +574,7 @@ Partial Public Class clsPictureFTPListview
                     MyCache.Add(myItem)
                 End If
                 ' Violet marks checked pictures.
-                myItem.BackColor = Color.Violet
+                myItem.BackColor = Drawing.Color.Violet
             End If
             If StatusProgressbar IsNot Nothing Then
                 StatusProgressbar.Value += 1

@@ -25,7 +25,7 @@ Partial Public Class clsPictureFTPListview
                     ' A shared undo entry is created only for more than one item. A single
                     ' deletion passes Nothing.
                     If (VirtualMode AndAlso ColSelected.Count > 1) OrElse (Not VirtualMode) AndAlso SelectedItems.Count > 1 Then
-                        EarlierActionUndo = ClsGlobal.AddToUndo(_FTPProps, Nothing, GetLang("Delete", "Löschen", "general"), clsUndo.EnumActionType.eDelete, SelLVItem, SelImagePath, Nothing, False, Nothing, "")
+                        EarlierActionUndo = ClsGlobal.AddToUndo(_FTPProps, Nothing, GetLang("Delete", "Löschen", "general"), clsUndo.EnumActionType.Delete, SelLVItem, SelImagePath, Nothing, False, Nothing, "")
                     End If
 
 
@@ -219,7 +219,7 @@ Partial Public Class clsPictureFTPListview
 
                 path = String.Concat(FTPProps.Credentials.UserName, "@", FTPProps.FullUri.ToString)
 
-                CopyMove = enumCopyMove.None
+                CopyMove = enumCopyMove.undefined
                 If FileList.Length > 0 Then
                     cmnuCopyMove.Show(Me, PointToClient(New System.Drawing.Point(e.X, e.Y)))
                     cmnuCopyMove.BringToFront()
@@ -227,7 +227,7 @@ Partial Public Class clsPictureFTPListview
                     ' The context menu sets CopyMove when the user picks an entry, and DoEvents
                     ' lets that click be processed. The wait gives up after 10 seconds, measured
                     ' from dStart. All three waits in this method share that one budget.
-                    Do Until CopyMove <> enumCopyMove.None
+                    Do Until CopyMove <> enumCopyMove.undefined
                         DoEvents(0)
                         If gShutdown Then Exit Sub
                         If DateAndTime.Timer - dStart > 10 Then Exit Do
@@ -293,14 +293,14 @@ Partial Public Class clsPictureFTPListview
                                     UploadFile(f, LVItemFTPProps.ServerUri, LVItemFTPProps.Folder, LVItemFTPProps.Credentials, LVItemFTPProps.Passive, True, False)
                                     ' After an Always or Never answer, no dialog is shown for the
                                     ' remaining files of this drop.
-                                    If DeleteAlways <> dlgYesNoAlways.enumYesNoAlways.eNever AndAlso DeleteAlways <> dlgYesNoAlways.enumYesNoAlways.eAlways Then
+                                    If DeleteAlways <> dlgYesNoAlways.enumYesNoAlways.alwaysno AndAlso DeleteAlways <> dlgYesNoAlways.enumYesNoAlways.alwaysyes Then
                                         Dim dlgAlert As New LibBrabeTro.dlgYesNoAlways
                                         Using dlgAlert
                                             DeleteAlways = dlgAlert.Alert(String.Format(GetLang("ReallyDelete", "Möchten Sie wirklich die Datei {0} löschen?", Me), f))
                                         End Using
                                     End If
 
-                                    If DeleteAlways = dlgYesNoAlways.enumYesNoAlways.eAlways OrElse DeleteAlways = dlgYesNoAlways.enumYesNoAlways.eYes Then
+                                    If DeleteAlways = dlgYesNoAlways.enumYesNoAlways.alwaysyes OrElse DeleteAlways = dlgYesNoAlways.enumYesNoAlways.yes Then
                                         Dim gelöschteDaten() As String = New String(0) {}
                                         gelöschteDaten(0) = f
                                         Call RaiseDeleteFiles(Me, New DeleteFilesEventArgs(gelöschteDaten))
@@ -321,18 +321,18 @@ Partial Public Class clsPictureFTPListview
 
                 path = String.Concat(_FTPProps.Credentials.UserName, "@", _FTPProps.FullUri.ToString)
 
-                CopyMove = enumCopyMove.None
+                CopyMove = enumCopyMove.undefined
 
                 cmnuCopyMove.Show(Me, PointToClient(New System.Drawing.Point(e.X, e.Y)))
 
-                Do Until CopyMove <> enumCopyMove.None
+                Do Until CopyMove <> enumCopyMove.undefined
                     DoEvents(0)
                     If gShutdown Then Exit Sub
                     If DateAndTime.Timer - dStart > 10 Then Exit Do
                 Loop
-                ' The answer restarts at eAsk for every drop of server items. Once the user
+                ' The answer restarts at undefined for every drop of server items. Once the user
                 ' answers Always or Never, the remaining items are not prompted.
-                DeleteAlways = dlgYesNoAlways.enumYesNoAlways.eAsk
+                DeleteAlways = dlgYesNoAlways.enumYesNoAlways.undefined
 
                 Select Case CopyMove
                     ' On Move the item is copied first and removed only after confirmation. If the
@@ -348,7 +348,7 @@ Partial Public Class clsPictureFTPListview
 
                                 If CopyMove = enumCopyMove.Move Then
                                     'Delete file from folder:
-                                    If DeleteAlways <> dlgYesNoAlways.enumYesNoAlways.eNever AndAlso DeleteAlways <> dlgYesNoAlways.enumYesNoAlways.eAlways Then
+                                    If DeleteAlways <> dlgYesNoAlways.enumYesNoAlways.alwaysno AndAlso DeleteAlways <> dlgYesNoAlways.enumYesNoAlways.alwaysyes Then
                                         Dim dlgAlert As New LibBrabeTro.dlgYesNoAlways
                                         Using dlgAlert
                                             Dim ReallyDeleteItemMsg As String
@@ -363,7 +363,7 @@ Partial Public Class clsPictureFTPListview
 
                                     End If
 
-                                    If DeleteAlways = dlgYesNoAlways.enumYesNoAlways.eAlways OrElse DeleteAlways = dlgYesNoAlways.enumYesNoAlways.eYes Then
+                                    If DeleteAlways = dlgYesNoAlways.enumYesNoAlways.alwaysyes OrElse DeleteAlways = dlgYesNoAlways.enumYesNoAlways.yes Then
                                         If dFTP.File <> "" Then
                                             Move(dFTP, dragFtpProps, True, Nothing, False, False)
                                         Else
@@ -393,7 +393,7 @@ Partial Public Class clsPictureFTPListview
             If Not bSuccess Then
                 If e.Data.GetDataPresent(DataFormats.Bitmap, True) Then
                     path = path
-                    CopyMove = enumCopyMove.None
+                    CopyMove = enumCopyMove.undefined
                     Dim bmp As System.Drawing.Bitmap = CType(e.Data.GetData(DataFormats.Bitmap, True), System.Drawing.Bitmap)
 
                     ' A missing or zero-size bitmap is ignored without showing the menu.
@@ -401,7 +401,7 @@ Partial Public Class clsPictureFTPListview
 
                         cmnuCopyMove.Show(Me, PointToClient(New System.Drawing.Point(e.X, e.Y)))
 
-                        Do Until CopyMove <> enumCopyMove.None
+                        Do Until CopyMove <> enumCopyMove.undefined
                             DoEvents(0)
                             If gShutdown Then Exit Sub
                             If DateAndTime.Timer - dStart > 10 Then Exit Do
@@ -450,7 +450,7 @@ Partial Public Class clsPictureFTPListview
             ' An item opens the viewer only when its image index is neither 0 nor 1, and it is
             ' either a JPEG by its extended info or already has a loaded image. Anything else is
             ' treated as a folder.
-            If SelLVItem.ImageIndex <> 0 AndAlso SelLVItem.ImageIndex <> 1 AndAlso ((Not FTPLVItem.extFileInfo Is Nothing AndAlso FTPLVItem.extFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.eImageJpg) OrElse CType(SelLVItem.Tag, LVItemProps).Img IsNot Nothing) Then
+            If SelLVItem.ImageIndex <> 0 AndAlso SelLVItem.ImageIndex <> 1 AndAlso ((Not FTPLVItem.extFileInfo Is Nothing AndAlso FTPLVItem.extFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.Normal) OrElse CType(SelLVItem.Tag, LVItemProps).Img IsNot Nothing) Then
                 raiseStartViewer(Me, New StartViewerEventArgs(Items, _SelLVItem))
             Else
                 'Folder selected

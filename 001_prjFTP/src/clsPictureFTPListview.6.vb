@@ -7,7 +7,7 @@ Partial Public Class clsPictureFTPListview
             Dim newFTPProps As clsFTPWebDav.FTPProps = clsFTPWebDav.GetFTPBackPath(ftpProps)
             Try
                 clsFTPWebDav.RenameFile(ftpProps, newFTPProps)
-                ClsGlobal.AddToUndo(ftpProps, newFTPProps, ClsGlobal.GetLang("Delete", "Löschen", "general"), clsUndo.EnumActionType.RemoveThumb, SelLVItem, SelImagePath, ParentUndo, False, Nothing, "")
+                ClsGlobal.AddToUndo(ftpProps, newFTPProps, ClsGlobal.GetLang("Delete", "Löschen", "general"), clsUndo.EnumActionType.Delete, SelLVItem, SelImagePath, ParentUndo, False, Nothing, "")
                 ' A failure to delete the thumbnail is only shown to the user. It does not undo or
                 ' abort the delete of the picture itself.
                 Try
@@ -18,7 +18,7 @@ Partial Public Class clsPictureFTPListview
             Catch ex As Exception
                 Dim Props As LibBrabeTro.LVItemProps = If(VirtualMode, myCache(ftpProps.Credentials.UserName & "@" & ftpProps.FullUri.ToString), Me.Items.Item(ftpProps.Credentials.UserName & "@" & ftpProps.FullUri.ToString)).Tag
                 If Not Props.Img Is Nothing Then
-                    ClsGlobal.AddToUndo(ftpProps, Nothing, ClsGlobal.GetLang("Delete", "Löschen", "general"), clsUndo.EnumActionType.DelImage, SelLVItem, SelImagePath, ParentUndo, False, Props.Img, "")
+                    ClsGlobal.AddToUndo(ftpProps, Nothing, ClsGlobal.GetLang("Delete", "Löschen", "general"), clsUndo.EnumActionType.DeleteImg, SelLVItem, SelImagePath, ParentUndo, False, Props.Img, "")
                 Else
                     Throw New ApplicationException("Could not delete " & ftpProps.FullUri.ToString, ex)
                 End If
@@ -38,7 +38,7 @@ Partial Public Class clsPictureFTPListview
             ' No Try here: if the folder cannot be renamed, the exception propagates before any
             ' undo entry is recorded.
             clsFTPWebDav.RenameFile(ftpProps, newFTPProps)
-            ClsGlobal.AddToUndo(ftpProps, newFTPProps, ClsGlobal.GetLang("Delete", "Löschen", "general"), clsUndo.EnumActionType.RemoveThumb, SelLVItem, SelImagePath, ParentUndo, False, Nothing, "")
+            ClsGlobal.AddToUndo(ftpProps, newFTPProps, ClsGlobal.GetLang("Delete", "Löschen", "general"), clsUndo.EnumActionType.Delete, SelLVItem, SelImagePath, ParentUndo, False, Nothing, "")
             Dim Node As TreeNode = Nothing
             Try
                 ' Find returns an empty array when no node has the key, so indexing (0) throws.
@@ -81,7 +81,7 @@ Partial Public Class clsPictureFTPListview
                     ' name is passed relative to BasePath, which was set to the source directory
                     ' above.
                     MoveDir = clsFTPWebDav.WebDavClient.Move(SourceFTPProps.GetFile, newFTPProps.FullUri.ToString, Nothing, True) = 200
-                    ClsGlobal.AddToUndo(newFTPProps, Nothing, ClsGlobal.GetLang("Move", "Verschieben", "general"), clsUndo.EnumActionType.MoveFile, SelLVItem, SelImagePath, Nothing, False, Nothing, SourceFTPProps.FullUri.ToString)
+                    ClsGlobal.AddToUndo(newFTPProps, Nothing, ClsGlobal.GetLang("Move", "Verschieben", "general"), clsUndo.EnumActionType.Move, SelLVItem, SelImagePath, Nothing, False, Nothing, SourceFTPProps.FullUri.ToString)
                     GoTo success
                 End If
             End If
@@ -116,7 +116,7 @@ success:
                 If SourceFTPProps.ServerUri.Host = DestFTPProps.ServerUri.Host Then
                     If clsFTPWebDav.CopyDir(SourceFTPProps, DestFTPProps, True) = False Then GoTo Endeloop
                     If DontAddToUndo = False Then
-                        ClsGlobal.AddToUndo(newFTPProps, Nothing, ClsGlobal.GetLang("MKDir", "Verzeichnis erstellen", "general"), clsUndo.EnumActionType.MakeDir, SelLVItem, SelImagePath, clsUndoParent, False, Nothing, "")
+                        ClsGlobal.AddToUndo(newFTPProps, Nothing, ClsGlobal.GetLang("MKDir", "Verzeichnis erstellen", "general"), clsUndo.EnumActionType.Create, SelLVItem, SelImagePath, clsUndoParent, False, Nothing, "")
                     End If
                     newFTPProps.extFileInfo = clsFTPWebDav.FileExistsExt(newFTPProps, "")
                     Success = True
@@ -126,7 +126,7 @@ success:
         End If
         clsFTPWebDav.MakeDir(newFTPProps)
         If DontAddToUndo = False Then
-            ClsGlobal.AddToUndo(newFTPProps, Nothing, ClsGlobal.GetLang("MKDir", "Verzeichnis erstellen", "general"), clsUndo.EnumActionType.MakeDir, SelLVItem, SelImagePath, clsUndoParent, False, Nothing, "")
+            ClsGlobal.AddToUndo(newFTPProps, Nothing, ClsGlobal.GetLang("MKDir", "Verzeichnis erstellen", "general"), clsUndo.EnumActionType.Create, SelLVItem, SelImagePath, clsUndoParent, False, Nothing, "")
         End If
         ' From here on, children are copied into the newly created folder, not into the original
         ' destination.
@@ -143,7 +143,7 @@ success:
                     Dim extFile As New clsFTPWebDav.ExtFileInfo(strFile)
                     Dim newFTPProps2 As clsFTPWebDav.FTPProps = SourceFTPProps.Clone
                     SetStatusLabel(ClsGlobal.GetLang("copy", "kopiert", "general") & " " & SourceFTPProps.FullUri.ToString & "/" & extFile.Name)
-                    If extFile.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.File Then
+                    If extFile.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.Normal Then
                         newFTPProps2.File = extFile.Name
                         ' Children are copied with DontAddToUndo and InternalRecursive set, so
                         ' undo records only the top folder's MakeDir, and only the top-level call
@@ -206,7 +206,7 @@ Endeloop:
                         Catch ex As Exception
 
                         End Try
-                        ClsGlobal.AddToUndo(newFTPProps, Nothing, ClsGlobal.GetLang("Move", "Verschieben", "general"), clsUndo.EnumActionType.MoveFile, SelLVItem, SelImagePath, Nothing, False, Nothing, SourceFTPProps.FullUri.ToString)
+                        ClsGlobal.AddToUndo(newFTPProps, Nothing, ClsGlobal.GetLang("Move", "Verschieben", "general"), clsUndo.EnumActionType.Move, SelLVItem, SelImagePath, Nothing, False, Nothing, SourceFTPProps.FullUri.ToString)
                         ' The source key no longer exists after the move, so it is removed from
                         ' the unsaved, checked and selected collections.
                         If colUnsavedItems.Contains(SourceFTPProps.Credentials.UserName & "@" & SourceFTPProps.FullUri.ToString) Then
@@ -318,10 +318,10 @@ Endeloop:
                     If Not afoSelected Is Nothing Then
                         With afoSelected.FTPProps
                             Dim tmpValid As Boolean
-                            ' Only folder-like entries (type Unknown or Link, or an empty File
+                            ' Only folder-like entries (any type but Normal, or an empty File
                             ' when there is no file info) are highlighted as drop targets.
                             If .extFileInfo Is Nothing = False Then
-                                tmpValid = .extFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.Unknown OrElse .extFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.Link
+                                tmpValid = .extFileInfo.FileType <> clsFTPWebDav.ExtFileInfo.ExtFileType.Normal
                             Else
                                 tmpValid = String.IsNullOrEmpty(.File)
                             End If

@@ -246,7 +246,7 @@ Partial Public Class clsPictureFTPListview
             End If
         ElseIf Not blnInsertFinished AndAlso Clipboard.GetDataObject().GetDataPresent(DataFormats.Bitmap, True) Then
             path = path
-            CopyMove = enumCopyMove._default
+            CopyMove = enumCopyMove.undefined
             Dim bm As Image = CType(Clipboard.GetDataObject.GetData(DataFormats.Bitmap, True), Bitmap)
             If bm IsNot Nothing AndAlso bm.Width > 0 AndAlso bm.Height > 0 Then
                 Dim ftppropsNew As clsFTPWebDav.FTPProps = _FTPProps.Clone
@@ -321,8 +321,8 @@ Partial Public Class clsPictureFTPListview
                     ' items loaded from the server.
                     If FileExists(lvFTPProps, "") OrElse props.Img IsNot Nothing Then
                         If props.Img Is Nothing Then
-                            If LVItem.BackColor = Color.Pink Then
-                                LVItem.BackColor = Color.White
+                            If LVItem.BackColor = Drawing.Color.Pink Then
+                                LVItem.BackColor = Drawing.Color.White
                             End If
                             Dim picFTP As Image = Nothing
                             Dim thumbFTP As Image = Nothing
@@ -331,8 +331,8 @@ Partial Public Class clsPictureFTPListview
                             MyBase.SetImages(LVItem, picFTP, thumbFTP, LVItem.Name)
                         Else
                             pic = props.Img
-                            If LVItem.BackColor = Color.White Then
-                                LVItem.BackColor = Color.Pink
+                            If LVItem.BackColor = Drawing.Color.White Then
+                                LVItem.BackColor = Drawing.Color.Pink
                             End If
                             If Not _ThumbsFast Then
                                 GetLargeSmallImage(LVItem, pic, LVItem.Name)
@@ -340,8 +340,8 @@ Partial Public Class clsPictureFTPListview
                                 GetLargeSmallImageFast(LVItem, pic)
                             End If
                         End If
-                    ElseIf lvFTPProps.extFileInfo.FileType <> clsFTPWebDav.ExtFileInfo.ExtFileType.File Then
-                        pic = GetPictureFolderImage(ThumbSize, lvFTPProps, bgImage, 4, ThumbSize \ 20)
+                    ElseIf lvFTPProps.extFileInfo.FileType <> clsFTPWebDav.ExtFileInfo.ExtFileType.Normal Then
+                        pic = clsFTPWebDav.GetPictureFolderImage(ThumbSize, lvFTPProps, bgImage, 4, ThumbSize \ 20)
                         Me.LargeImageList.Images.Add(pic)
                         thumb = GetThumb(32, pic, False)
 
@@ -378,7 +378,7 @@ Partial Public Class clsPictureFTPListview
             Else
                 ' With AddNumber, "a.jpg" becomes a000.jpg, a001.jpg, and so on. Without it,
                 ' the names are a.jpg, a0.jpg, a1.jpg, because i - 1 lags one step behind.
-                FTPProps.File = Path.GetFileNameWithoutExtension(FileName) & If(AddNumber, i.ToString("000"), If(i = 0, "", CStr(i - 1))) & Path.GetExtension(FileName)
+                FTPProps.File = IO.Path.GetFileNameWithoutExtension(FileName) & If(AddNumber, i.ToString("000"), If(i = 0, "", CStr(i - 1))) & IO.Path.GetExtension(FileName)
             End If
             i += 1
 
@@ -414,13 +414,13 @@ Partial Public Class clsPictureFTPListview
         gStatus = "clsPictureFTPListview.UploadFile Start"
 
         Dim uploadProps As New clsFTPWebDav.FTPProps(ServerURI, _
-                                                  Path.GetFileName(FileName), _
+                                                  IO.Path.GetFileName(FileName), _
                                                   Folder, _
                                                   Credentials, _
                                                   Passive, _
                                                   False, _
                                                   Nothing)
-        Dim strFileName As String = Path.GetFileName(FileName)
+        Dim strFileName As String = IO.Path.GetFileName(FileName)
         Dim blnUploadFileReturn As Boolean
         Try
             Me.Cursor = Cursors.WaitCursor

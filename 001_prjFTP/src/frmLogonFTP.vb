@@ -17,7 +17,7 @@ Public Class frmLogonFTP
     Public Protokoll As String = "ftp://"
 
 
-    Function Login(ByRef FTPProps As clsFTPWebDav.FTPProps) As DialogResult Implements IFrmLang.Login
+    Function Login(ByRef FTPProps As clsFTPWebDav.FTPProps) As DialogResult
 
 
         ClsGlobal.gStatus = "frmLogonFTP.Login Start"

@@ -186,12 +186,16 @@ CheckIsDir:
   Private Sub GetLargeSmallImage(ByRef img As Image, F As String)
     Dim imgLarge, imgSmall As Image
     imgLarge = GetThumb(_Thumbsize, img, False)
+    ' A picture already of thumbnail size comes back as itself, and img may be disposed after this.
+    If imgLarge Is img Then imgLarge = New Bitmap(img)
     imgSmall = GetThumb(32, imgLarge, False)
     SetImages(imgLarge, imgSmall, F)
   End Sub
   Private Sub GetLargeSmallImageFast(ByRef img As Image, F As String)
     Dim imgLarge, imgSmall As Image
     imgLarge = GetThumbFastFromImg(_Thumbsize, img, False)
+    ' A picture already of thumbnail size comes back as itself, and img may be disposed after this.
+    If imgLarge Is img Then imgLarge = New Bitmap(img)
     imgSmall = GetThumbFastFromImg(32, imgLarge, False)
     SetImages(imgLarge, imgSmall, F)
   End Sub
@@ -255,8 +259,8 @@ CheckIsDir:
       If Not pImg Is Nothing Then
         lvprops.Size = pImg.Size
         If LVitem.SubItems.Count > 5 Then
-          LVitem.SubItems(5).Text = Size.Width & "X" & Size.Height
-          LVitem.SubItems(5).Tag = Size
+          LVitem.SubItems(5).Text = pImg.Size.Width & "X" & pImg.Size.Height
+          LVitem.SubItems(5).Tag = pImg.Size
         End If
       End If
     End If

@@ -252,6 +252,75 @@ Partial Public Class ucPictureListview
         End If
 
     End Sub
+    ''' <summary>
+    ''' Loads the thumbnail of LVItem on the calling thread, as clsThreadGetPics does in a worker:
+    ''' raw file, picture file, folder preview, or the DELETE image for anything else. An image
+    ''' held in the item's props is used instead of the file.
+    ''' </summary>
+    Public Overridable Sub GetPicsForLVItem(ByRef LVItem As System.Windows.Forms.ListViewItem, Optional ByVal refresh As Boolean = False)
+        ClsGlobal.gStatus = "ucPictureListview.GetPicsForLVItem Start"
+        If LVItem.ImageIndex <> -1 AndAlso Not refresh Then Exit Sub
+        Dim LVProps As LVItemProps = DirectCast(LVItem.Tag, LVItemProps)
+        Dim F As String = LVProps.Path
+        Dim Ext As String = System.IO.Path.GetExtension(F).ToLower()
+        Dim img As System.Drawing.Image
+        Dim i As Integer
+        Do
+            Try
+                If LVProps.Img IsNot Nothing Then
+                    If LVItem.BackColor = Color.White Then LVItem.BackColor = Color.Pink
+                    If Not _ThumbsFast Then
+                        GetLargeSmallImage(LVItem, LVProps.Img, F)
+                    Else
+                        GetLargeSmallImageFast(LVItem, LVProps.Img)
+                    End If
+                ElseIf Not LVProps.isFolder AndAlso (LVProps.isFile OrElse System.IO.File.Exists(F)) Then
+                    If Ext = _RawExtension AndAlso _ShowRaw AndAlso Not String.IsNullOrEmpty(_RawProgram) Then
+                        GetLargeSmallImageRaw(LVItem, F)
+                    ElseIf String.IsNullOrEmpty(Ext) OrElse ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm.".IndexOf(Ext & ".") = -1 Then
+                        img = My.Resources.DELETE
+                        GetLargeSmallImage(LVItem, img, F)
+                    ElseIf _ThumbsFast Then
+                        If LVItem.BackColor = Color.Pink Then LVItem.BackColor = Color.White
+                        GetLargeSmallImageFast(LVItem, F)
+                    Else
+                        If LVItem.BackColor = Color.Pink Then LVItem.BackColor = Color.White
+                        RaiseCloseAllOpenFiles(LVItem, F)
+                        Using stream As New System.IO.FileStream(F, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.ReadWrite)
+                            Try
+                                img = System.Drawing.Image.FromStream(stream, clsGrafics.UseEmbeddedColorProfile)
+                            Catch ex As ArgumentException
+                                img = My.Resources.DELETE
+                            End Try
+                            clsGrafics.SetLVItemProps(LVItem, Nothing, img.Size, stream.Length, Nothing, -1, False, False)
+                            GetLargeSmallImage(LVItem, img, F)
+                            ' GetThumb hands back the image itself when it already has the thumbnail's size.
+                            If img.Size <> New Size(_ThumbSize, _ThumbSize) AndAlso img.Size <> New Size(32, 32) Then img.Dispose()
+                        End Using
+                    End If
+                ElseIf LVProps.isFolder OrElse System.IO.Directory.Exists(F) Then
+                    img = clsGrafics.GetPictureFolderImage(_ThumbSize, F, clsGrafics.bgImage, 4, _ThumbSize \ 20)
+                    If img IsNot Nothing Then GetLargeSmallImage(LVItem, img, F)
+                Else
+                    img = My.Resources.DELETE
+                    GetLargeSmallImage(LVItem, img, F)
+                End If
+            Catch ex As System.IO.IOException
+                ' Only a refresh retries a file that is still being written, as the worker does.
+                i += 1
+                System.Threading.Thread.Sleep(500)
+                If refresh AndAlso i <= 50 Then
+                    If i <= 40 OrElse MessageBox.Show(String.Format(ClsGlobal.GetLang("ErrorReadingFile", "Fehler beim Zugriff auf Datei {0}" & vbNewLine & "Zugriff wiederholen?", "general"), F), "Error reading file", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
+                        Continue Do
+                    End If
+                End If
+                clsErrorHandling.HandleError(ex, "ucPictureListview.GetPicsForLVItem")
+                SetLVItemImageIndex(LVItem, -1)
+            End Try
+            Exit Do
+        Loop
+        ClsGlobal.gStatus = "ucPictureListview.GetPicsForLVItem Finished"
+    End Sub
     Protected Sub GetLargeSmallImage(ByRef LVItem As System.Windows.Forms.ListViewItem, ByRef img As System.Drawing.Image, ByVal F As String)
         ClsGlobal.gStatus = "ucPictureListview.GetLargeSmallImage Start"
 
@@ -428,7 +497,7 @@ Partial Public Class ucPictureListview
                 End If
                 Dim args As New CopyOrMoveFilesEventArgs(str, CopyMove, path)
                 Select Case CopyMove
-                    Case clsGlobal.enumCopyMove.CopyFiles
+                    Case clsGlobal.enumCopyMove.copy
                         RaiseEvent CopyOrMoveFiles(Me, args)
                         If args.CopySuccessful Then
                             blnDropped = True
@@ -437,7 +506,7 @@ Partial Public Class ucPictureListview
                             e.Effect = DragDropEffects.None
 
                         End If
-                    Case clsGlobal.enumCopyMove.MoveFiles
+                    Case clsGlobal.enumCopyMove.move
                         RaiseEvent CopyOrMoveFiles(Me, args)
                         If args.CopySuccessful Then
                             blnDropped = True
@@ -483,12 +552,12 @@ Partial Public Class ucPictureListview
                             End If
                         End If
                         Select Case CopyMove
-                            Case clsGlobal.enumCopyMove.CopyFiles
+                            Case clsGlobal.enumCopyMove.copy
                                 ' Copy and Move insert the same new picture. The two cases differ
                                 ' only in the Effect reported back to the drag source.
                                 InsertLVItem(img, False, True, True, Nothing, Nothing, GetInsertPath(path, "NewDragedImage.jpg", False, True), False)
                                 e.Effect = DragDropEffects.Copy
-                            Case clsGlobal.enumCopyMove.MoveFiles
+                            Case clsGlobal.enumCopyMove.move
                                 InsertLVItem(img, False, True, True, Nothing, Nothing, GetInsertPath(path, "NewDragedImage.jpg", False, True), False)
                                 e.Effect = DragDropEffects.Move
                             Case Else

@@ -460,9 +460,10 @@ Partial Public Class ucPictureListview
                         End Try
                         Exit Do
                     Loop
+                    ' A handled picture file skips the folder and removal branches.
+                    GoTo ExitSub
                 End If
             End If
-' Every branch above falls through to this point, including a file that was just updated.
 LVItemExists:
             If DirectoryExists(F) Then
                 If VirtualMode Then
@@ -510,6 +511,7 @@ LVItemExists:
                 End If
             End If
         End If
+ExitSub:
         Return LVItem
     End Function
 

@@ -138,7 +138,7 @@ Partial Public Class ucPictureListview
         If F Is Nothing Then F = GetInsertPath(Me.path, "New_ScannedImage.jpg", False)
 
         If Me.InvokeRequired Then
-            Dim d As New InsertLVItemImgCallback(AddressOf InsertLVItemImg)
+            Dim d As New InsertLVItemImgCallback(AddressOf InsertLVItem)
             ' Only Img and sort cross to the UI thread. F was already chosen on the calling
             ' thread, and the remaining arguments take their defaults there.
             Return CType(Me.Invoke(d, New Object() {Img, sort}), ListViewItem)

@@ -47,7 +47,7 @@ Partial Public Class ucPictureListview
 
             If Not LVItem Is Nothing Then
                 gStatus = "ucPictureListview.DeleteLVItem Deleting LVitem " & LVItem.Name
-                If SelImagePath = path Then
+                If SelImagePath = LVItem.Name Then
                     ' Selection moves to the previous item, or to the next one when the first item
                     ' is deleted.
                     If LVItem.Index > 0 Then
@@ -422,17 +422,17 @@ Retry:
         ' Check boxes are required, because checked items are kept across folder changes.
         Me.CheckBoxes = True
         Dim img As Image = Me.TreeNodeImageList.Images.Item(0)
-        img = clsGrafics.GetIcon(_ThumbSize, img, clsGrafics.EnumAspect.resizeToMax)
+        img = clsGrafics.GetIcon(_ThumbSize, img, 4)
 
         Me.LargeImageList.Images.Add(img)
         Me.SmallImageList.Images.Add(Me.TreeNodeImageList.Images.Item(0))
         img = My.Resources.folder_link
-        img = clsGrafics.GetIcon(_ThumbSize, img, clsGrafics.EnumAspect.resizeToMax)
+        img = clsGrafics.GetIcon(_ThumbSize, img, 4)
         Me.SmallImageList.Images.Add(My.Resources.folder_link)
         Me.LargeImageList.Images.Add(img)
 
         img = My.Resources.Edit
-        img = clsGrafics.GetIcon(_ThumbSize, img, clsGrafics.EnumAspect.resizeToMax)
+        img = clsGrafics.GetIcon(_ThumbSize, img, 4)
         Me.SmallImageList.Images.Add(My.Resources.Edit)
         Me.LargeImageList.Images.Add(img)
     End Sub
@@ -483,7 +483,7 @@ Retry:
 
             Dim lvi As ListViewItem = c.lvItem
 
-            Dim blnNew As Boolean
+            Dim blnNew As Boolean = False
             ' An item without name or text is rebuilt from the stored data.
             ' RestoreLVItemFromChecked already adds it to Items, which is why blnNew skips the add
             ' below.
@@ -555,7 +555,7 @@ Retry:
 
                 Dim lvi As ListViewItem = citem.lvItem
 
-                Dim blnNew As Boolean
+                Dim blnNew As Boolean = False
                 If String.IsNullOrEmpty(lvi.Name) OrElse String.IsNullOrEmpty(lvi.Text) Then
                     blnNew = True
                     lvi = RestoreLVItemFromChecked(citem, True)

@@ -137,7 +137,7 @@ SavePrompt:
 
 
                             AddToUndo(strNewFile, strOldFile, GetLang("Change", "Ändern", "general"),
-                                  clsUndo.EnumActionType.ImageEdit, LVItem, Path, Nothing, False, props.Img, "")
+                                  clsUndo.EnumActionType.Change, LVItem, Path, Nothing, False, props.Img, "")
                             If LVItem.Name = strNewFile Then
                                 ' The in-memory image is released only when it was written over
                                 ' the item's own file. Saving under another name leaves the edit
@@ -158,7 +158,7 @@ SavePrompt:
                                 blnSaved = True
 
                                 AddToUndo(strNewFile, strOldFile, GetLang("Change", "Ändern", "general"),
-                                          clsUndo.EnumActionType.FileSaved, LVItem, Path, Nothing, False, Nothing, "")
+                                          clsUndo.EnumActionType.Change, LVItem, Path, Nothing, False, Nothing, "")
                                 strReturnvalue = strNewFile
 
                             End If
@@ -188,7 +188,7 @@ SavePrompt:
 
 
                         AddToUndo(strNewFile, "", GetLang("Create", "Erstellen", "general"),
-                        clsUndo.EnumActionType.FileCreate, LVItem, Path, Nothing, False, If(blnExists, Nothing, props.Img), strCurrentFile)
+                        clsUndo.EnumActionType.Create, LVItem, Path, Nothing, False, If(blnExists, Nothing, props.Img), strCurrentFile)
 
 
                         strReturnvalue = strNewFile
@@ -215,7 +215,7 @@ SavePrompt:
                         blnSaved = True
 
                         AddToUndo(strNewFile, strOldFile, GetLang("Copy", "Kopieren", "general"),
-                                     clsUndo.EnumActionType.FileSaved, LVItem, Path, Nothing, False, Nothing, "")
+                                     clsUndo.EnumActionType.Copy, LVItem, Path, Nothing, False, Nothing, "")
                         strReturnvalue = strNewFile
 
                     End If

@@ -952,7 +952,7 @@ Public Class clsFTPWebDav
         Dim oFTPResp As FtpWebResponse = CType(request.GetResponse, FtpWebResponse)
 
         Try
-            If oFTPResp.StatusCode = FtpStatusCode.OpeningData Then
+            If oFTPResp.StatusCode = FtpStatusCode.OpeningData OrElse oFTPResp.StatusCode = FtpStatusCode.DataAlreadyOpen Then
                 Dim fileLength As Long
 
 
@@ -1210,7 +1210,7 @@ Public Class clsFTPWebDav
         Dim oFTPResp As FtpWebResponse = CType(request.GetResponse, FtpWebResponse)
 
         Try
-            If oFTPResp.StatusCode = FtpStatusCode.OpeningData Then
+            If oFTPResp.StatusCode = FtpStatusCode.OpeningData OrElse oFTPResp.StatusCode = FtpStatusCode.DataAlreadyOpen Then
                 Dim FTPStream As Stream = oFTPResp.GetResponseStream()
                 Try
                     Dim fileLength As Long = oFTPResp.ContentLength
@@ -1236,7 +1236,7 @@ Public Class clsFTPWebDav
                     FTPStream.Close()
                 End Try
             Else
-                ' A reply other than OpeningData is logged and returns Nothing, without a message
+                ' A reply other than OpeningData or DataAlreadyOpen is logged and returns Nothing, without a message
                 ' box.
                 gLog.WriteEntry(oFTPResp.ExitMessage & vbCrLf & oFTPResp.StatusDescription)
                 Return Nothing
@@ -1282,7 +1282,7 @@ Public Class clsFTPWebDav
                         ' and including "_Thumb" (6 characters) plus "*.jpg" gives "a_Thumb*.jpg".
                         ' The Like test below repeats this filter on the returned names.
                         tmpStr = ListDirectory(FTPProps.ServerUri, FTPProps.Folder, ThumbFileName.Substring(0, ThumbFileName.IndexOf("_Thumb") + 6) & "*.jpg", FTPProps.Credentials, FTPProps.Passive)
-                        For Each File As String In tmpStr
+                        For Each File As String In If(tmpStr, New String() {})
                             If File Like ThumbFileName.Substring(0, ThumbFileName.IndexOf("_Thumb") + 6) & "*.jpg" Then
                                 Dim i As New Integer
                                 i = File.IndexOf("_Thumb")

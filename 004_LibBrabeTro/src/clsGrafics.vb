@@ -546,8 +546,10 @@ Public Class clsGrafics
         End If
         props.Img = pImg
         If pImg IsNot Nothing Then
-            ' Warns when less than 100,000,000 bytes of memory are reported as available.
-            Dim m As New System.Diagnostics.PerformanceCounter("Memory", "Available Bytes")
+            ' Warns when less than 100,000,000 bytes of memory are reported as available. Mono
+            ' names this counter differently; its "Memory" counter always reads 0.
+            Dim blnMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
+            Dim m As New System.Diagnostics.PerformanceCounter(If(blnMono, "Mono Memory", "Memory"), If(blnMono, "Available Physical Memory", "Available Bytes"))
             Dim avail As Long = Convert.ToInt64(m.NextValue)
             If avail < 100000000 Then
                 MsgBox(ClsGlobal.GetLang("notenoughmemory", "Der Speicher wird knapp! Bitte speichern Sie ihre Bilder!", "general"))

@@ -150,10 +150,10 @@ Public Class clsInsertOrUpdateItem
                                             ' Tag &H9286 receives the user comment and &H10E the
                                             ' description, matching the EXIF fields they were read
                                             ' from.
-                                            Exif.ClassSetProperty(scalImg, &H9286, Exif.ClassGetBytes(UserComment), clsExif.ExifDataType.UnicodeString)
+                                            Exif.ClassSetProperty(scalImg, &H9286, Exif.ClassGetBytes(UserComment), clsExif.ExifDataType.AsciiString)
                                         End If
                                         If Not String.IsNullOrEmpty(Description) AndAlso Description <> (vbNullChar & "**KEEP**") Then
-                                            Exif.ClassSetProperty(scalImg, &H10E, Exif.ClassGetBytes(Description), clsExif.ExifDataType.UnicodeString)
+                                            Exif.ClassSetProperty(scalImg, &H10E, Exif.ClassGetBytes(Description), clsExif.ExifDataType.AsciiString)
                                         End If
                                         clsGrafics.SaveImgProperties(scalImg, F, stream, LVItem)
                                     Catch ex As Exception
@@ -275,10 +275,10 @@ Public Class clsInsertOrUpdateItem
                                     If Not String.IsNullOrEmpty(UserComment) OrElse Not String.IsNullOrEmpty(Description) Then
                                         If UserComment <> (vbNullChar & "**KEEP**") OrElse Description <> (vbNullChar & "**KEEP**") Then
                                             If Not String.IsNullOrEmpty(UserComment) AndAlso UserComment <> (vbNullChar & "**KEEP**") Then
-                                                Exif.ClassSetProperty(scalImg, &H9286, Exif.ClassGetBytes(UserComment), clsExif.ExifDataType.UnicodeString)
+                                                Exif.ClassSetProperty(scalImg, &H9286, Exif.ClassGetBytes(UserComment), clsExif.ExifDataType.AsciiString)
                                             End If
                                             If Not String.IsNullOrEmpty(Description) AndAlso Description <> (vbNullChar & "**KEEP**") Then
-                                                Exif.ClassSetProperty(scalImg, &H10E, Exif.ClassGetBytes(Description), clsExif.ExifDataType.UnicodeString)
+                                                Exif.ClassSetProperty(scalImg, &H10E, Exif.ClassGetBytes(Description), clsExif.ExifDataType.AsciiString)
                                             End If
                                             clsGrafics.SaveImgProperties(scalImg, F, stream, LVItem)
                                         End If

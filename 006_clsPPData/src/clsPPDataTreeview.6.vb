@@ -114,7 +114,7 @@ Partial Public Class clsPPDataTreeview
       'Neue Kategorie erstellen?
       If blnCreateNewCategory Then
         gStatus = "clsPPDataTreeview.InsertFolder AddCategory"
-        strExistingCat = DBPP.AddCategory(strNewCat, IsSlideShow, strUri, , , strExistingCat, ParentCat, DTrans)
+        strExistingCat = DBPP.AddCategory(strNewCat, IsSlideShow, strUri, True, False, strExistingCat, ParentCat, DTrans)
         AddCategory(strExistingCat)
         DoEvents()
       End If

@@ -8,9 +8,6 @@ Partial Public Class clsPPDataTreeview
     Implements IFrmLang
 
 #Region "Members"
-
-    Public Property LVData As clsPictureDataListview
-    Public Property DBPP As dsPP
 #End Region
 
 #Region "Events handlers"
@@ -269,7 +266,7 @@ Partial Public Class clsPPDataTreeview
                     ' The whole database is changed only when a previous folder exists and the
                     ' user agrees. That path reloads the list and skips the single-row assignment
                     ' below.
-                    If String.IsNullOrEmpty(DataProps.ParentCategoryRow.Folder) = False AndAlso MessageBox.Show(ClsGlobal.GetLang("ChangeFolderInDatabase", "Soll der Ordner in der gesamten Datenbank geändert werden?", Me), "Folder", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
+                    If Not DataProps.ParentCategoryRow.IsFolderNull AndAlso String.IsNullOrEmpty(DataProps.ParentCategoryRow.Folder) = False AndAlso MessageBox.Show(ClsGlobal.GetLang("ChangeFolderInDatabase", "Soll der Ordner in der gesamten Datenbank geändert werden?", Me), "Folder", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
                         DBPP.ChangeFolderInDatabase(DataProps.ParentCategoryRow.Folder, FBrowser.SelectedPath, Nothing)
                         _lvData.LoadCategory(_SelPCat, False, 2)
                         Exit Sub

@@ -396,7 +396,7 @@ Public Class clsPictureDataListview
             Sorting = System.Windows.Forms.SortOrder.Ascending
             ListViewItemSorter = New ListViewItemComparerPosition(Column, Me)
             If Not VirtualMode Then
-                Me.Sort()
+                CType(Me, ListView).Sort()
             Else
                 myCache.Sort(Sorting)
                 For Each Item As ListViewItem In myCache
@@ -1389,8 +1389,10 @@ Public Class clsPictureDataListview
         'Damit daten hierher und in formmain an unterschiedlichen stellen kopiert werden
         If colDataLVItem.Count > 0 Then
 
-            Clipboard.SetFileDropList(colFiles)
-            Clipboard.SetDataObject(colDataLVItem)
+            ' One data object carries both the items and the file list.
+            Dim dataObj As New DataObject(colDataLVItem)
+            dataObj.SetFileDropList(colFiles)
+            Clipboard.SetDataObject(dataObj)
             '***************
             'danach differenzierung zwischen paste und paste special?
             _colCopy = colDataLVItem
@@ -1723,13 +1725,13 @@ Public Class clsPictureDataListview
     ''' </summary>
     Private Sub cmnuInsert_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmnuInsertAfter.Click, cmnuInsertBefore.Click, cmnuInsertCancel.Click
         If sender Is cmnuInsertAfter Then
-            _cmnuInsertRes = EnumcMnuInsert.InsertAfter
+            _cmnuInsertRes = EnumcMnuInsert.after
         ElseIf sender Is cmnuInsertBefore Then
-            _cmnuInsertRes = EnumcMnuInsert.InsertBefore
+            _cmnuInsertRes = EnumcMnuInsert.before
         ElseIf sender Is cmnuInsertCancel Then
-            _cmnuInsertRes = EnumcMnuInsert.Cancel
+            _cmnuInsertRes = EnumcMnuInsert.cancel
         Else
-            _cmnuInsertRes = EnumcMnuInsert.Insert
+            _cmnuInsertRes = EnumcMnuInsert.undefined
         End If
 
     End Sub
@@ -2059,6 +2061,13 @@ Public Class clsPictureDataListview
             MyBase.New(owner)
             _owner = CType(owner, clsPictureDataListview)
         End Sub
+        ''' <summary>
+        ''' Enumerates the owner's items. Under Mono a collection made with New(owner) keeps a list of
+        ''' its own, so For Each over DataItems would see none of the items shown.
+        ''' </summary>
+        Public Shadows Function GetEnumerator() As IEnumerator
+            Return _owner.Items.GetEnumerator()
+        End Function
         Public Overrides Function Add(ByVal text As String) As System.Windows.Forms.ListViewItem
             Dim dLVItem As System.Windows.Forms.ListViewItem = New DataLVItem(text)
             MyBase.Add(dLVItem)
@@ -2091,6 +2100,27 @@ Public Class clsPictureDataListview
             MyBase.Insert(index, dLVItem)
             Return dLVItem
         End Function
+        ''' <summary>
+        ''' The link row is deleted inside DTrans before the item leaves the list. A DataLVItem
+        ''' must have CatOPicsRow set.
+        ''' </summary>
+        Public Overloads Sub Remove(ByVal item As ListViewItem, ByRef DTrans As System.Data.SQLite.SQLiteTransaction)
+            Dim XItem As DataLVItem = TryCast(item, DataLVItem)
+            If XItem IsNot Nothing Then
+                ' This calls DeleteCatOPics, which takes only the link row, whereas
+                ' DataLVItem.Remove calls DeletePicture.
+                CType(XItem.CatOPicsRow.Table.DataSet, dsPP).DeleteCatOPics(XItem.CatOPicsRow, DTrans)
+            End If
+            MyBase.Remove(item)
+        End Sub
+        Public Overrides Sub Remove(ByVal item As ListViewItem)
+            Dim XItem As DataLVItem = TryCast(item, DataLVItem)
+            If XItem IsNot Nothing Then
+                CType(XItem.CatOPicsRow.Table.DataSet, dsPP).DeleteCatOPics(XItem.CatOPicsRow, Nothing)
+            End If
+            MyBase.Remove(item)
+
+        End Sub
 #Region "ListView Item specific methods "
         ''' <summary>
         ''' The item is already in the list before its rows are attached.

@@ -13,6 +13,19 @@ Partial Public Class dsPP
     Private r As System.Data.SQLite.SQLiteDataAdapter
 
     ''' <summary>
+    ''' The SQLite function behind "X REGEXP 'pattern'", which SQLite calls as regexp('pattern', X).
+    ''' Like LIKE, it ignores case. A NULL value matches nothing.
+    ''' </summary>
+    <SQLiteFunction(Name:="REGEXP", Arguments:=2, FuncType:=FunctionType.Scalar)>
+    Private Class RegExpFunction
+        Inherits SQLiteFunction
+        Public Overrides Function Invoke(ByVal args() As Object) As Object
+            If IsDBNull(args(0)) OrElse IsDBNull(args(1)) Then Return DBNull.Value
+            Return Text.RegularExpressions.Regex.IsMatch(CStr(args(1)), CStr(args(0)), Text.RegularExpressions.RegexOptions.IgnoreCase)
+        End Function
+    End Class
+
+    ''' <summary>
     ''' Opens a PP-Database File
     ''' </summary>
     ''' <param name="FileName">Path to Database file</param>
@@ -48,6 +61,8 @@ Partial Public Class dsPP
                     Con.ConnectionString = Connectionstring
                 End If
                 ClsGlobal.gStatus = "dsPP.OpenDatabase Open Connection " & Con.ConnectionString
+                ' Every connection opened from now on gets the REGEXP function of the whole-word search.
+                SQLiteFunction.RegisterFunction(GetType(RegExpFunction))
                 Con.Open()
                 Con.BeginTransaction()
                 ConPP = Con

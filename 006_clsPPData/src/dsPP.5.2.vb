@@ -275,7 +275,7 @@ Partial Public Class dsPP
     Public Function NumParents(ByVal CategoryRow As CategoriesRow, Optional ByRef DTrans As System.Data.SQLite.SQLiteTransaction = Nothing) As Integer
         Dim blnCloseConnection As Boolean
         Try
-            If CategoryRow.ID = gLastNumParentsID AndAlso Timer - 1 < 1 Then
+            If CategoryRow.ID = gLastNumParentsID AndAlso Math.Abs(Timer - gLastTimer) < 1 Then
                 NumParents = gLastNumParentsCount
                 Exit Function
             End If

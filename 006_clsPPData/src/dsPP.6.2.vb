@@ -572,4 +572,82 @@ Partial Public Class dsPP
     End Function
 
 
+    ''' <summary>
+    ''' Saves pending CategoriesOfPictures changes, the whole table (Rows Nothing) or only the given
+    ''' rows, in the same way as UpdateDTCat.
+    ''' </summary>
+    Public Function UpdateDTCatOPics(Optional ByRef dTrans As SQLiteTransaction = Nothing, Optional ByRef Rows As CategoriesOfPicturesRow() = Nothing, Optional ByVal AcceptChanges As Boolean = True) As Boolean
+        If _blnDontUpdate Then Exit Function
+        clsGlobal.gStatus = "dsPP.UpdateDTCatOPics Start"
+        Dim EnableConnection As Boolean
+        Dim LocalTrans As Boolean
+        Try
+            ' The ? placeholders are bound by position, so the parameters follow the order of the SQL.
+            If _daCatOPics.InsertCommand Is Nothing Then
+                _daCatOPics.InsertCommand = New SQLiteCommand("INSERT INTO CategoriesOfPictures(ID, PictureID, CategoryID, Position) VALUES (?, ?, ?, ?)", ConPP)
+                For Each col As String In New String() {"ID", "PictureID", "CategoryID", "Position"}
+                    _daCatOPics.InsertCommand.Parameters.Add("@" & col, DbType.Int64, 8, col).SourceVersion = DataRowVersion.Current
+                Next
+            End If
+            If _daCatOPics.UpdateCommand Is Nothing Then
+                _daCatOPics.UpdateCommand = New SQLiteCommand("UPDATE CategoriesOfPictures SET PictureID = ?, CategoryID = ?, Position = ? WHERE ID = ?", ConPP)
+                For Each col As String In New String() {"PictureID", "CategoryID", "Position"}
+                    _daCatOPics.UpdateCommand.Parameters.Add("@" & col, DbType.Int64, 8, col).SourceVersion = DataRowVersion.Current
+                Next
+                _daCatOPics.UpdateCommand.Parameters.Add("@ID", DbType.Int64, 8, "ID").SourceVersion = DataRowVersion.Original
+            End If
+            If _daCatOPics.DeleteCommand Is Nothing Then
+                _daCatOPics.DeleteCommand = New SQLiteCommand("DELETE FROM CategoriesOfPictures WHERE ID = ?", ConPP)
+                _daCatOPics.DeleteCommand.Parameters.Add("@ID", DbType.Int64, 8, "ID").SourceVersion = DataRowVersion.Original
+            End If
+
+            If ConPP.State = ConnectionState.Closed Then
+                ConPP.Open()
+                EnableConnection = True
+            End If
+            If dTrans Is Nothing Then
+                dTrans = ConPP.BeginTransaction()
+                LocalTrans = True
+            End If
+            _daCatOPics.InsertCommand.Transaction = dTrans
+            _daCatOPics.UpdateCommand.Transaction = dTrans
+            _daCatOPics.DeleteCommand.Transaction = dTrans
+
+            If Rows Is Nothing Then
+                _daCatOPics.Update(Me.CategoriesOfPictures)
+            Else
+                _daCatOPics.Update(Rows)
+            End If
+            If LocalTrans Then dTrans.Commit()
+            If AcceptChanges Then
+                If Rows Is Nothing Then
+                    Me.CategoriesOfPictures.AcceptChanges()
+                Else
+                    For Each row As CategoriesOfPicturesRow In Rows
+                        If Not row.RowState = DataRowState.Deleted AndAlso Not row.RowState = DataRowState.Detached Then row.AcceptChanges()
+                    Next
+                End If
+            End If
+            Return True
+        Catch ex As Exception
+            If AcceptChanges Then
+                If Rows Is Nothing Then
+                    Me.CategoriesOfPictures.RejectChanges()
+                Else
+                    For Each row As CategoriesOfPicturesRow In Rows
+                        If Not row.RowState = DataRowState.Deleted AndAlso Not row.RowState = DataRowState.Detached Then row.RejectChanges()
+                    Next
+                End If
+            End If
+            If LocalTrans Then dTrans.Rollback()
+            Throw New ApplicationException("dsPP.UpdateDTCatOPics Error!", ex)
+        Finally
+            If EnableConnection Then ConPP.Close()
+            If LocalTrans Then
+                dTrans.Dispose()
+                dTrans = Nothing
+            End If
+        End Try
+    End Function
+
 End Class

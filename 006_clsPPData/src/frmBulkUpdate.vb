@@ -30,7 +30,7 @@ Public Class frmBulkUpdate
     ''' </summary>
     Public Sub Initlang(Optional ByVal Language As String = "") Implements LibBrabeTro.IFrmLang.InitLang
         If Language <> "" Then
-            set_Language(True, Language)
+            LibBrabeTro.ClsGlobal.Language(True) = Language
         End If
         LibBrabeTro.ClsGlobal.InitLang(Me, 0, "")
     End Sub

@@ -88,10 +88,10 @@ Public Class frmPictureProps
                                 gStatus = "frmPictureProps.Edit SetExifProperties"
                                 ' Empty text leaves the existing Exif tag as it is.
                                 If Not String.IsNullOrEmpty(txtComment.Text) Then
-                                    clsExif.SetProperty(Img, clsExif.enumExifPropertyTags.UserComment, clsExif.GetBytes(txtComment.Text), clsExif.ExifDataType.ASCII)
+                                    clsExif.SetProperty(Img, clsExif.ExifTag.UserComment, clsExif.GetBytes(txtComment.Text), clsExif.ExifDataType.AsciiString)
                                 End If
                                 If Not String.IsNullOrEmpty(txtDescription.Text) Then
-                                    clsExif.SetProperty(Img, clsExif.enumExifPropertyTags.ImageDescription, clsExif.GetBytes(txtDescription.Text), clsExif.ExifDataType.ASCII)
+                                    clsExif.SetProperty(Img, clsExif.ExifTag.ImageDescription, clsExif.GetBytes(txtDescription.Text), clsExif.ExifDataType.AsciiString)
                                 End If
                                 gStatus = "frmPictureProps.Edit SaveImgProperties"
                                 SaveImgProperties(Img, .File, strm, Nothing)

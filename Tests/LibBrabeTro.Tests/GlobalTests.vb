@@ -98,6 +98,13 @@ Public Class GlobalTests
         Assert.Equal(Path.Combine(dir, "Kopie 1 von S"), ClsGlobal.GetcopyDir(dir, "S"))
     End Sub
 
+    <Fact> Public Sub InitCMenu_MovesEveryItem()
+        Dim src As New ToolStripMenuItem("Edit"), dest As New ContextMenuStrip
+        src.DropDownItems.Add("Copy") : src.DropDownItems.Add("Paste")
+        ClsGlobal.InitCMenu(src.DropDownItems, dest.Items)
+        Assert.Equal({0, 2}, {src.DropDownItems.Count, dest.Items.Count})
+    End Sub
+
     <Fact> Public Sub ErrorText_NamesPlaceAndCauses()
         Dim ex As New ApplicationException("outer", New IOException("inner"))
         Dim s = clsErrorHandling.MakeErrText(ex, "clsTest.Run", True)

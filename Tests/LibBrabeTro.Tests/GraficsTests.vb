@@ -20,6 +20,16 @@ Public Class GraficsTests
         Assert.True(clsGrafics.hasPictureFiles(Path.GetDirectoryName(f)))
     End Sub
 
+    <Fact> Public Sub SetLVItemProps_StoresPictureAndSizeColumns()
+        Dim lvi As New ListViewItem({"a.jpg", "", "", "", "", ""}) With {.BackColor = Color.White}
+        Dim img As Image = Plain(30, 20, Color.Red)
+        clsGrafics.SetLVItemProps(lvi, img, img.Size, 1572864, "C:\a.jpg")
+        Dim props = CType(lvi.Tag, LVItemProps)
+        Assert.Same(img, props.Img)
+        Assert.Equal({"1.5MB", "30X20"}, {lvi.SubItems(1).Text.Replace(",", "."), lvi.SubItems(5).Text})
+        Assert.Equal(Color.Pink.ToArgb, lvi.BackColor.ToArgb)
+    End Sub
+
     <Fact> Public Sub Exif_IsReadFromFileAndWrittenToImage()
         ' Mono's Image.FromStream (used by Read(file)) drops EXIF, so the image comes from FromFile.
         Dim ex As New clsExif
