@@ -51,7 +51,7 @@ Public Class frmImgProp
             _F = F
             ' Appended after reading, so the size is always the last row; ID -1 marks it as a row
             ' that is shown but never saved.
-            Exif.ExifProperties.Add(New clsExif.ExifProperty("Size", img.Size.ToString, -1, clsExif.ExifDataType.AutoSizedString))
+            Exif.ExifProperties.Add(New clsExif.ExifProperty("Size", img.Size.ToString, -1, clsExif.ExifDataType.Undefined))
             For Each prop As clsExif.ExifProperty In Exif.ExifProperties
                 If N = 1 Then
                     Me.lblProp1.Text = prop.Name
@@ -130,7 +130,7 @@ Public Class frmImgProp
         Dim type As clsExif.ExifDataType
         Dim propItem As PropertyItem
         ' An existing item keeps its stored type; a new one takes the property's type, with
-        ' AutoSizedString written as ASCIIstring.
+        ' Undefined written as ASCIIstring.
         If clsExif.ContainsProperties(_img) AndAlso Array.IndexOf(_img.PropertyIdList, prop.ID) <> -1 Then
             'Item already exists, so edit it.
             propItem = _img.GetPropertyItem(prop.ID)
@@ -138,14 +138,15 @@ Public Class frmImgProp
         Else
             'Item Does not exist, create new item
             propItem = Nothing
-            type = If(prop.Type <> clsExif.ExifDataType.AutoSizedString, prop.Type, clsExif.ExifDataType.ASCIIstring)
+            type = If(prop.Type <> clsExif.ExifDataType.Undefined, prop.Type, clsExif.ExifDataType.ASCIIstring)
         End If
         Select Case type
             Case clsExif.ExifDataType.ASCIIstring
                 value = clsExif.GetBytes(txt.Text)
-            Case clsExif.ExifDataType.SByte
-                value = BitConverter.GetBytes(Val(txt.Text))
-            Case clsExif.ExifDataType.AutoSizedString
+            Case clsExif.ExifDataType.SignedByte
+                ' One byte, the size of an Exif SBYTE.
+                value = New Byte() {CByte(CInt(Val(txt.Text)) And &HFF)}
+            Case clsExif.ExifDataType.Undefined
                 ' The trailing Chr(0) is the terminator an ASCII Exif string needs.
                 value = System.Text.Encoding.UTF8.GetBytes(txt.Text & Chr(0))
                 type = clsExif.ExifDataType.ASCIIstring

@@ -45,7 +45,7 @@ Partial Public Class frmMain
                             ' regsvr32 step that follows.
                             System.IO.File.Copy(WIAAutDLL, strWIADLLPath, False)
                         Catch exCopyWiAaut As Exception
-                            MsgBox(ex.Message)
+                            MsgBox(exCopyWiAaut.Message)
                         End Try
 
                         ' The path is wrapped in quote characters (Chr(34)) so a system folder
@@ -408,7 +408,7 @@ Partial Public Class frmMain
         AddHandler mTmp.Click, AddressOf mnuAddFavFolder_Click
         mfldr.DropDownItems.Add(New ToolStripSeparator)
     End Sub
-    Private Sub mnuAddFav_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuAddFav_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuAddFav.Click
         Dim im As ToolStripMenuItem = DirectCast(sender, ToolStripMenuItem)
         Dim FldrRow As FavFolderProps = DirectCast(im.Tag, FavFolderProps)
         Dim FavRow As dsPP.FavoritesRow = Nothing
@@ -440,7 +440,7 @@ Partial Public Class frmMain
             AddFavorite(FavRow, CType(im.OwnerItem, ToolStripMenuItem))
         End If
     End Sub
-    Private Sub mnuAddFavFolder_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuAddFavFolder_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuFavAddFolder.Click
         Dim im As ToolStripMenuItem = DirectCast(sender, ToolStripMenuItem)
         Dim FldrRow As FavFolderProps = DirectCast(im.Tag, FavFolderProps)
         If FldrRow.FavFolderRow.RowState = DataRowState.Detached Then
@@ -502,7 +502,7 @@ Partial Public Class frmMain
     ''' Closes the viewer's open stream when it is showing one of the files in e.Files. Errors
     ''' are passed to the error handler instead of being thrown to the list view.
     ''' </summary>
-    Private Sub Listview_CloseAllOpenFiles(ByVal Sender As Object, ByVal e As PictureListView.ucPictureListview.CloseAllOpenFilesEventArgs)
+    Private Sub Listview_CloseAllOpenFiles(ByVal Sender As Object, ByVal e As PictureListView.ucPictureListview.CloseAllOpenFilesEventArgs) Handles Listview.CloseAllOpenFiles
         Try
             For Each file As String In e.Files
                 If file = Me._frmViewer.PicPath OrElse file = Me._frmViewer.UcpB.path Then
@@ -518,7 +518,7 @@ Partial Public Class frmMain
     End Sub
 
 
-    Private Sub Listview_ColumnSorted(ByVal sender As Object, ByVal e As PictureListView.ucPictureListview.ColumnSortedEventArgs)
+    Private Sub Listview_ColumnSorted(ByVal sender As Object, ByVal e As PictureListView.ucPictureListview.ColumnSortedEventArgs) Handles Listview.ColumnSorted
         ' The sort menu check mirrors the list view's current sort state.
         If e.Sorting <> SortOrder.None Then
             Me.mnuSort.Checked = True

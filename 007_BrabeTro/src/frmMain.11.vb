@@ -14,13 +14,13 @@ Partial Public Class frmMain
 #Region "File"
 
 #Region "New Folder"
-    Private Sub Listview_DeleteFiles(ByVal sender As Object, ByRef e As DeleteFilesEventArgs)
+    Private Sub Listview_DeleteFiles(ByVal sender As Object, ByRef e As DeleteFilesEventArgs) Handles Listview.DeleteFiles
         Dim undoAction As clsUndo = Nothing
 
         ' An undo group is only created for more than one file. A single delete passes Nothing to
         ' DeleteDirOrFile.
         If e.fdl.Length > 1 Then
-            undoAction = ClsGlobal.AddToUndo("", "", ClsGlobal.GetLang("Delete", "Löschen", "general"), clsUndo.EnumActionType.DeleteFile,
+            undoAction = ClsGlobal.AddToUndo("", "", ClsGlobal.GetLang("Delete", "Löschen", "general"), clsUndo.EnumActionType.Delete,
                 CType(Listview, PictureListView.ucPictureListview).SelLVItem, Listview.SelImagePath, Nothing, True, Nothing, "")
         End If
 
@@ -243,7 +243,7 @@ Partial Public Class frmMain
                 ' Clipboard access can throw, for example while another process holds the
                 ' clipboard. The error is logged, and Paste keeps its previous state.
                 Try
-                    If Clipboard.ContainsFileDropList OrElse Clipboard.ContainsImage OrElse Clipboard.GetDataObject.GetDataPresent(GetType(clsFTPWebDav.FTPProps)) OrElse Clipboard.GetDataObject.GetDataPresent(GetType(clsPictureFTPListview.clsColFTPLVItems)) Then
+                    If Clipboard.ContainsFileDropList OrElse Clipboard.ContainsImage OrElse Clipboard.ContainsData(GetType(clsFTPWebDav.FTPProps).FullName) OrElse Clipboard.ContainsData(GetType(clsPictureFTPListview.clsColFTPLVItems).FullName) Then
                         PasteToolStripMenuItem.Enabled = True
                     Else
                         PasteToolStripMenuItem.Enabled = False
@@ -262,7 +262,7 @@ Partial Public Class frmMain
                         NewToolStripMenuItem.Enabled = True
                         cmnuNewT.Enabled = True
                         ClsGlobal.gStatus = "frmMain.enableMenus Paste File or Image"
-                        If Clipboard.ContainsFileDropList OrElse Clipboard.ContainsImage OrElse Clipboard.GetDataObject.GetDataPresent(GetType(clsFTPWebDav.FTPProps)) OrElse Clipboard.GetDataObject.GetDataPresent(GetType(clsPictureFTPListview.clsColFTPLVItems)) Then
+                        If Clipboard.ContainsFileDropList OrElse Clipboard.ContainsImage OrElse Clipboard.ContainsData(GetType(clsFTPWebDav.FTPProps).FullName) OrElse Clipboard.ContainsData(GetType(clsPictureFTPListview.clsColFTPLVItems).FullName) Then
                             PasteToolStripMenuItem.Enabled = True
                         Else
                             PasteToolStripMenuItem.Enabled = False
@@ -371,11 +371,11 @@ Partial Public Class frmMain
 
 #Region "View"
 
-    Private Sub ExitToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ExitToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExitToolStripMenuItem.Click
         Me.Close()
     End Sub
 
-    Private Sub ToolBarToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ToolBarToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolBarToolStripMenuItem.Click
         SetToolbarVisible(Not ToolBarToolStripMenuItem.Checked)
     End Sub
 
@@ -384,7 +384,7 @@ Partial Public Class frmMain
         ToolStrip.Visible = value
     End Sub
 
-    Private Sub StatusBarToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub StatusBarToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles StatusBarToolStripMenuItem.Click
         SetStatusBarVisible(Not StatusBarToolStripMenuItem.Checked)
     End Sub
 
@@ -408,7 +408,7 @@ Partial Public Class frmMain
         ClsGlobal.gblnDontSelectFocus = False
     End Sub
 
-    Private Sub FoldersToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub FoldersToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles FoldersToolStripMenuItem.Click
         ToggleFoldersVisible()
     End Sub
 

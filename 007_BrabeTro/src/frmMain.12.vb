@@ -12,7 +12,6 @@ Imports LibBrabeTro.clsGrafics
 Imports LibBrabeTro.ClsGlobal
 Imports LibBrabeTro.clsErrorHandling
 Imports LibBrabeTro.clsFTPWebDav
-Imports PictureListView.ucPictureListview
 Imports LibBrabeTro.frmSelect
 Imports LibBrabeTro.clsBackup
 Imports System.Drawing.Printing
@@ -247,7 +246,7 @@ Partial Public Class frmMain
                                 currentItemB = Listview.CheckedItems.Item(i)
                             End If
                             LI = currentItemB
-                            SetStatusLabel(GetLang("Printing", "Drucke", Me) & " " & i & " " & currentItemB.Name)
+                            ClsGlobal.SetStatusLabel(GetLang("Printing", "Drucke", Me) & " " & i & " " & currentItemB.Name)
 
                             Dim t As LVItemProps = currentItemB.Tag
 
@@ -278,7 +277,7 @@ Partial Public Class frmMain
                                 End If
                             ElseIf TypeOf currentItemB Is FTPLVItem Then
                                 _lPrintImg = DownloadImage(CType(currentItemB, FTPLVItem).FTPProps, 0)
-                            ElseIf File.Exists(t.Path) AndAlso (".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm.".IndexOf(Path.GetExtension(t.Path) & ".", StringComparison.CurrentCultureIgnoreCase) <> -1) Then
+                            ElseIf File.Exists(t.Path) AndAlso (".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm.".IndexOf(IO.Path.GetExtension(t.Path) & ".", StringComparison.CurrentCultureIgnoreCase) <> -1) Then
                                 _lPrintImg = Image.FromFile(t.Path, UseEmbeddedColorProfile)
                                 blnLandScape = True
                             ElseIf currentItemB.ImageIndex > 0 Then
@@ -521,7 +520,7 @@ Partial Public Class frmMain
                             End If
                             LI = currentItemB
 
-                            SetStatusLabel(GetLang("Printing", "Drucke", Me) & " " & i & " " & currentItemB.Name)
+                            ClsGlobal.SetStatusLabel(GetLang("Printing", "Drucke", Me) & " " & i & " " & currentItemB.Name)
 
                             Dim t As LVItemProps = currentItemB.Tag
 
@@ -541,7 +540,7 @@ Partial Public Class frmMain
                                     _lPrintImg = New Bitmap(_lPrintImg)
                                     blnLandScape = True
                                 End If
-                            ElseIf ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm.".IndexOf(Path.GetExtension(t.Path).ToLower & ".") <> -1 Then 'nur .jpg.jpe.tif....
+                            ElseIf ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm.".IndexOf(IO.Path.GetExtension(t.Path).ToLower & ".") <> -1 Then 'nur .jpg.jpe.tif....
                                 ' The viewer's image is reused only while it has a stream.
                                 If _frmViewer.PicPath = t.Path AndAlso _frmViewer.UcpB.Stream IsNot Nothing Then
                                     _lPrintImg = _frmViewer.UcpB.Image

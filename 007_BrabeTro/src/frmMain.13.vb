@@ -372,7 +372,7 @@ NextPic:
         End If
     End Sub
 
-    Private Sub OptionsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuPrintOptions.Click
+    Private Sub OptionsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuPrintOptions.Click, OptionsToolStripMenuItem.Click
         Dim d As DialogResult
         If blnPrintingEnabled = False Then Exit Sub
         d = frmSettings.ShowDialog

@@ -161,10 +161,10 @@ Ende:               If Not _frmViewer Is Nothing Then
                         If Not TypeOf Item Is clsPPData.clsPictureDataListview.DataLVItem Then
                             ' After yes_to_all or no_to_all the answer is kept and no more prompts
                             ' appear. Cancel and no_to_all end the loop.
-                            If resp <> dlgYesNoAlways.enumYesNoAlways.no_to_all AndAlso resp <> dlgYesNoAlways.enumYesNoAlways.yes_to_all Then
+                            If resp <> dlgYesNoAlways.enumYesNoAlways.alwaysno AndAlso resp <> dlgYesNoAlways.enumYesNoAlways.alwaysyes Then
                                 resp = _dlgYesNoAlways.alert(String.Format(GetLang("ReallyDelete", "Möchten Sie die Datei {0} wirlich löschen?", "general"), Item.Name))
                             End If
-                            If resp = dlgYesNoAlways.enumYesNoAlways.yes OrElse resp = dlgYesNoAlways.enumYesNoAlways.yes_to_all Then
+                            If resp = dlgYesNoAlways.enumYesNoAlways.yes OrElse resp = dlgYesNoAlways.enumYesNoAlways.alwaysyes Then
                                 strFile = Item.Name
 
                                 ' Entries whose file is already gone are only removed from the
@@ -187,9 +187,9 @@ Ende:               If Not _frmViewer Is Nothing Then
 
 
                             ElseIf resp = dlgYesNoAlways.enumYesNoAlways.no Then
-                            ElseIf resp = dlgYesNoAlways.enumYesNoAlways.cancel Then
+                            ElseIf resp = dlgYesNoAlways.enumYesNoAlways.Cancel Then
                                 Exit Do
-                            ElseIf resp = dlgYesNoAlways.enumYesNoAlways.no_to_all Then
+                            ElseIf resp = dlgYesNoAlways.enumYesNoAlways.alwaysno Then
                                 Exit Do
                             End If
                         End If
@@ -205,10 +205,10 @@ Ende:               If Not _frmViewer Is Nothing Then
 
                 For Each Item In Listview.SelectedItems
                     If Not TypeOf Item Is clsPPData.clsPictureDataListview.DataLVItem Then
-                        If resp <> dlgYesNoAlways.enumYesNoAlways.no_to_all AndAlso resp <> dlgYesNoAlways.enumYesNoAlways.yes_to_all Then
+                        If resp <> dlgYesNoAlways.enumYesNoAlways.alwaysno AndAlso resp <> dlgYesNoAlways.enumYesNoAlways.alwaysyes Then
                             resp = _dlgYesNoAlways.alert(String.Format(GetLang("ReallyDelete", "Möchten Sie die Datei {0} wirlich löschen?", "general"), Item.Name))
                         End If
-                        If resp = dlgYesNoAlways.enumYesNoAlways.yes OrElse resp = dlgYesNoAlways.enumYesNoAlways.yes_to_all Then
+                        If resp = dlgYesNoAlways.enumYesNoAlways.yes OrElse resp = dlgYesNoAlways.enumYesNoAlways.alwaysyes Then
                             strFile = Item.Name
 
                             If File.Exists(strFile) OrElse DirectoryExists(strFile) Then
@@ -220,9 +220,9 @@ Ende:               If Not _frmViewer Is Nothing Then
 
 
                         ElseIf resp = dlgYesNoAlways.enumYesNoAlways.no Then
-                        ElseIf resp = dlgYesNoAlways.enumYesNoAlways.cancel Then
+                        ElseIf resp = dlgYesNoAlways.enumYesNoAlways.Cancel Then
                             Exit For
-                        ElseIf resp = dlgYesNoAlways.enumYesNoAlways.no_to_all Then
+                        ElseIf resp = dlgYesNoAlways.enumYesNoAlways.alwaysno Then
                             Exit For
                         End If
                     End If
@@ -415,11 +415,11 @@ Ende:               If Not _frmViewer Is Nothing Then
         End If
     End Sub
 
-    Private Sub mnuLog_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuLog_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuLog.Click
         frmLog.ShowDialog()
     End Sub
 
-    Private Sub mnuRefresh_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuRefresh_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuRefresh.Click
         ' When the database tree has focus, its selected category is reloaded and the folder views
         ' are left alone.
         If clsTVData.HasFocus Then
@@ -458,7 +458,7 @@ Ende:               If Not _frmViewer Is Nothing Then
         Listview.SelImagePath = tmp
     End Sub
 
-    Private Sub mnuLoadImages_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuLoadImages_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuLoadImages.Click
         ' In virtual mode pictures are loaded on scroll, so nothing is forced here.
         If Not Listview.VirtualMode Then
             Listview.OnScrollFinished(True)

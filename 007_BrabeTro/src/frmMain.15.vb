@@ -21,7 +21,7 @@ Partial Public Class frmMain
     Private LastFolder As String
     Friend WithEvents BackToolStripButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents ForwardToolStripButton As System.Windows.Forms.ToolStripButton
-    Private Sub BackToolStripButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub BackToolStripButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BackToolStripButton.Click
         If iFolder > 0 Then
             Try
                 ' This stays True while the tree selection is changed below. Finally clears it,
@@ -93,7 +93,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub ForwardToolStripButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ForwardToolStripButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ForwardToolStripButton.Click
         If iFolder < Folders.Count - 1 Then
             Try
                 _blnDontAddFolder = True

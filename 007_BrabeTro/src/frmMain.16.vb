@@ -47,10 +47,10 @@ Partial Public Class frmMain
             If fdl.Count > 1 Then
                 If blnCut OrElse CopyOrMove = ClsGlobal.enumCopyMove.Move Then
                     strAction = GetLang("Move", "Verschieben", "general")
-                    enActionType = clsUndo.EnumActionType.FileMoved
+                    enActionType = clsUndo.EnumActionType.Move
                 Else
                     strAction = GetLang("Copy", "Kopieren", "general")
-                    enActionType = clsUndo.EnumActionType.FileCopied
+                    enActionType = clsUndo.EnumActionType.Copy
                 End If
                 ClsGlobal.gStatus = "frmMain CopyOrMoveFiles " & strAction
 
@@ -89,10 +89,10 @@ Partial Public Class frmMain
                         CopySuccessful = True
                         If blnCut OrElse CopyOrMove = ClsGlobal.enumCopyMove.Move Then
                             strAction = GetLang("Move", "Verschieben", "general")
-                            enActionType = clsUndo.EnumActionType.FileMoved
+                            enActionType = clsUndo.EnumActionType.Move
                         Else
                             strAction = GetLang("Copy", "Kopieren", "general")
-                            enActionType = clsUndo.EnumActionType.FileCopied
+                            enActionType = clsUndo.EnumActionType.Copy
                         End If
 
                         AddToUndo(strNewFilename, "", strAction, enActionType, Nothing, Nothing, cUndo, False, Nothing, strFile)
@@ -191,10 +191,10 @@ Partial Public Class frmMain
                         CopySuccessful = True
                         If blnCut OrElse CopyOrMove = ClsGlobal.enumCopyMove.Move Then
                             strAction = GetLang("Move", "Verschieben", "general")
-                            enActionType = clsUndo.EnumActionType.FileMoved
+                            enActionType = clsUndo.EnumActionType.Move
                         Else
                             strAction = GetLang("Copy", "Kopieren", "general")
-                            enActionType = clsUndo.EnumActionType.FileCopied
+                            enActionType = clsUndo.EnumActionType.Copy
                         End If
 
                         AddToUndo(strNewFilename, "", strAction, enActionType, Listview.SelLVItem, SelImagePath, cUndo, False, Nothing, strFile)
@@ -296,7 +296,7 @@ Partial Public Class frmMain
         If gShutdown Then Exit Sub
 
         ' Paste is enabled for file lists, images and the two FTP data types.
-        If Windows.Forms.Clipboard.ContainsFileDropList OrElse Windows.Forms.Clipboard.ContainsImage OrElse Windows.Forms.Clipboard.GetDataObject.GetDataPresent(GetType(clsFTPWebDav.FTPProps)) OrElse Windows.Forms.Clipboard.GetDataObject.GetDataPresent(GetType(clsPictureFTPListview.clsColFTPLVItems)) Then
+        If Windows.Forms.Clipboard.ContainsFileDropList OrElse Windows.Forms.Clipboard.ContainsImage OrElse Windows.Forms.Clipboard.ContainsData(GetType(clsFTPWebDav.FTPProps).FullName) OrElse Windows.Forms.Clipboard.ContainsData(GetType(clsPictureFTPListview.clsColFTPLVItems).FullName) Then
             ClsGlobal.gStatus = "frmMainfrmClip_ClipBoardChanged SetPasteTrue"
             PasteToolStripMenuItem.Enabled = True
         Else
@@ -441,7 +441,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub mnuVirtual_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub mnuVirtual_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuVirtual.CheckedChanged
         If mnuVirtual.Checked = True Then
             MsgBox(ClsGlobal.GetLang("VirtualExperimental", "Der virtuelle Modus ist experimentell!", "general"))
         End If
@@ -489,7 +489,7 @@ Partial Public Class frmMain
         _BlnSplitterJustMoved = True
     End Sub
 
-    Private Sub Listview_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Listview_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles Listview.GotFocus
         _tvIsSelected = False
         clsTVData.HasFocus = False
         enableMenus()

@@ -110,7 +110,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub Listview_StartViewer(ByVal Sender As Object, ByRef e As PictureListView.ucPictureListview.StartViewerEventArgs)
+    Private Sub Listview_StartViewer(ByVal Sender As Object, ByRef e As PictureListView.ucPictureListview.StartViewerEventArgs) Handles Listview.StartViewer
         ClsGlobal.gStatus = "frmMain.StartViewer Start"
         ' An empty setting falls through to the RAW and viewer handling. "Default" is matched
         ' without regard to case under Option Compare Text.
@@ -181,12 +181,12 @@ Partial Public Class frmMain
         Me.CopyMove = ClsGlobal.enumCopyMove.Cancel
     End Sub
 
-    Private Sub mnuMultiTask_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub mnuMultiTask_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuMultiTask.Click
         MessageBox.Show(ClsGlobal.GetLang("MultiTaskingMayNotWork", "Achtung! Das Multitasking funktioniert nicht auf allen Rechnern!", "general"), "Multitasking", MessageBoxButtons.OK, MessageBoxIcon.Information)
         frmMultitask.ShowDialog()
     End Sub
 
-    Private Sub mnuOptions_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub mnuOptions_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuOptions.Click
         With frmSettings2
             ' NumericUpDown.Value throws when given a value outside Minimum..Maximum, so an
             ' out-of-range stored threshold leaves the control's value unchanged.
@@ -400,9 +400,10 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub frmMain_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
-        ' Static keeps the flag across activations, so the load runs only on the first activation,
-        ' and initialization ends only after it.
+    Private Sub frmMain_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated, Me.Shown
+        ' Static keeps the flag across activations, so the load runs only on the first activation
+        ' (or on Shown, where no window manager activates the window), and initialization ends
+        ' only after it.
         Static blnFirstLoad As Boolean = True
         If blnFirstLoad Then
             blnFirstLoad = False
@@ -457,7 +458,7 @@ Partial Public Class frmMain
         Next
     End Sub
 
-    Private Sub mnuSort_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub mnuSort_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuSort.Click
         Listview.Sort(0, False)
     End Sub
 

@@ -25,7 +25,7 @@ Partial Public Class frmMain
 
 
 #Region "Listview Events"
-    Private Sub Listview_SelectFolder(ByVal Sender As Object, ByVal e As PictureListView.ucPictureListview.SelectFolderEventArgs)
+    Private Sub Listview_SelectFolder(ByVal Sender As Object, ByVal e As PictureListView.ucPictureListview.SelectFolderEventArgs) Handles Listview.SelectFolder
         ' Folder switches are refused while an image is drawing or the list is still loading, so a
         ' second load cannot start on top of a running one.
         If clsGrafics.IsDrawing > 0 OrElse Listview.isLoading Then
@@ -154,7 +154,7 @@ Partial Public Class frmMain
 #End Region
 
 #Region "Help About"
-    Private Sub AboutToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub AboutToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles AboutToolStripMenuItem.Click
         ' Both flags are set before the modal dialog opens, and blnAboutClicked is cleared once it
         ' closes.
         frmInfo.blnCallInitLang = True
@@ -165,7 +165,7 @@ Partial Public Class frmMain
 #End Region
 
 #Region "Language"
-    Private Sub LanguageToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub LanguageToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuLangDeutsch.Click, mnuLangEnglish.Click
 
         Dim LangItem As ToolStripMenuItem = CType(sender, ToolStripMenuItem)
 
@@ -239,7 +239,7 @@ Partial Public Class frmMain
 #End Region
 
 #Region "Edit Lang"
-    Private Sub mnuEditLang_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuEditLang_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEditLang.Click
         If _frmImportLang Is Nothing Then _frmImportLang = New frmImportLang(My.Application)
         _frmImportLang.EditLang(LangSettings)
     End Sub
@@ -307,15 +307,15 @@ Partial Public Class frmMain
 #End Region
 
 #Region "Help"
-    Private Sub ContentsToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ContentsToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ContentsToolStripMenuItem.Click
         System.Windows.Forms.Help.ShowHelp(Me, Help.HelpNamespace, HelpNavigator.TableOfContents)
     End Sub
 
-    Private Sub IndexToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub IndexToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles IndexToolStripMenuItem.Click
         System.Windows.Forms.Help.ShowHelp(Me, Help.HelpNamespace, HelpNavigator.Index)
     End Sub
 
-    Private Sub SearchToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub SearchToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles SearchToolStripMenuItem.Click
         System.Windows.Forms.Help.ShowHelp(Me, Help.HelpNamespace, HelpNavigator.Find)
     End Sub
 
@@ -326,7 +326,7 @@ Partial Public Class frmMain
         CopyOrMoveFiles(e.fdl, False, e.Path, e.CopySuccessful, e.CopyOrMove)
     End Sub
 
-    Private Sub Listview_CopyOrMoveFiles(ByVal Sender As Object, ByRef e As LibBrabeTro.CopyOrMoveFilesEventArgs)
+    Private Sub Listview_CopyOrMoveFiles(ByVal Sender As Object, ByRef e As LibBrabeTro.CopyOrMoveFilesEventArgs) Handles Listview.CopyOrMoveFiles
         CopyOrMoveFiles(e.fdl, False, e.Path, e.CopySuccessful, e.CopyOrMove)
     End Sub
 #End Region
@@ -344,7 +344,7 @@ Partial Public Class frmMain
         Next
 
         ' The group is only stored if at least one deletion was recorded in it.
-        If Not colundo Is Nothing AndAlso colundo.Subitems.Count > 0 Then AddToUndo(colundo)
+        If Not colundo Is Nothing AndAlso colundo.Subitems.Count > 0 Then AddToUndo(colundo, Nothing)
 
         e.DeleteSuccessful = True
     End Sub
@@ -466,7 +466,7 @@ Partial Public Class frmMain
 
 #Region "Save Event"
 
-    Private Sub Listview_FileSaved(ByVal sender As Object, ByVal e As PictureListView.ucPictureListview.LVItemLoadSavedEventArgs)
+    Private Sub Listview_FileSaved(ByVal sender As Object, ByVal e As PictureListView.ucPictureListview.LVItemLoadSavedEventArgs) Handles Listview.FileSaved
         ' Reloads the viewer when the saved file is the one it is showing, so it does not display
         ' a stale image.
         If e.FileName = _frmViewer.UcpB.path Then
@@ -511,7 +511,7 @@ Partial Public Class frmMain
 
 
 #Region "Listview Loaded Image"
-    Private Sub Listview_FileLoaded(ByVal sender As Object, ByVal e As PictureListView.ucPictureListview.LVItemLoadSavedEventArgs)
+    Private Sub Listview_FileLoaded(ByVal sender As Object, ByVal e As PictureListView.ucPictureListview.LVItemLoadSavedEventArgs) Handles Listview.FileLoaded
         ' A watcher is only added for folders that are not already nodes in the tree.
         If Not clsTV.Nodes.ContainsKey(Path.GetDirectoryName(e.FileName)) Then
             clsTV.AddWatcher(Path.GetDirectoryName(e.FileName))

@@ -97,7 +97,7 @@ Partial Public Class frmMain
         ' picture, RotateFlipImage gets Nothing.
         If (Listview.VirtualMode = True AndAlso Listview.ColSelected.Count > 1) OrElse _
           (Listview.VirtualMode = False AndAlso Listview.SelectedItems.Count > 1) Then
-            tmpUndo1 = AddToUndo("", "", GetLang("Rotate", "Drehen", "general"), clsUndo.EnumActionType.Rotate_Left, Listview.SelLVItem, Listview.SelImagePath, Nothing, True, Nothing, "") 'don't add to Undo Collection yet. Is done in Next Sub.
+            tmpUndo1 = AddToUndo("", "", GetLang("Rotate", "Drehen", "general"), clsUndo.EnumActionType.RotateLeft, Listview.SelLVItem, Listview.SelImagePath, Nothing, True, Nothing, "") 'don't add to Undo Collection yet. Is done in Next Sub.
         Else
             tmpUndo1 = Nothing
         End If
@@ -149,7 +149,7 @@ Partial Public Class frmMain
         Dim tmpUndo1 As clsUndo
         If (Listview.VirtualMode = True AndAlso Listview.ColSelected.Count > 1) OrElse _
             (Listview.VirtualMode = False AndAlso Listview.SelectedItems.Count > 1) Then
-            tmpUndo1 = AddToUndo("", "", GetLang("Rotate", "Drehen", "general"), clsUndo.EnumActionType.Rotate_Right, Listview.SelLVItem, Listview.SelImagePath, Nothing, True, Nothing, "") 'don't add to Undo Collection yet. Is done in Next Sub.
+            tmpUndo1 = AddToUndo("", "", GetLang("Rotate", "Drehen", "general"), clsUndo.EnumActionType.RotateRight, Listview.SelLVItem, Listview.SelImagePath, Nothing, True, Nothing, "") 'don't add to Undo Collection yet. Is done in Next Sub.
         Else
             tmpUndo1 = Nothing
         End If

@@ -22,7 +22,7 @@ Partial Public Class frmMain
     ''' Ignores check changes raised while the list is loading or while the list itself suppresses
     ''' them, so bulk checking does not update menus once per item.
     ''' </summary>
-    Private Sub Listview_ItemChecked(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemCheckedEventArgs)
+    Private Sub Listview_ItemChecked(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemCheckedEventArgs) Handles Listview.ItemChecked
         If Listview.isLoading Then
             Exit Sub
         End If
@@ -70,7 +70,7 @@ Partial Public Class frmMain
     End Sub
 
 
-    Private Sub ListView_ItemSelectionChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.ListViewItemSelectionChangedEventArgs)
+    Private Sub ListView_ItemSelectionChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.ListViewItemSelectionChangedEventArgs) Handles Listview.ItemSelectionChanged
         ' Set by Listview_EnableMenus while the list reports that menus must stay disabled; status
         ' and timer are then left untouched.
         If _blnDontCallEnableMenus Then
@@ -157,13 +157,13 @@ Partial Public Class frmMain
     ''' <summary>
     ''' Several split data trees can share this handler; sender records which of them has focus.
     ''' </summary>
-    Private Sub clsTVData_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub clsTVData_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles clsTVData.GotFocus
         _blnDataTreeviewSelected = True
         NewToolStripMenuItem.Enabled = False
         _SelDataTreeView = CType(sender, clsPPDataTreeview)
     End Sub
 
-    Private Sub Listview_LoadingCategory(ByVal sender As Object, ByVal e As clsPictureDataListview.CategoryLoadingEventArgs)
+    Private Sub Listview_LoadingCategory(ByVal sender As Object, ByVal e As clsPictureDataListview.CategoryLoadingEventArgs) Handles Listview.LoadingCategory
         Me.Text = GetLang("Category", "Kategorie ", Me) & " " & e.Cat.Name
         If clsTV.Nodes.Count > 0 Then
         End If
@@ -171,11 +171,15 @@ Partial Public Class frmMain
 
 
 
-    Private Sub clsTVData_LoadFolder(ByVal sender As Object, ByVal e As clsPPData.clsPPDataTreeview.LoadFolderEventArgs)
+    Private Sub Listview_LoadingFTPFolder(ByVal sender As Object, ByVal e As clsPictureFTPListview.FTPLoadingEventArgs) Handles Listview.LoadingFTPFolder
+        Me.Text = e.FTPProps.Credentials.UserName & "@" & e.FTPProps.FullUri.ToString()
+    End Sub
+
+    Private Sub clsTVData_LoadFolder(ByVal sender As Object, ByVal e As clsPPData.clsPPDataTreeview.LoadFolderEventArgs) Handles clsTVData.LoadFolder
         Call LoadListView(e.Folder)
     End Sub
 
-    Private Sub mnuFavorites_DropDownOpening(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub mnuFavorites_DropDownOpening(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuFavorites.DropDownOpening
         If mnuFavorites.DropDownItems.Count = 0 Then
             InitCMenu(_frmViewer.mnuFavorites.DropDownItems, mnuFavorites.DropDownItems)
         End If
@@ -185,7 +189,7 @@ Partial Public Class frmMain
     ''' The outer Catch only sees failures outside the inner Try, such as creating the WIA dialog,
     ''' and reports them as a missing wiaut.dll.
     ''' </summary>
-    Friend Sub mnuWIAScan_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Friend Sub mnuWIAScan_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuWIAScan.Click
         Try
             gStatus = "frmMain.mnuWIAScan_Click Start"
             Dim dlg As New WIA.CommonDialog
@@ -279,7 +283,7 @@ Partial Public Class frmMain
     End Sub
 
 
-    Private Sub mnuOpenDatabase_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuOpenDatabase_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuOpenDatabase.Click
         Try
             Dim sResult As String = Me.SelectDatabase("", False, True)
             If Not String.IsNullOrEmpty(sResult) Then
@@ -312,7 +316,7 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    Private Sub mnuSearchDatabase_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuSearchDatabase_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuSearchDatabase.Click
         With frmQuery
             If .ShowDialog = DialogResult.OK Then
                 DBPP.FilldsPPTSearch(.txtCategory.Text, .txtName.Text, .txtComment.Text, .txtDescription.Text, .dtCreatedFrom.Value, .dtCreatedTo.Value, .dtModifiedFrom.Value, .dtModifiedTo.Value, .dtCompare, False, .chkWholeWord.Checked, Nothing)
@@ -327,13 +331,13 @@ Partial Public Class frmMain
         End With
     End Sub
 
-    Private Sub Listview_EnableMenus(ByVal Sender As Object, ByVal e As clsPictureFTPListview.EnableMenusEventArgs)
+    Private Sub Listview_EnableMenus(ByVal Sender As Object, ByVal e As clsPictureFTPListview.EnableMenusEventArgs) Handles Listview.EnableMenus
         ' enable = False blocks selection-driven status and menu updates until the list sends
         ' enable = True.
         _blnDontCallEnableMenus = Not e.enable
     End Sub
 
-    Private Sub mnuClearUndo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuClearUndo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuClearUndo.Click
 
         ' A For upper bound is evaluated once, so after removals the guard below stops the loop
         ' before indexing past the shrunk collection.
@@ -375,7 +379,7 @@ Partial Public Class frmMain
         Next
     End Sub
 
-    Private Sub clsTVData_ParentCategorySelected(ByVal sender As Object, ByVal e As clsPPData.clsPPDataTreeview.ParentCategorySelectEventArgs)
+    Private Sub clsTVData_ParentCategorySelected(ByVal sender As Object, ByVal e As clsPPData.clsPPDataTreeview.ParentCategorySelectEventArgs) Handles clsTVData.ParentCategorySelected
         gStatus = "frmMain.clsTV_FolderSelected Start"
         ' While drawing or loading, pending messages are processed once; if still busy the
         ' category selection is cancelled.
@@ -415,17 +419,17 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuThrowEx_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuThrowEx_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuThrowEx.Click
         gStatus = "frmMain.mnuThrowEx_Click Start"
         ' Always throws; the exception propagates out of the click handler.
         Throw New ApplicationException("Test Exception")
     End Sub
 
-    Private Sub Listview_DeleteLVItems(ByVal Sender As Object, ByVal e As System.EventArgs)
+    Private Sub Listview_DeleteLVItems(ByVal Sender As Object, ByVal e As System.EventArgs) Handles Listview.DeleteLVItems
         mnuDelete_Click(Sender, e)
     End Sub
 
-    Private Sub mnuDonate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuDonate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDonate.Click
         Process.Start("http://donate.example/project")
     End Sub
 
@@ -433,7 +437,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub mnuNewDB_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub mnuNewDB_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuNewDB.Click
         Using dlg As New SaveFileDialog
             With dlg
                 .DefaultExt = "sqlite"
@@ -458,7 +462,7 @@ Partial Public Class frmMain
         End Using
     End Sub
 
-    Private Sub clsTVData_SplitTreeAdded(ByVal sender As Object, ByVal e As clsPPData.clsPPDataTreeview.SplitTreeAddedEventArgs)
+    Private Sub clsTVData_SplitTreeAdded(ByVal sender As Object, ByVal e As clsPPData.clsPPDataTreeview.SplitTreeAddedEventArgs) Handles clsTVData.SplitTreeAdded
 
         ' New split trees get the same handlers as the main data tree, including SplitTreeAdded
         ' itself, so nested splits are wired too.
@@ -469,7 +473,7 @@ Partial Public Class frmMain
         AddHandler e.NewTree.GotFocus, AddressOf clsTVData_GotFocus
     End Sub
 
-    Private Sub clsTVData_SplitTreeRemoved(ByVal sender As Object, ByVal e As clsPPData.clsPPDataTreeview.SplitTreeAddedEventArgs)
+    Private Sub clsTVData_SplitTreeRemoved(ByVal sender As Object, ByVal e As clsPPData.clsPPDataTreeview.SplitTreeAddedEventArgs) Handles clsTVData.SplitTreeRemoved
         ' Must remove exactly the handlers added in clsTVData_SplitTreeAdded, or the form keeps
         ' receiving events from removed trees.
         RemoveHandler e.NewTree.LoadFolder, AddressOf clsTVData_LoadFolder

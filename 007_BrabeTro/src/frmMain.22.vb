@@ -46,11 +46,10 @@ Partial Public Class frmMain
     End Enum
 
     Public Delegate Sub SetTextCallback(ByVal text As String)
-    Private Delegate Sub TWAcquireDelegate()
     Private Delegate Function UpdateAvailableDelegate() As EnumUpdate
     Public Delegate Sub UpdateUndoCallBack(ByVal sender As Object, ByVal e As System.EventArgs)
 
-    Private Sub mnuImportDatabase_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub mnuImportDatabase_Click(sender As System.Object, e As System.EventArgs) Handles mnuImportDatabase.Click
         Try
             Dim strDB As String = SelectDatabase("", False, False)
 
@@ -74,7 +73,7 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    Friend Sub mnuRegisterShellExtension_Click(sender As Object, e As EventArgs)
+    Friend Sub mnuRegisterShellExtension_Click(sender As Object, e As EventArgs) Handles mnuRegisterShellExtension.Click
         ' The same verb name is registered for each file class. Unregister must use the same class
         ' names and verb to remove them.
         FileShellExtension.Register("jpegfile", "OpenWithBrabeTro", GetLang("OpenWithBrabeTro", "Mit BrabeTro öffnen", Me))
@@ -87,7 +86,7 @@ Partial Public Class frmMain
         ClsGlobal.SaveSetting("PhotoPrinter", "Settings", "RegShellExt", True)
     End Sub
 
-    Friend Sub mnuRemoveShellExtension_Click(sender As Object, e As EventArgs)
+    Friend Sub mnuRemoveShellExtension_Click(sender As Object, e As EventArgs) Handles mnuRemoveShellExtension.Click
         FileShellExtension.Unregister("jpegfile", "OpenWithBrabeTro")
         FileShellExtension.Unregister("giffile", "OpenWithBrabeTro")
         FileShellExtension.Unregister("pngfile", "OpenWithBrabeTro")
@@ -98,7 +97,7 @@ Partial Public Class frmMain
         ClsGlobal.SaveSetting("PhotoPrinter", "Settings", "RegShellExt", False)
     End Sub
 
-    Private Sub mnuDataBase_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub mnuDataBase_CheckedChanged(sender As Object, e As EventArgs) Handles mnuDataBase.CheckedChanged
         ' Changes made while the form is still loading are not saved and do not prompt for a
         ' restart.
         If _Initialized Then
@@ -109,7 +108,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub TEnableMenus_Tick(sender As Object, e As EventArgs)
+    Private Sub TEnableMenus_Tick(sender As Object, e As EventArgs) Handles TEnableMenus.Tick
         ' Stopped first so that enableMenus runs once per Start.
         TEnableMenus.Stop()
         enableMenus()
@@ -245,7 +244,7 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    Private Sub WIADev_OnEvent(EventID As String, DeviceID As String, ItemID As String)
+    Private Sub WIADev_OnEvent(EventID As String, DeviceID As String, ItemID As String) Handles _WIADev.OnEvent
         ' Images from the device go into the folder the list view currently shows.
         clsWIA.TransferImages(DeviceID, Listview.path, False)
     End Sub
@@ -323,7 +322,7 @@ Partial Public Class frmMain
         ' A parent undo entry is only created for a multi-selection. In virtual mode the selection
         ' is read from ColSelected, otherwise from SelectedItems.
         If (Listview.VirtualMode AndAlso Listview.ColSelected.Count > 1) OrElse (Not Listview.VirtualMode AndAlso Listview.SelectedItems.Count > 1) Then
-            parentUndo = AddToUndo("", "", GetLang("Rotate", "Drehen", "general"), clsUndo.EnumActionType.RightRotate, Listview.SelLVItem, Listview.SelImagePath, Nothing, True, Nothing, "")
+            parentUndo = AddToUndo("", "", GetLang("Rotate", "Drehen", "general"), clsUndo.EnumActionType.Rotate180, Listview.SelLVItem, Listview.SelImagePath, Nothing, True, Nothing, "")
         Else
             parentUndo = Nothing
         End If

@@ -47,9 +47,9 @@ Partial Public Class frmMain
                 If Not clsUndo.ImgCreated() Then
                     ClsGlobal.gStatus = "frmMain.SubUndo2 ImgCreated = false"
                     tmpBackPath = ClsGlobal.GetBackPath(clsUndo.OrigPath)
-                    ' Rename and RenameFile are excluded here and handled by the OldName or
+                    ' Move and Rename are excluded here and handled by the OldName or
                     ' BakPath branches.
-                    If File.Exists(clsUndo.OrigPath) AndAlso clsUndo.ActionType <> LibBrabeTro.clsUndo.EnumActionType.RenameFile AndAlso clsUndo.ActionType <> LibBrabeTro.clsUndo.EnumActionType.Rename Then
+                    If File.Exists(clsUndo.OrigPath) AndAlso clsUndo.ActionType <> LibBrabeTro.clsUndo.EnumActionType.Move AndAlso clsUndo.ActionType <> LibBrabeTro.clsUndo.EnumActionType.Rename Then
                         ClsGlobal.gStatus = "frmMain.SubUndo2 File.exists Origpath"
                         CheckIfLVItemExists(clsUndo)
                         tmpImage = If(clsUndo.SelLVItem Is Nothing, Nothing, (DirectCast(clsUndo.SelLVItem.Tag, LVItemProps)).Img)
@@ -82,7 +82,7 @@ Partial Public Class frmMain
                         If Parent Is Nothing AndAlso clsUndo.BakPath = "" Then
                             If _frmViewer IsNot Nothing AndAlso Not String.IsNullOrEmpty(clsUndo.SelPath) AndAlso File.Exists(clsUndo.SelPath) Then _frmViewer.GetImage(clsUndo.SelPath, Nothing, Nothing)
                         End If
-                    ElseIf ClsGlobal.DirectoryExists(clsUndo.OrigPath) AndAlso clsUndo.ActionType <> LibBrabeTro.clsUndo.EnumActionType.RenameFile AndAlso clsUndo.ActionType <> LibBrabeTro.clsUndo.EnumActionType.Rename Then
+                    ElseIf ClsGlobal.DirectoryExists(clsUndo.OrigPath) AndAlso clsUndo.ActionType <> LibBrabeTro.clsUndo.EnumActionType.Move AndAlso clsUndo.ActionType <> LibBrabeTro.clsUndo.EnumActionType.Rename Then
                         ClsGlobal.gStatus = "frmMain.SubUndo2 directory.exists Origpath"
                         If clsUndo.BakPath = "" Then
                             ClsGlobal.gDelete = True
@@ -140,7 +140,7 @@ Partial Public Class frmMain
                             AddToRedoIfNoOrig(isNoOrig, clsUndo, Parent)
                             ClsGlobal.gStatus = "frmMain.SubUndo2 Rename directory"
                             If isNoOrig Then
-                                If clsUndo.ActionType = LibBrabeTro.clsUndo.EnumActionType.RenameFile Then
+                                If clsUndo.ActionType = LibBrabeTro.clsUndo.EnumActionType.Move Then
                                     ClsGlobal.AddToRedo(clsUndo.BakPath, clsUndo.OrigPath, clsUndo.Action, clsUndo.ActionType, Nothing, Nothing, Parent, Nothing, clsUndo.OldName)
                                 Else
                                     ClsGlobal.AddToRedo(clsUndo.OrigPath, "", clsUndo.Action, clsUndo.ActionType, Nothing, Nothing, Parent, Nothing, clsUndo.OldName)
@@ -151,11 +151,11 @@ Partial Public Class frmMain
                             WaitForRenameReady(5000)
                             ClsGlobal.UpdateWatchers(clsUndo.BakPath, clsUndo.OrigPath)
                         Else
-                            ' With neither a backup file nor a backup folder, a RenameFile undo
+                            ' With neither a backup file nor a backup folder, a Move undo
                             ' touches no disk. It only renames the list item, the viewer caption
                             ' and the unsaved entry from BakPath back to OrigPath. Its redo entry
                             ' swaps the two paths.
-                            If clsUndo.ActionType = LibBrabeTro.clsUndo.EnumActionType.RenameFile Then
+                            If clsUndo.ActionType = LibBrabeTro.clsUndo.EnumActionType.Move Then
                                 CheckIfLVItemExists(clsUndo)
                                 ClsGlobal.AddToRedo(clsUndo.BakPath, clsUndo.OrigPath, clsUndo.Action, clsUndo.ActionType, clsUndo.SelLVItem, Listview.SelImagePath, Parent, Nothing, clsUndo.OldName)
                                 If clsUndo.SelLVItem IsNot Nothing AndAlso clsUndo.SelLVItem.Name = clsUndo.BakPath Then

@@ -60,9 +60,9 @@ Partial Public Class frmMain
                     gStatus = "frmMain.SubUndo2 ImgCreated = false"
                     ftpPropsBak = GetFTPBackPath(clsUndo.ftpPropsOrig)
                     fileinfo = FileExistsExt(clsUndo.ftpPropsOrig, "")
-                    ' Exportieren and MoveFolder never move the original aside; their undo
+                    ' Rename and Move never move the original aside; their undo
                     ' only brings the stored path back.
-                    If fileinfo IsNot Nothing AndAlso fileinfo.FileType = ExtFileInfo.ExtFileType.File AndAlso clsUndo.ActionType <> EnumActionType.Exportieren AndAlso clsUndo.ActionType <> EnumActionType.MoveFolder Then
+                    If fileinfo IsNot Nothing AndAlso fileinfo.FileType = ExtFileInfo.ExtFileType.File AndAlso clsUndo.ActionType <> EnumActionType.Rename AndAlso clsUndo.ActionType <> EnumActionType.Move Then
                         'The file still exists at its original path
                         gStatus = ("frmMain.SubUndo2 File.exists Origpath")
 
@@ -103,7 +103,7 @@ Partial Public Class frmMain
                         ' A result that is not a File is taken to be a directory. If the
                         ' rename fails, a message is shown and the backup restore below still
                         ' runs.
-                        If fileinfo IsNot Nothing AndAlso clsUndo.ActionType <> EnumActionType.Exportieren AndAlso clsUndo.ActionType <> EnumActionType.MoveFolder Then
+                        If fileinfo IsNot Nothing AndAlso clsUndo.ActionType <> EnumActionType.Rename AndAlso clsUndo.ActionType <> EnumActionType.Move Then
                             gStatus = ("frmMain.SubUndo2 directory.exists Origpath")
                             Try
                                 RenameFile(clsUndo.ftpPropsOrig, ftpPropsBak)
@@ -150,7 +150,7 @@ Partial Public Class frmMain
                             RenameFile(ftpPropsBak, clsUndo.ftpPropsOrig)
                             'Must be removed before new versions of the Images will be created
 
-                            If clsUndo.ActionType = EnumActionType.Exportieren Then
+                            If clsUndo.ActionType = EnumActionType.Rename Then
                                 Listview.RemoveByKey(ftpPropsBak.Credentials.UserName & "@" & ftpPropsBak.FullUri.ToString)
                             End If
                             Listview.InsertLVItem(clsUndo.ftpPropsOrig, False, True, False, Nothing, Nothing, False, True)
@@ -177,7 +177,7 @@ Partial Public Class frmMain
                             AddToRedoIfNoOrig(blnNoOrig, clsUndo, Parent)
                             gStatus = ("frmMain.SubUndo2 Rename directory")
                             If blnNoOrig Then
-                                If clsUndo.ActionType = EnumActionType.Exportieren Then
+                                If clsUndo.ActionType = EnumActionType.Rename Then
                                     AddToRedo(clsUndo.ftpPropsBak, clsUndo.ftpPropsOrig, clsUndo.Action, clsUndo.ActionType, Nothing, Nothing, Parent, Nothing, clsUndo.OldName)
                                 Else
                                     AddToRedo(clsUndo.ftpPropsOrig, Nothing, clsUndo.Action, clsUndo.ActionType, Nothing, Nothing, Parent, Nothing, clsUndo.OldName)
@@ -187,14 +187,14 @@ Partial Public Class frmMain
                             RenameFile(ftpPropsBak, clsUndo.ftpPropsOrig)
 
                             If Listview.ShowSubFolders = True Then
-                                If clsUndo.ActionType = EnumActionType.Exportieren Then
+                                If clsUndo.ActionType = EnumActionType.Rename Then
                                     Listview.RemoveByKey(ftpPropsBak.Credentials.UserName & "@" & ftpPropsBak.FullUri.ToString)
                                 End If
 
                                 Listview.InsertLVItem(clsUndo.ftpPropsOrig, False, True, False, Nothing, Nothing, True, False)
                                 Listview.OnScrollFinished(False)
                             End If
-                            If clsUndo.ActionType = EnumActionType.Exportieren Then
+                            If clsUndo.ActionType = EnumActionType.Rename Then
                                 clsTV.RemoveNodeByKey(ftpPropsBak.Credentials.UserName & "@" & ftpPropsBak.FullUri.ToString, False)
                             End If
                             ' The tree always gets the folder back, even when the list hides
@@ -202,7 +202,7 @@ Partial Public Class frmMain
                             clsTV.InsertFTPDir(clsUndo.ftpPropsOrig, True)
                         Else
                             'Create a new FTP Folder
-                            If clsUndo.ActionType = EnumActionType.Exportieren Then
+                            If clsUndo.ActionType = EnumActionType.Rename Then
                                 'Neuer FTP Folder
                                 CheckIfLVItemExists(clsUndo)
                                 ' Export without a backup on the server: nothing is renamed on
@@ -224,7 +224,7 @@ Partial Public Class frmMain
                                 End If
                             End If
                         End If
-                    ElseIf clsUndo.ActionType = EnumActionType.MoveFolder Then
+                    ElseIf clsUndo.ActionType = EnumActionType.Move Then
                         'Move a WebDAV folder or file back
 
                         If clsUndo.ftpPropsOrig.ServerUri.Scheme = Uri.UriSchemeFtp Then
@@ -336,7 +336,7 @@ Partial Public Class frmMain
             Else
                 LastImage = Nothing
             End If
-            If clsUndo.ActionType = EnumActionType.Exportieren Then
+            If clsUndo.ActionType = EnumActionType.Rename Then
                 If clsUndo.ftpProps Is Nothing Then
                     AddToRedo(clsUndo.BakPath, clsUndo.OrigPath, clsUndo.Action, clsUndo.ActionType, Listview.SelLVItem, Listview.SelImagePath, Parent, LastImage, clsUndo.OldName)
                 Else

@@ -166,7 +166,7 @@ Partial Public Class frmMain
                 ' Stat is the backup path. The current file or folder is renamed to it, so the
                 ' redo can be undone again.
                 Stat = GetBackPath(clsRedo.OrigPath)
-                If File.Exists(clsRedo.OrigPath) AndAlso Not clsRedo.ActionType = clsUndo.EnumActionType.Rename AndAlso Not clsRedo.ActionType = clsUndo.EnumActionType.RemoveFromList Then
+                If File.Exists(clsRedo.OrigPath) AndAlso Not clsRedo.ActionType = clsUndo.EnumActionType.Rename AndAlso Not clsRedo.ActionType = clsUndo.EnumActionType.Move Then
                     gStatus = "frmMain.SubRedo2 File.exists Origpath"
                     CheckIfLVItemExists(clsRedo)
                     Pic = If(clsRedo.SelLVItem IsNot Nothing, CType(clsRedo.SelLVItem.Tag, LVItemProps).Img, Nothing)
@@ -194,7 +194,7 @@ Partial Public Class frmMain
                     If parent Is Nothing AndAlso _frmViewer IsNot Nothing AndAlso Not String.IsNullOrEmpty(clsRedo.SelPath) AndAlso clsRedo.BakPath = "" AndAlso File.Exists(clsRedo.SelPath) Then
                         _frmViewer.GetImage(clsRedo.SelPath, Nothing)
                     End If
-                ElseIf DirectoryExists(clsRedo.OrigPath) AndAlso Not clsRedo.ActionType = clsUndo.EnumActionType.Rename AndAlso Not clsRedo.ActionType = clsUndo.EnumActionType.RemoveFromList Then
+                ElseIf DirectoryExists(clsRedo.OrigPath) AndAlso Not clsRedo.ActionType = clsUndo.EnumActionType.Rename AndAlso Not clsRedo.ActionType = clsUndo.EnumActionType.Move Then
                     gStatus = "frmMain.SubRedo2 directory.exists Origpath"
                     If clsRedo.BakPath = "" Then
                         'anscheinend wurde das Bild verändert, jetzt rückgängig und dann original löschen.
@@ -208,12 +208,12 @@ Partial Public Class frmMain
                     WaitForRenameReady()
                     AddToUndo(clsRedo.OrigPath, Stat, clsRedo.Action, clsRedo.ActionType, Nothing, Nothing, parent, False, Nothing)
                     UpdateWatchers(clsRedo.OrigPath, Stat)
-                ElseIf DirectoryExists(clsRedo.OrigPath) AndAlso clsRedo.ActionType = clsUndo.EnumActionType.RemoveFromList Then
+                ElseIf DirectoryExists(clsRedo.OrigPath) AndAlso clsRedo.ActionType = clsUndo.EnumActionType.Move Then
                     'kann bei RedoFunction nicht mehr rückgäng gemacht werden sondern nur remove from list
                     My.Computer.FileSystem.MoveDirectory(clsRedo.OrigPath, clsRedo.OldName)
                     'Restore directories after remove from list
                     AddToUndo(clsRedo.OldName, "", clsRedo.Action, clsRedo.ActionType, clsRedo.SelLVItem, Listview.SelImagePath, parent, False, Nothing, clsRedo.OrigPath)
-                ElseIf File.Exists(clsRedo.OrigPath) AndAlso clsRedo.ActionType = clsUndo.EnumActionType.RemoveFromList Then
+                ElseIf File.Exists(clsRedo.OrigPath) AndAlso clsRedo.ActionType = clsUndo.EnumActionType.Move Then
                     'kann bei RedoFunction nicht mehr rückgäng gemacht werden sondern nur remove from list
                     My.Computer.FileSystem.MoveFile(clsRedo.OrigPath, clsRedo.OldName)
                     'Restore files after remove from list
@@ -295,7 +295,7 @@ Partial Public Class frmMain
                     If clsRedo.SelLVItem IsNot Nothing Then
                         Pic = CType(clsRedo.SelLVItem.Tag, LVItemProps).Img
                         AddToUndo(clsRedo.OrigPath, "", clsRedo.Action, clsRedo.ActionType, clsRedo.SelLVItem, Listview.SelImagePath, parent, False, Pic, clsRedo.OldName) 'add new file to undo
-                        If clsRedo.ActionType = clsUndo.EnumActionType.CopyorMove OrElse clsRedo.ActionType = clsUndo.EnumActionType.CopyorMove Then
+                        If clsRedo.ActionType = clsUndo.EnumActionType.Copy OrElse clsRedo.ActionType = clsUndo.EnumActionType.Move Then
                             ' In virtual mode the item goes into the cache instead of being
                             ' inserted into the list.
                             If Listview.VirtualMode = False Then

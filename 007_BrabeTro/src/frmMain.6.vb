@@ -55,7 +55,7 @@ Partial Public Class frmMain
                     Dim ext As clsFTPWebDav.ExtFileInfo = clsFTPWebDav.FileExistsExt(clsRedo.ftpPropsOrig, "")
                     ' The original exists as a file and the action is neither a delete nor a list
                     ' move, so the change is reapplied by moving the file to its back path.
-                    If ext IsNot Nothing AndAlso ext.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.AsFile AndAlso clsRedo.ActionType <> clsUndo.EnumActionType.DeletedFile AndAlso clsRedo.ActionType <> clsUndo.EnumActionType.MoveList Then
+                    If ext IsNot Nothing AndAlso ext.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.File AndAlso clsRedo.ActionType <> clsUndo.EnumActionType.Rename AndAlso clsRedo.ActionType <> clsUndo.EnumActionType.Move Then
                         gStatus = "frmMain.SubRedo2 File.exists Origpath"
                         CheckIfLVItemExists(clsRedo)
                         ' The image is captured before the rename, so the undo entry keeps it even
@@ -95,14 +95,14 @@ Partial Public Class frmMain
 
                         ' A non-file entry is treated as a directory. Its tree node is removed,
                         ' and its list item too when subfolders are shown in the list.
-                        If ext IsNot Nothing AndAlso clsRedo.ActionType <> clsUndo.EnumActionType.DeletedFile AndAlso clsRedo.ActionType <> clsUndo.EnumActionType.MoveList Then
+                        If ext IsNot Nothing AndAlso clsRedo.ActionType <> clsUndo.EnumActionType.Rename AndAlso clsRedo.ActionType <> clsUndo.EnumActionType.Move Then
                             gStatus = "frmMain.SubRedo2 directory.exists Origpath"
                             clsFTPWebDav.RenameFile(clsRedo.ftpPropsOrig, ftpPropsTo)
                             clsTV.RemoveNodeByKey(clsRedo.ftpPropsOrig.Credentials.UserName & "@" & clsRedo.ftpPropsOrig.FullUri.ToString, False)
                             If Listview.ShowSubFolders Then Listview.RemoveByKey(clsRedo.ftpPropsOrig.Credentials.UserName & "@" & clsRedo.ftpPropsOrig.FullUri.ToString)
 
                             AddToUndo(clsRedo.ftpPropsOrig, ftpPropsTo, clsRedo.Action, clsRedo.ActionType, Nothing, Nothing, parent, False, Nothing, "")
-                        ElseIf ext IsNot Nothing AndAlso clsRedo.ActionType = clsUndo.EnumActionType.MoveList Then
+                        ElseIf ext IsNot Nothing AndAlso clsRedo.ActionType = clsUndo.EnumActionType.Move Then
 
                             ' Moves go through the WebDAV client only. For FTP this throws, which
                             ' ends in HandleError with nothing changed.
@@ -155,14 +155,14 @@ Partial Public Class frmMain
 
                         Else
                             ' Reached when the original path does not exist or the action is
-                            ' DeletedFile. The undo entry is then written later by
+                            ' Rename. The undo entry is then written later by
                             ' AddToUndoIfNoOrig, once the back path has been checked.
                             blnNoOrig = True
                         End If
                         If clsRedo.ftpPropsBak Is Nothing Then
                         Else
                             Dim exists As clsFTPWebDav.ExtFileInfo = clsFTPWebDav.FileExistsExt(clsRedo.ftpPropsBak, "")
-                            If exists IsNot Nothing AndAlso exists.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.AsFile Then
+                            If exists IsNot Nothing AndAlso exists.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.File Then
                                 gStatus = "frmMain.SubRedo2 File.exists BakPath"
                                 ftpProps = clsRedo.ftpPropsBak
                                 ' Records an entry only if no earlier branch did, so the same step
@@ -181,7 +181,7 @@ Partial Public Class frmMain
                                 ' Open files on the back path are closed before it is renamed.
                                 RaiseCloseAllOpenFiles(Me, clsRedo.ftpPropsBak.Credentials.UserName & "@" & clsRedo.ftpPropsBak.FullUri.ToString)
                                 clsFTPWebDav.RenameFile(clsRedo.ftpPropsBak, clsRedo.ftpPropsOrig)
-                                If clsRedo.ActionType = clsUndo.EnumActionType.DeletedFile Then
+                                If clsRedo.ActionType = clsUndo.EnumActionType.Rename Then
                                     ' After a delete, the list still holds the item under its back
                                     ' key. It is removed here and reinserted under the original
                                     ' key.
@@ -206,18 +206,18 @@ Partial Public Class frmMain
                                 gStatus = "frmMain.SubRedo2 Rename directory"
                                 AddToUndoIfNoOrig(blnNoOrig, clsRedo, parent)
                                 clsFTPWebDav.RenameFile(clsRedo.ftpPropsBak, clsRedo.ftpPropsOrig)
-                                If clsRedo.ActionType = clsUndo.EnumActionType.DeletedFile Then
+                                If clsRedo.ActionType = clsUndo.EnumActionType.Rename Then
 
                                     clsTV.RemoveNodeByKey(clsRedo.ftpPropsBak.Credentials.UserName & "@" & clsRedo.ftpPropsBak.FullUri.ToString, False)
                                 End If
                                 clsTV.InsertFTPDir(clsRedo.ftpPropsOrig, True)
                                 If Listview.ShowSubFolders Then
 
-                                    If clsRedo.ActionType = clsUndo.EnumActionType.DeletedFile Then Listview.RemoveByKey(clsRedo.ftpPropsBak.Credentials.UserName & "@" & clsRedo.ftpPropsBak.FullUri.ToString)
+                                    If clsRedo.ActionType = clsUndo.EnumActionType.Rename Then Listview.RemoveByKey(clsRedo.ftpPropsBak.Credentials.UserName & "@" & clsRedo.ftpPropsBak.FullUri.ToString)
                                     Listview.InsertLVItem(clsRedo.ftpPropsOrig, False, True, False, Nothing, Nothing, False, False)
                                     Listview.OnScrollFinished(False)
                                 End If
-                            ElseIf clsRedo.ActionType = clsUndo.EnumActionType.DeletedFile Then
+                            ElseIf clsRedo.ActionType = clsUndo.EnumActionType.Rename Then
                                 CheckIfLVItemExists(clsRedo)
                                 AddToUndo(clsRedo.ftpPropsBak, clsRedo.ftpPropsOrig, clsRedo.Action, clsRedo.ActionType, clsRedo.SelLVItem, Listview.SelImagePath, parent, False, Nothing, clsRedo.OldName)
                                 If Not clsRedo.SelLVItem Is Nothing AndAlso clsRedo.SelLVItem.Name = clsRedo.ftpPropsBak.Credentials.UserName & "@" & clsRedo.ftpPropsBak.FullUri.ToString Then
@@ -238,7 +238,7 @@ Partial Public Class frmMain
                     End If
                 Else
                     gStatus = "frmMain.SubRedo2 SetLVItemToLastImage"
-                    If clsRedo.ActionType = clsUndo.EnumActionType.AddFile Then
+                    If clsRedo.ActionType = clsUndo.EnumActionType.Create Then
                         Listview.DeleteLVItemAndAddToUndo(clsRedo.SelLVItem, parent)
                         _frmViewer.Index = _frmViewer.Index
                     Else
@@ -279,7 +279,7 @@ Partial Public Class frmMain
             Else
                 img = Nothing
             End If
-            If clsRedo.ActionType = clsUndo.EnumActionType.DeletedFile Then
+            If clsRedo.ActionType = clsUndo.EnumActionType.Rename Then
                 If clsRedo.ftpProps Is Nothing Then
                     AddToUndo(clsRedo.BakPath, clsRedo.OrigPath, clsRedo.Action, clsRedo.ActionType, Listview.SelLVItem, Listview.SelImagePath, Parent, False, img, clsRedo.OldName)
                 Else

@@ -102,6 +102,55 @@ Partial Public Class frmMain
         End If
     End Sub
 
+    ''' <summary>
+    ''' Lets the user pick a program and adds it as an "open with" entry. Its item name is the
+    ''' settings key under PhotoPrinter/RegApps, which InitRegApps reads back at the next start.
+    ''' </summary>
+    Friend Sub mnuAddApplication_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuAddApplication.Click
+        cdlg1.FileName = ""
+        cdlg1.Filter = GetLang("AppFilter", "Programme (*.exe)|*.exe|Alle Dateien (*.*)|*.*", Me)
+        If cdlg1.ShowDialog(Me) = DialogResult.OK Then
+            Dim strAppKey As String = "mnuOpenWithApp" & Now.Ticks
+            AddOpenWithApp(strAppKey, cdlg1.FileName)
+            SaveSetting("PhotoPrinter", "RegApps", strAppKey, cdlg1.FileName)
+        End If
+    End Sub
+
+    Private Sub InitRegApps()
+        Dim doc As New Xml.XmlDocument
+        If Not File.Exists(gPhotoPrinterSettingsPath) Then Exit Sub
+        doc.Load(gPhotoPrinterSettingsPath)
+        Dim section As Xml.XmlNode = doc.SelectSingleNode("root/PhotoPrinter/RegApps")
+        If section Is Nothing Then Exit Sub
+        For Each app As Xml.XmlNode In section.ChildNodes
+            AddOpenWithApp(app.Name, app.InnerText)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Adds the program under the same key to this form's and the viewer's Open With menus, each
+    ''' with an auto-start and a delete entry.
+    ''' </summary>
+    Private Sub AddOpenWithApp(ByVal strAppKey As String, ByVal strApp As String)
+        Dim mnu As New ToolStripMenuItem(Path.GetFileNameWithoutExtension(strApp))
+        mnu.Name = strAppKey
+        mnu.Tag = strApp
+        AddHandler mnu.Click, AddressOf mnuOpenWithApp_Click
+        AddHandler mnu.MouseDown, AddressOf mnuOpenWithApp_MouseDown
+        mnu.DropDownItems.Add(mnuOpenWithDefaultAutoStart.Text, Nothing, AddressOf mnuOpenWithAutoStart_Click)
+        mnu.DropDownItems.Add(GetLang("Delete", "löschen", Me), Nothing, AddressOf mnuOpenWithAppDelete_Click)
+        mnuOpenWith.DropDownItems.Add(mnu)
+
+        Dim mnuV As New ToolStripMenuItem(mnu.Text)
+        mnuV.Name = strAppKey
+        mnuV.Tag = strApp
+        AddHandler mnuV.Click, AddressOf mnuOpenWithApp_Click
+        AddHandler mnuV.MouseDown, AddressOf _frmViewer.mnuOpenWithApp_MouseDown
+        mnuV.DropDownItems.Add(mnuOpenWithDefaultAutoStart.Text, Nothing, AddressOf _frmViewer.mnuOpenWithAutoStart_Click)
+        mnuV.DropDownItems.Add(GetLang("Delete", "löschen", Me), Nothing, AddressOf mnuOpenWithAppDelete_Click)
+        _frmViewer.mnuOpenWith.DropDownItems.Add(mnuV)
+    End Sub
+
     Friend Sub mnuAutoRotate_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuAutoRotate.Click
         Dim lstLVItem As Windows.Forms.ListViewItem
         Dim MyStatus As String

@@ -35,6 +35,9 @@ Partial Public Class frmMain
     ''' </summary>
     Private WithEvents Tw As New TWAIN.TwainLib.Twain(New TWAIN.TwainLib.WinFormsWindowMessageHook(Me))
 
+    Private Const ClassName As String = "frmMain"
+    Private WithEvents _WIADev As WIA.DeviceManager
+
 
 #Region "WIA"
     Private ReadOnly Property WIADev() As WIA.DeviceManager

@@ -57,6 +57,10 @@ Public Class frmPrintPreview
         PPC.Columns = CInt(nudColumns.Value)
     End Sub
 
+    Private Sub nudRows_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles nudRows.ValueChanged
+        PPC.Rows = CInt(nudRows.Value)
+    End Sub
+
     Private Sub btnPgLeft_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPgLeft.Click
         If PPC.StartPage > 0 Then
             PPC.StartPage -= 1

@@ -24,8 +24,8 @@ Public Class frmResizePictures
         ' A non-empty language is stored globally before the form texts are loaded.
         If Language <> "" Then ClsGlobal.Language(True) = Language
         ClsGlobal.InitLang(Me)
-        ' An empty language gives "BrabeTro.chm". "English" gives "BrabeTroEnglish.chm".
-        Me.Help.HelpNamespace = "BrabeTro" & If(Language = "Deutsch", "", Language & ".") & "chm"
+        ' "Deutsch" gives "BrabeTro.chm". "English" gives "BrabeTroEnglish.chm".
+        Me.Help.HelpNamespace = "BrabeTro" & If(ClsGlobal.Language = "Deutsch", ".", ClsGlobal.Language & ".") & "chm"
     End Sub
 
     Private Sub Me_HelpRequested(ByVal sender As Object, ByVal hlpevent As System.Windows.Forms.HelpEventArgs) Handles Me.HelpRequested
@@ -170,6 +170,7 @@ Public Class frmResizePictures
                         For i As Integer = 0 To LVItems.Count - 1
                             ClsGlobal.gStatus = "frmResizePictures.ResizeImages Resizing " & LVItems.Item(i).Name
                             ClsGlobal.gStatusProgressbar.Value = i
+                            blnNoImgDispose = False : blnImageCreated = False
                             ext = Path.GetExtension(LVItems.Item(i).Name)
                             If IO.File.Exists(LVItems.Item(i).Name) Then
                                 If ext <> "" AndAlso ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm.".IndexOf(ext.ToLower & ".") <> -1 Then
@@ -216,14 +217,14 @@ Public Class frmResizePictures
                                                 intAction = clsUndo.EnumActionType.Resize
                                                 psPath = IO.Path.Combine(txtFolder.Text, IO.Path.GetFileName(LVItems.Item(i).Name))
                                                 If File.Exists(psPath) Then
-                                                    ' A YesAlways or NoAlways answer is kept in res and
+                                                    ' An alwaysyes or alwaysno answer is kept in res and
                                                     ' not asked again. res also goes ByRef into
                                                     ' ResizeFolder, so the answer holds across folders.
-                                                    If res <> dlgYesNoAlways.enumYesNoAlways.YesAlways AndAlso res <> dlgYesNoAlways.enumYesNoAlways.NoAlways Then
+                                                    If res <> dlgYesNoAlways.enumYesNoAlways.alwaysyes AndAlso res <> dlgYesNoAlways.enumYesNoAlways.alwaysno Then
                                                         If dlg Is Nothing Then dlg = New dlgYesNoAlways
                                                         res = dlg.Alert(String.Format(ClsGlobal.GetLang("Overwrite", "Soll ich die Datei {0} überschreiben?", "general"), psPath))
                                                     End If
-                                                    If res = dlgYesNoAlways.enumYesNoAlways.Yes Or res = dlgYesNoAlways.enumYesNoAlways.YesAlways Then
+                                                    If res = dlgYesNoAlways.enumYesNoAlways.Yes Or res = dlgYesNoAlways.enumYesNoAlways.alwaysyes Then
                                                         ' The existing target is renamed to a backup name,
                                                         ' not deleted. The backup path goes to the undo
                                                         ' entry.
@@ -346,11 +347,11 @@ Public Class frmResizePictures
                                         psPath = IO.Path.Combine(txtFolder.Text, IO.Path.GetFileName(strSource))
 
                                         If File.Exists(psPath) Then
-                                            If res <> dlgYesNoAlways.enumYesNoAlways.YesAlways AndAlso res <> dlgYesNoAlways.enumYesNoAlways.NoAlways Then
+                                            If res <> dlgYesNoAlways.enumYesNoAlways.alwaysyes AndAlso res <> dlgYesNoAlways.enumYesNoAlways.alwaysno Then
                                                 If dlg Is Nothing Then dlg = New dlgYesNoAlways
                                                 res = dlg.Alert(String.Format(ClsGlobal.GetLang("Overwrite", "Soll ich die Datei {0} überschreiben?", "general"), psPath))
                                             End If
-                                            If res = dlgYesNoAlways.enumYesNoAlways.Yes Or res = dlgYesNoAlways.enumYesNoAlways.YesAlways Then
+                                            If res = dlgYesNoAlways.enumYesNoAlways.Yes Or res = dlgYesNoAlways.enumYesNoAlways.alwaysyes Then
                                                 PicturePath = ClsGlobal.GetBackPath(psPath)
                                                 Try
                                                     ClsGlobal.gStatus = "frmResizePictures.ResizeImages Renaming File " & psPath & " to: " & PicturePath
@@ -369,11 +370,11 @@ Public Class frmResizePictures
                                         strAction = ClsGlobal.GetLang("ResizeNewName", "Verkleinern", Me)
                                         intAction = clsUndo.EnumActionType.Resize
                                         If File.Exists(psPath) Then
-                                            If res <> dlgYesNoAlways.enumYesNoAlways.YesAlways AndAlso res <> dlgYesNoAlways.enumYesNoAlways.NoAlways Then
+                                            If res <> dlgYesNoAlways.enumYesNoAlways.alwaysyes AndAlso res <> dlgYesNoAlways.enumYesNoAlways.alwaysno Then
                                                 If dlg Is Nothing Then dlg = New dlgYesNoAlways
                                                 res = dlg.Alert(String.Format(ClsGlobal.GetLang("Overwrite", "Soll ich die Datei {0} überschreiben?", "general"), psPath))
                                             End If
-                                            If res = dlgYesNoAlways.enumYesNoAlways.Yes Or res = dlgYesNoAlways.enumYesNoAlways.YesAlways Then
+                                            If res = dlgYesNoAlways.enumYesNoAlways.Yes Or res = dlgYesNoAlways.enumYesNoAlways.alwaysyes Then
                                                 PicturePath = ClsGlobal.GetBackPath(psPath)
                                                 Try
                                                     ClsGlobal.gStatus = "frmResizePictures.ResizeImages Renaming File " & psPath & " to: " & PicturePath
@@ -399,7 +400,10 @@ Public Class frmResizePictures
 
                                             If optClipboard.Checked Then
                                                 If LVItems.Count > 1 Then
-                                                    Images(i) = Image.FromFile(psPath)
+                                                    ' A copy is kept, so the temporary file is not locked when it is deleted.
+                                                    Using tmpImg As Image = Image.FromFile(psPath)
+                                                        Images(i) = New Bitmap(tmpImg)
+                                                    End Using
                                                     If i = LVItems.Count - 1 Then
                                                         Dim tmp As New Bitmap(_size, _size)
                                                         clsGrafics.DrawImagesToCanvas(Images, tmp)
@@ -509,7 +513,7 @@ Public Class frmResizePictures
                         ' from the resize group.
                         If Not ClsGlobal.DirectoryExists(NewDir) Then
                             strAction = ClsGlobal.GetLang("CreateFolder", "Ordner erstellen", Me)
-                            intAction = clsUndo.EnumActionType.CreateFolder
+                            intAction = clsUndo.EnumActionType.Create
                             IO.Directory.CreateDirectory(NewDir)
                             ClsGlobal.AddToUndo(NewDir, "", strAction, intAction, Nothing, Nothing, Nothing)
                         End If
@@ -517,11 +521,11 @@ Public Class frmResizePictures
                         intAction = clsUndo.EnumActionType.Resize
                         SavePath = IO.Path.Combine(NewDir, IO.Path.GetFileName(Files(i)))
                         If File.Exists(SavePath) Then
-                            If res <> dlgYesNoAlways.enumYesNoAlways.YesAlways AndAlso res <> dlgYesNoAlways.enumYesNoAlways.NoAlways Then
+                            If res <> dlgYesNoAlways.enumYesNoAlways.alwaysyes AndAlso res <> dlgYesNoAlways.enumYesNoAlways.alwaysno Then
                                 If dlg Is Nothing Then dlg = New dlgYesNoAlways
                                 res = dlg.Alert(String.Format(ClsGlobal.GetLang("Overwrite", "Soll ich die Datei {0} überschreiben?", "general"), SavePath))
                             End If
-                            If res = dlgYesNoAlways.enumYesNoAlways.Yes OrElse res = dlgYesNoAlways.enumYesNoAlways.YesAlways Then
+                            If res = dlgYesNoAlways.enumYesNoAlways.Yes OrElse res = dlgYesNoAlways.enumYesNoAlways.alwaysyes Then
                                 BackPath = ClsGlobal.GetBackPath(SavePath)
                                 Try
                                     ClsGlobal.gStatus = "frmResizePictures.ResizeFolder Renaming File " & SavePath & " to: " & BackPath
@@ -592,13 +596,15 @@ Public Class frmResizePictures
                     ElseIf optFolder.Checked Then
                         strAction = ClsGlobal.GetLang("ResizeNewFolderName", "Verkleinern in Ordner", Me)
                         intAction = clsUndo.EnumActionType.Resize
-                        SavePath = IO.Path.Combine(txtFolder.Text, IO.Path.GetFileName(SourcePath))
+                        ' Mirrored below the target folder like the pictures above.
+                        SavePath = IO.Path.Combine(IO.Path.Combine(txtFolder.Text, IO.Path.GetDirectoryName(Files(i)).Substring(RootDir.Length + 1)), IO.Path.GetFileName(SourcePath))
+                        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(SavePath))
                         If File.Exists(SavePath) Then
-                            If res <> dlgYesNoAlways.enumYesNoAlways.YesAlways AndAlso res <> dlgYesNoAlways.enumYesNoAlways.NoAlways Then
+                            If res <> dlgYesNoAlways.enumYesNoAlways.alwaysyes AndAlso res <> dlgYesNoAlways.enumYesNoAlways.alwaysno Then
                                 If dlg Is Nothing Then dlg = New dlgYesNoAlways
                                 res = dlg.Alert(String.Format(ClsGlobal.GetLang("Overwrite", "Soll ich die Datei {0} überschreiben?", "general"), SavePath))
                             End If
-                            If res = dlgYesNoAlways.enumYesNoAlways.Yes Or res = dlgYesNoAlways.enumYesNoAlways.YesAlways Then
+                            If res = dlgYesNoAlways.enumYesNoAlways.Yes Or res = dlgYesNoAlways.enumYesNoAlways.alwaysyes Then
                                 BackPath = ClsGlobal.GetBackPath(SavePath)
                                 Try
                                     ClsGlobal.gStatus = "frmResizePictures.ResizeFolder Renaming File " & SavePath & " to: " & BackPath
@@ -617,11 +623,11 @@ Public Class frmResizePictures
                         strAction = ClsGlobal.GetLang("ResizeNewName", "Verkleinern", Me)
                         intAction = clsUndo.EnumActionType.Resize
                         If File.Exists(SavePath) Then
-                            If res <> dlgYesNoAlways.enumYesNoAlways.YesAlways AndAlso res <> dlgYesNoAlways.enumYesNoAlways.NoAlways Then
+                            If res <> dlgYesNoAlways.enumYesNoAlways.alwaysyes AndAlso res <> dlgYesNoAlways.enumYesNoAlways.alwaysno Then
                                 If dlg Is Nothing Then dlg = New dlgYesNoAlways
                                 res = dlg.Alert(String.Format(ClsGlobal.GetLang("Overwrite", "Soll ich die Datei {0} überschreiben?", "general"), SavePath))
                             End If
-                            If res = dlgYesNoAlways.enumYesNoAlways.Yes Or res = dlgYesNoAlways.enumYesNoAlways.YesAlways Then
+                            If res = dlgYesNoAlways.enumYesNoAlways.Yes Or res = dlgYesNoAlways.enumYesNoAlways.alwaysyes Then
                                 BackPath = ClsGlobal.GetBackPath(SavePath)
                                 Try
                                     ClsGlobal.gStatus = "frmResizePictures.ResizeFolder Renaming File " & SavePath & " to: " & BackPath

@@ -158,6 +158,7 @@ Public Class frmSendPictures
                         ElseIf IO.Path.GetExtension(LVItems(sCount).Name).ToLower = clsGrafics.RawExtension Then
                             fn = clsGrafics.GetJPGFromRaw(LVItems(sCount).Name, _size, "")
                             arrPicture(sCount) = fn
+                            tmpfiles.Add(fn) : isTmp = True
                         End If
                     Else
                         arrPicture(sCount) = LVItems(sCount).Name

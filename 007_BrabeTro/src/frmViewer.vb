@@ -33,14 +33,15 @@ Public Class frmViewer
             Return _SlideShowTimerMS
         End Get
         Set(ByVal value As Integer)
-            ' Accepts 1 to 99999 ms; any other value throws ApplicationException.
-            If value > 0 And value < 100000 Then
+            ' Accepts 1 to 100000 ms, the range of the free value; any other value throws
+            ' ApplicationException.
+            If value > 0 And value <= 100000 Then
                 UnCheckSlideShowMenus()
                 _SlideShowTimerMS = value
                 TimerSlideShow.Interval = value
-                ' Menu items are found by whole seconds. 500 ms looks up "mnuSlideShowSecs0", the
-                ' 0,5 item, and 2500 ms checks the 2-second item.
-                Dim itm As ToolStripItem = mnuSlideShow.DropDownItems("mnuSlideShowSecs" & CStr(Int(value / 1000)))
+                ' Menu items are named by their seconds; 500 ms is "mnuSlideShowSecs0", the 0,5
+                ' item. Other values, such as 2500 ms, have no item and are shown as free value.
+                Dim itm As ToolStripItem = mnuSlideShow.DropDownItems("mnuSlideShowSecs" & If(value = 500, "0", CStr(value / 1000)))
                 If itm IsNot Nothing Then
                     CType(itm, System.Windows.Forms.ToolStripMenuItem).Checked = True
                 Else
@@ -224,6 +225,7 @@ Public Class frmViewer
 
     Friend Sub GetImage(ByVal path As String, Optional ByRef LVItem As ListViewItem = Nothing, Optional ByVal ftpProps As LibBrabeTro.clsFTPWebDav.FTPProps = Nothing)
         gStatus = "frmViewer.GetImage Start"
+        If String.IsNullOrEmpty(path) Then Exit Sub
         Dim arrLVItem() As String
         arrLVItem = path.Split("@"c)
         Dim FileName As String = arrLVItem(0)
@@ -499,7 +501,7 @@ Public Class frmViewer
                 ' result is used and the backup stays in the same folder. The undo entry keeps
                 ' both paths so the rename can be reversed.
                 My.Computer.FileSystem.RenameFile(path, System.IO.Path.GetFileName(NewPath))
-                AddToUndo(path, NewPath, GetLang("Delete", "Löschen", "general"), clsUndo.EnumActionType.DeleteItem, _SelLVItem, _SelLVItem.Name, Nothing, False, Nothing, "")
+                AddToUndo(path, NewPath, GetLang("Delete", "Löschen", "general"), clsUndo.EnumActionType.Delete, _SelLVItem, _SelLVItem.Name, Nothing, False, Nothing, "")
                 ClsGlobal.DoEvents(0)
                 ' Assigning the same index reloads whatever item now sits at that position. With a
                 ' step of 0, non-pictures there are skipped forward.
@@ -719,7 +721,7 @@ Public Class frmViewer
                     Dim Props As LibBrabeTro.LVItemProps = DirectCast(_SelLVItem.Tag, LibBrabeTro.LVItemProps)
                     ' The undo entry is recorded before the props are replaced and holds the
                     ' previous Props.Img, which is Nothing for the first change.
-                    AddToUndo(Props.Path, "", GetLang("Crop", "Zuschneiden", Me), clsUndo.EnumActionType.ChangeImage, _SelLVItem, Props.Path, Nothing, False, Props.Img, "")
+                    AddToUndo(Props.Path, "", GetLang("Crop", "Zuschneiden", Me), clsUndo.EnumActionType.Crop, _SelLVItem, Props.Path, Nothing, False, Props.Img, "")
                     clsGrafics.SetLVItemProps(_SelLVItem, _SelectedImage, _SelectedImage.Size, 0, Nothing, -1, False, False)
                     UcpB.Image = _SelectedImage
                     btnZoom_Click(sender, e)
@@ -742,7 +744,7 @@ Public Class frmViewer
             If (FileUri.Scheme = System.Uri.UriSchemeFile AndAlso File.Exists(_SelLVItem.Name)) OrElse ((FileUri.Scheme <> System.Uri.UriSchemeFile) AndAlso clsFTPWebDav.FileExists(DirectCast(_SelLVItem, prjFTP.clsPictureFTPListview.FTPLVItem).FTPProps, "")) Then
                 Dim img As Image = DirectCast(_SelLVItem.Tag, LibBrabeTro.LVItemProps).Img
                 If img IsNot Nothing Then
-                    AddToUndo(_SelLVItem.Name, "", GetLang("RemoveChanges", "Änderungen verwerfen", Me), clsUndo.EnumActionType.RemoveImageChanges, _SelLVItem, _SelLVItem.Name, Nothing, False, img, "")
+                    AddToUndo(_SelLVItem.Name, "", GetLang("RemoveChanges", "Änderungen verwerfen", Me), clsUndo.EnumActionType.Edit, _SelLVItem, _SelLVItem.Name, Nothing, False, img, "")
                     ' Clearing Img drops the pending change; GetImage then shows the file again.
                     clsGrafics.SetLVItemProps(_SelLVItem, Nothing, New Size(0, 0), 0, _SelLVItem.Name, -1, False, False)
                     If _frmMain.Listview.colUnsavedItems.Contains(_SelLVItem.Name) Then
@@ -798,7 +800,7 @@ Public Class frmViewer
     End Sub
 
     Private Sub mnuAutoRotate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuAutoRotate.Click
-        clsGrafics.AutoRotate(_SelLVItem.Name, _SelLVItem, _frmMain.Listview.SelImagePath, UcpB.Stream)
+        AutoRotate(_SelLVItem.Name, _SelLVItem, _frmMain.Listview.SelImagePath, UcpB.Stream)
     End Sub
 
     Private Sub UcpB_SelectionReset(ByVal Sender As Object, ByVal e As System.EventArgs) Handles UcpB.SelectionReset
@@ -1069,11 +1071,12 @@ Public Class frmViewer
     End Sub
     Private Sub mnuSlideShowSecsFree_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuSlideShowSecsFree.Click
         Dim sb As String = InputBox(GetLang("PauseSecs", "Pause in Sekunden?", Me), GetLang("SlideShow", "Dia Show", Me), "100")
-        ' An empty answer from Cancel, or any text that is not a number, makes CDbl throw before
-        ' the range check.
-        Dim Value As Integer = CInt(CDbl(sb) * 1000)
-        ' The limit here is 100000 inclusive, one more than the SlideShowTimerMS setter allows.
-        ' The default answer "100" gives 100000 ms and passes.
+        ' Cancel in the InputBox returns an empty string.
+        If String.IsNullOrEmpty(sb) Then Exit Sub
+        Dim Value As Integer = 0
+        ' Only 0 < seconds <= 100 is accepted. Text that is not a number leaves Value at 0 and
+        ' shows the invalid value message. The default answer "100" gives 100000 ms.
+        If IsNumeric(sb) AndAlso CDbl(sb) > 0 AndAlso CDbl(sb) <= 100 Then Value = CInt(CDbl(sb) * 1000)
         If Value > 0 AndAlso Value <= 100000 Then
             TimerSlideShow.Interval = CInt(Value)
             UnCheckSlideShowMenus()
@@ -1116,7 +1119,7 @@ Public Class frmViewer
         Dim editedImage As Image = UcpB.Edit()
         If editedImage IsNot Nothing AndAlso _SelLVItem IsNot Nothing Then
             Dim Props As LibBrabeTro.LVItemProps = DirectCast(_SelLVItem.Tag, LibBrabeTro.LVItemProps)
-            AddToUndo(Props.Path, "", GetLang("Edit", "Bildbearbeitung", Me), clsUndo.EnumActionType.RemoveImageChanges, _SelLVItem, Props.Path, Nothing, False, Props.Img, "")
+            AddToUndo(Props.Path, "", GetLang("Edit", "Bildbearbeitung", Me), clsUndo.EnumActionType.Edit, _SelLVItem, Props.Path, Nothing, False, Props.Img, "")
             UcpB.Image = editedImage
             clsGrafics.SetLVItemProps(_SelLVItem, editedImage, editedImage.Size, 0, Nothing, -1, False, False)
             btnZoom_Click(sender, e)
