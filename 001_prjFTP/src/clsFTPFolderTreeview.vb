@@ -544,7 +544,7 @@ Public Class clsFTPFolderTreeview
                     Dim User = axFTP.Credentials.UserName
                     FTPServerEntry = User & "_" & axFTP.ServerUri.ToString.Replace(strFTP, "").Replace("/", "")
                     strFTP = axFTP.FullUri.ToString()
-                    FTPServerEntry = "Server" & FTPServerEntry
+                    FTPServerEntry = "Server" & clsXML.CreateXMLKey(FTPServerEntry)
 
                     Dim strBORG As String = FTPServerEntry
                     Dim Counter As Integer = 2
@@ -926,7 +926,7 @@ Public Class clsFTPFolderTreeview
                     If clsFTPWebDav.MakeDir(current.FullUri, strDir, current.Credentials, current.Passive) Then
                         InitFTPSubDir(SelectedNode, Nothing)
                         DC.extFileInfo = clsFTPWebDav.FileExistsExt(DC, "")
-                        lvFTP.InsertLVItem(DC, False, True, False, Nothing, Nothing, False, False)
+                        lvFTP.InsertLVItem(DC, False, True, False, Nothing, Nothing, True, False)
                         ClsGlobal.AddToUndo(DC, Nothing, ClsGlobal.GetLang("Create", "Erstellen", "general"), clsUndo.EnumActionType.Create, Nothing, Nothing, Nothing, False, Nothing, "")
                     End If
                 Else
@@ -983,7 +983,7 @@ Public Class clsFTPFolderTreeview
                 Dim User = ftp.Credentials.UserName
                 FTPServerEntry = User & "_" & ftp.ServerUri.ToString.Replace(FtpServerAdress, "").Replace("/", "")
                 FtpServerAdress = ftp.FullUri.ToString()
-                FTPServerEntry = "Server" & FTPServerEntry
+                FTPServerEntry = "Server" & clsXML.CreateXMLKey(FTPServerEntry)
                 Dim strBORG As String = FTPServerEntry
                 Dim Counter As Integer = 2
                 Do While ClsGlobal.GetSetting("PhotoPrinter", FTPServerEntry, "Address", "", "") <> ""

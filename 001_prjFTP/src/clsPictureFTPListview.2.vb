@@ -178,11 +178,11 @@ FTPUril.Scheme <> Uri.UriSchemeHttps Then
                                 OldFTPProps.extFileInfo = FileExistsExt(OldFTPProps)
                                 blnSaved = True
                                 strRet = strFileName
-                                If _colUnsavedItems.Contains(strFileName) Then
+                                If _colUnsavedItems.Contains(OldFTPProps.Credentials.UserName & "@" & strFileName) Then
                                     gStatus = "clsPictureFTPListview.SaveLVItem Remove OldName From Unsaved " & strFileName
-                                    _colUnsavedItems.Remove(strFileName)
+                                    _colUnsavedItems.Remove(OldFTPProps.Credentials.UserName & "@" & strFileName)
                                     LVItem.BackColor = Drawing.Color.White
-                                    RemoveByKey(strFileName)
+                                    RemoveByKey(OldFTPProps.Credentials.UserName & "@" & strFileName)
                                 Else : gStatus = "clsPictureFTPListview.SaveLVItemUnsavedItem " & strFileName & " not found!"
                                     gLog.WriteEntry(gStatus)
                                 End If
@@ -196,7 +196,7 @@ FTPUril.Scheme <> Uri.UriSchemeHttps Then
                                 ' The in-memory image is dropped only when it was saved under
                                 ' the item's own name. Saved under another name, the item
                                 ' keeps its unsaved image.
-                                If LVItem.Name = strFileName Then
+                                If LVItem.Name = OldFTPProps.Credentials.UserName & "@" & strFileName Then
                                     LVitemTagProps.Img = Nothing
                                 End If
                             ElseIf strFileName <> LVItem.Name Then 'file

@@ -1112,7 +1112,7 @@ Public Class clsFTPWebDav
                         With CType(ftpResp, HttpWebResponse)
                             gStatus = "clsFTPWebDav.Copy ExitMessage: StatusDescription:" & .StatusDescription & " StatusCode" & [Enum].GetName(GetType(HttpStatusCode), .StatusCode)
 
-                            If .StatusCode = HttpStatusCode.OK OrElse .StatusCode = HttpStatusCode.Created Then
+                            If .StatusCode = HttpStatusCode.OK OrElse .StatusCode = HttpStatusCode.Created OrElse .StatusCode = HttpStatusCode.NoContent Then
                                 Return True
                             Else
                                 MsgBox(.StatusDescription)
