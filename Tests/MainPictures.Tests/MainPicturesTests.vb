@@ -1,0 +1,306 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Drawing.Imaging
+Imports System.Drawing.Printing
+
+''' <summary>
+''' The picture, print, open-with and mail jobs of the main window, started once as My.Application starts it
+''' (licence accepted through its dialog), on made-up pictures under Xvfb. Each modal window that a job shows
+''' is answered by Answer (a test sets it), else by its Yes or OK button.
+''' </summary>
+Public Class MainPicturesTests
+    Implements IDisposable, IClassFixture(Of EndOfRun)
+
+    Private Const Flags As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static
+    Private Shared _main As BrabeTro.frmMain
+    Private Shared Answer As Func(Of Form, Boolean)
+    Private Shared Shown As New List(Of String)
+    Private ReadOnly Dir As String = Path.Combine(Path.GetDirectoryName(GetType(MainPicturesTests).Assembly.Location), "mpt" & Guid.NewGuid().ToString("N"))
+
+    Public Sub New()
+        Directory.CreateDirectory(Dir)
+        Answer = Nothing
+        Shown.Clear()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ' The folder stays: the program watches it, and a deleted watched folder is not a job here.
+        Answer = Nothing
+    End Sub
+
+#Region "Helpers"
+    Private Shared Function Mb(ByVal o As Object, ByVal name As String) As Object
+        Dim t As Type = If(TypeOf o Is Type, CType(o, Type), o.GetType)
+        Dim inst As Object = If(TypeOf o Is Type, Nothing, o)
+        Dim p As PropertyInfo = t.GetProperty(name, Flags)
+        If p IsNot Nothing Then Return p.GetValue(inst, Nothing)
+        Return t.GetField(name, Flags).GetValue(inst)
+    End Function
+
+    Private Shared Sub SetMb(ByVal o As Object, ByVal name As String, ByVal value As Object)
+        o.GetType.GetField(name, Flags).SetValue(o, value)
+    End Sub
+
+    Private Shared Function Run(ByVal o As Object, ByVal name As String, ParamArray args() As Object) As Object
+        Return o.GetType.GetMethod(name, Flags).Invoke(o, args)
+    End Function
+
+    Private Shared Sub Click(ByVal o As Object, ByVal name As String)
+        Run(o, name, o, EventArgs.Empty)
+    End Sub
+
+    Private Shared Sub Pump(ByVal ms As Integer)
+        Dim t As Date = Now.AddMilliseconds(ms)
+        Do While Now < t
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+    End Sub
+
+    Private Shared Sub AnswerDialogs(ByVal sender As Object, ByVal e As EventArgs)
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray
+            If f Is _main OrElse Not f.Modal OrElse Not f.Visible Then Continue For
+            Shown.Add(f.GetType.Name & ":" & f.Text)
+            If Answer IsNot Nothing AndAlso Answer(f) Then Continue For
+            Dim b As Button = If(If(FindButton(f, DialogResult.Yes), FindButton(f, DialogResult.OK)), FindButton(f, DialogResult.None))
+            If b IsNot Nothing Then b.PerformClick() Else f.Close()
+        Next
+    End Sub
+
+    Private Shared Function FindButton(ByVal c As Control, ByVal r As DialogResult) As Button
+        For Each child As Control In c.Controls
+            If TypeOf child Is Button AndAlso If(r = DialogResult.None, {"Yes", "Ja", "OK"}.Contains(child.Text.Replace("&", "")), CType(child, Button).DialogResult = r) Then Return CType(child, Button)
+            Dim b As Button = FindButton(child, r)
+            If b IsNot Nothing Then Return b
+        Next
+        Return Nothing
+    End Function
+
+    Private Function MakeJpeg(ByVal name As String, ByVal w As Integer, ByVal h As Integer) As String
+        Dim f As String = Path.Combine(Dir, name)
+        Using b As New Bitmap(w, h)
+            Using g As Graphics = Graphics.FromImage(b)
+                g.Clear(Color.SteelBlue)
+                g.FillEllipse(Brushes.Red, 0, 0, w \ 2, h \ 2)
+            End Using
+            b.Save(f, ImageFormat.Jpeg)
+        End Using
+        Return f
+    End Function
+
+    Private Shared Function SizeOf(ByVal f As String) As Size
+        Using img As Image = Image.FromFile(f)
+            Return img.Size
+        End Using
+    End Function
+
+    ''' <summary>Starts the main window once, from a fresh settings file and catalogue.</summary>
+    Private Shared Function Main() As BrabeTro.frmMain
+        If _main IsNot Nothing Then Return _main
+        Dim appDir As String = Path.GetDirectoryName(GetType(BrabeTro.frmMain).Assembly.Location)
+        File.Delete(Path.Combine(appDir, "BrabeTroSettings.XML"))
+        File.Delete(Path.Combine(appDir, "Database", "PPSqlite.sqlite"))
+        Dim appType As Type = GetType(BrabeTro.frmMain).Assembly.GetType("BrabeTro.My.MyApplication")
+        Dim app As Object = Activator.CreateInstance(appType, True)
+        appType.GetMethod("OnCreateMainForm", Flags).Invoke(app, Nothing)
+        _main = CType(Mb(app, "MainForm"), BrabeTro.frmMain)
+        Dim answerTimer As New Timer With {.Interval = 300}
+        AddHandler answerTimer.Tick, AddressOf AnswerDialogs
+        answerTimer.Start()
+        _main.Show()
+        _main.Activate()
+        Dim t As Date = Now.AddSeconds(90)
+        Do Until _main.Initialized OrElse Now > t
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+        Return _main
+    End Function
+
+    ''' <summary>Shows Dir in the list, with the named items selected.</summary>
+    Private Function Folder(ParamArray selected() As String) As ListView
+        Dim frm As BrabeTro.frmMain = Main()
+        Dim lv As ListView = CType(Mb(frm, "Listview"), ListView)
+        Run(frm, "LoadListView", Dir)
+        Pump(1200)
+        lv.SelectedItems.Clear()
+        If selected.Length > 0 Then CType(lv, Object).SelImagePath = Path.Combine(Dir, selected(0))
+        For Each it As ListViewItem In lv.Items
+            it.Selected = selected.Contains(it.Text)
+        Next
+        Pump(300)
+        Return lv
+    End Function
+
+    Private Shared Function Env(ByVal name As String) As String
+        For Each l As String In File.ReadAllLines(If(Environment.GetEnvironmentVariable("BRABETRO_SERVERS_ENV"), "/tmp/brabetro-servers.env"))
+            If l.StartsWith(name & "=") Then Return l.Substring(name.Length + 1)
+        Next
+        Return Nothing
+    End Function
+#End Region
+
+#Region "Viewer"
+    <Fact>
+    Public Sub Viewer_NextPrevious_RotateRight_UndoRestoresFile()
+        Dim a As String = MakeJpeg("a.jpg", 60, 40)
+        MakeJpeg("b.jpg", 60, 40)
+        Folder("a.jpg")
+        Dim frm As BrabeTro.frmMain = Main()
+        Click(frm, "mnuStartViewer_Click")
+        Pump(500)
+        Dim v As Form = CType(Mb(frm, "_frmViewer"), Form)
+        Assert.True(v.Visible, CStr(CType(Mb(frm, "Listview"), Object).SelLVItem Is Nothing))
+        Assert.Equal(a, CStr(Mb(v, "PicPath")))
+        Click(v, "btnRight_Click")
+        Pump(300)
+        Assert.Equal(Path.Combine(Dir, "b.jpg"), CStr(Mb(v, "PicPath")))
+        Click(v, "btnLeft_Click")
+        Pump(300)
+        Assert.Equal(a, CStr(Mb(v, "PicPath")))
+
+        Undo.Clear()
+        Click(v, "mnuRotateRight_Click")
+        Pump(300)
+        Assert.Equal(New Size(40, 60), SizeOf(a))
+        Click(v, "UndoToolStripMenuItem_Click")
+        Pump(300)
+        Assert.Equal(New Size(60, 40), SizeOf(a))
+        v.Hide()
+    End Sub
+#End Region
+
+#Region "Resize, numbering, RAW"
+    <Fact>
+    Public Sub Resize_SelectedPicture_To640_WritesNewFile()
+        Dim a As String = MakeJpeg("a.jpg", 1280, 960)
+        Folder("a.jpg")
+        Answer = Function(f As Form)
+                     If TypeOf f Is BrabeTro.frmResizePictures Then
+                         CType(Mb(f, "rb640"), RadioButton).Checked = True
+                         CType(Mb(f, "optNewName"), RadioButton).Checked = True
+                     End If
+                     Return False
+                 End Function
+        Click(Main(), "mnuResize_Click")
+        Pump(500)
+        Dim made As String() = Directory.GetFiles(Dir, "*.jpg").Where(Function(x) x <> a).ToArray
+        Assert.True(made.Length = 1, String.Join("|", Shown))
+        Assert.Equal(New Size(640, 480), SizeOf(made(0)))
+        Assert.Equal(New Size(1280, 960), SizeOf(a))
+    End Sub
+
+    <Fact>
+    Public Sub ConvertRaw_RawProgramSetThroughSettingsForm_WritesJpeg()
+        Dim stubs As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(MainPicturesTests).Assembly.Location), "..", "..", "..", "..", ".."))
+        Dim raw As String = Path.Combine(Dir, "rb.dng")
+        File.Copy(Path.Combine(stubs, "Tests", "Stubs.Tests", "Data", "red-blue.dng"), raw)
+        Answer = Function(f As Form)
+                     If TypeOf f Is BrabeTro.frmSettings2 Then
+                         CType(Mb(f, "txtRAWProgram"), TextBox).Text = Path.Combine(stubs, "stubs", "ufraw-batch", "ufraw-batch")
+                         CType(Mb(f, "txtRAWExt"), TextBox).Text = ".dng"
+                         CType(Mb(f, "chkShowRaw"), CheckBox).Checked = True
+                     End If
+                     Return False
+                 End Function
+        Click(Main(), "mnuOptions_Click")
+        Folder("rb.dng")
+        Click(Main(), "mnuConvertRaw_Click")
+        Assert.True(File.Exists(Path.ChangeExtension(raw, ".jpg")), String.Join("|", Shown))
+    End Sub
+#End Region
+
+#Region "Print"
+    <Fact>
+    Public Sub Print_FourPicturesTwoPerPage_TwoPagesToPdfQueue()
+        For Each n As String In {"a", "b", "c", "d"}
+            MakeJpeg(n & ".jpg", 80, 60)
+        Next
+        Dim lv As ListView = Folder("a.jpg")
+        For Each it As ListViewItem In lv.Items
+            it.Checked = True
+        Next
+        Dim frm As BrabeTro.frmMain = Main()
+        Answer = Function(f As Form)
+                     If TypeOf f Is BrabeTro.frmSettings Then
+                         CType(Mb(f, "optPrintNumber"), RadioButton).Checked = True
+                         CType(Mb(f, "nudPicsPerPage"), NumericUpDown).Value = 2
+                     End If
+                     Return False
+                 End Function
+        Click(frm, "OptionsToolStripMenuItem_Click")
+        Assert.Equal(2, CInt(Mb(frm, "picsPerPage")))
+        Dim args As Object() = {False}
+        Assert.Equal(2, CInt(Run(frm, "GetNumPages", args)))
+        Assert.False(CBool(args(0)))
+
+        Dim pdfDir As String = Env("BRABETRO_PRINT_DIR")
+        If pdfDir Is Nothing OrElse Not New PrinterSettings().IsValid Then Return
+        Dim before As Integer = Directory.GetFiles(pdfDir, "*.pdf").Length
+        Dim doc As PrintDocument = CType(Mb(frm, "PrintDocument1"), PrintDocument)
+        Click(frm, "PrintToolStripMenuItem_Click")
+        Dim t As Date = Now.AddSeconds(20)
+        Do While Directory.GetFiles(pdfDir, "*.pdf").Length = before AndAlso Now < t
+            Pump(200)
+        Loop
+        Assert.Equal(before + 1, Directory.GetFiles(pdfDir, "*.pdf").Length)
+    End Sub
+
+    <Fact>
+    Public Sub Print_NothingChecked_ReportsNoPictures()
+        MakeJpeg("a.jpg", 80, 60)
+        Dim lv As ListView = Folder("a.jpg")
+        lv.Items(0).Checked = False
+        Dim args As Object() = {False}
+        Run(Main(), "GetNumPages", args)
+        Assert.True(CBool(args(0)))
+        Assert.True(CBool(Run(Main(), "ResetPrintPages")))
+    End Sub
+#End Region
+
+#Region "Mail"
+    <Fact>
+    Public Sub SendSelection_Resized_ReachesMapiClientAsAttachment()
+        MakeJpeg("a.jpg", 1280, 960)
+        Folder("a.jpg")
+        Dim outbox As String = Path.Combine(Dir, "outbox")
+        Environment.SetEnvironmentVariable("BRABETRO_MAPI_OUTBOX", outbox)
+        Dim sent As String = Nothing
+        Answer = Function(f As Form)
+                     If TypeOf f Is BrabeTro.frmSendPictures Then
+                         CType(Mb(f, "rb640"), RadioButton).Checked = True
+                         ' The attachment is a temporary file that SendImages deletes after the call.
+                         AddHandler CType(f, Form).FormClosed, Sub() sent = "closed"
+                         CType(Mb(f, "btnSend"), Button).PerformClick()
+                         Return True
+                     End If
+                     Return False
+                 End Function
+        Click(Main(), "mnuSendSelection_Click")
+        Dim mail As String = File.ReadAllText(Directory.GetFiles(outbox).Single)
+        Assert.Contains("1 ", mail)
+        Assert.Contains(".jpg", mail)
+    End Sub
+
+    <Fact>
+    Public Sub SendMail_Smtp_ReachesLocalSinkWithAttachment()
+        Dim a As String = MakeJpeg("a.jpg", 80, 60)
+        Dim box As String = Path.Combine(Env("BRABETRO_MAIL_DIR"), "new")
+        Dim subject As String = "Pictures " & Guid.NewGuid().ToString("N")
+        ClsGlobal.SendMail("friend@test.org", subject, "two" & vbCrLf & "lines", {a})
+        Dim mail As String = Directory.GetFiles(box).Select(Function(f) File.ReadAllText(f)).FirstOrDefault(Function(m) m.Contains(subject))
+        Assert.NotNull(mail)
+        Assert.Contains("a.jpg", mail)
+    End Sub
+#End Region
+End Class
+
+''' <summary>After the last test: the program's shutdown flag, so that folder-watcher events (the tree watches the
+''' temp folder, where other programs write) no longer start work while the run unloads.</summary>
+Public Class EndOfRun
+    Implements IDisposable
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ClsGlobal.gShutdown = True
+        Threading.Thread.Sleep(2000)
+    End Sub
+End Class
