@@ -753,8 +753,8 @@ Partial Public Class ucPictureListview
         End If
 
 
-        If Me.Sorting = SortOrder.None Then
-            ' With SortOrder.None the comparer is removed, so items keep their current order.
+        If Me.Sorting = SortOrder.None OrElse VirtualMode Then
+            ' With SortOrder.None the comparer is removed, so items keep their current order. A virtual list sorts its cache below (Mono's ListView throws on a sorter then).
             Me.ListViewItemSorter = Nothing
         Else
             Me.ListViewItemSorter = New ListViewItemComparer(Column, Me)

@@ -196,7 +196,6 @@ Partial Public Class ucPictureListview
                     If Not Me.VirtualMode Then
                         Items.Clear()
                     Else
-                        Items.Clear()
                         VirtualListSize = 0
                         myCache.Clear()
 

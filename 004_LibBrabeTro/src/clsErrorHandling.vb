@@ -4,7 +4,7 @@
 Public Class clsErrorHandling
 
     ''' <summary>
-    ''' Logs the error and shows it in a message box unless ClsGlobal.gNoMsgBox is set.
+    ''' Logs the error and shows it in a message box unless ClsGlobal.gNoMsgBox is set or the thread is being aborted.
     ''' </summary>
     Public Shared Sub HandleError(ByVal ex As Exception, Optional ByVal Where As String = "")
         Dim s As String = MakeErrText(ex, Where, False)
@@ -12,7 +12,7 @@ Public Class clsErrorHandling
             ClsGlobal.gLog.WriteException(ex, TraceEventType.Error, s)
         Catch
         End Try
-        If Not ClsGlobal.gNoMsgBox Then MsgBox(s, MsgBoxStyle.Critical Or MsgBoxStyle.OkOnly, "Error")
+        If Not ClsGlobal.gNoMsgBox AndAlso TypeOf ex IsNot Threading.ThreadAbortException Then MsgBox(s, MsgBoxStyle.Critical Or MsgBoxStyle.OkOnly, "Error")
     End Sub
 
     ''' <summary>

@@ -301,6 +301,11 @@ Public Class frmImport
         UcPictureListview.Application = My.Application
     End Sub
 
+    Private Sub frmImport_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
+        ' Mono's ShowDialog disables a form that was shown modeless before, as ImportPicturesFromCamera does.
+        If Me.Visible Then Me.Enabled = True
+    End Sub
+
     Private Sub frmImport_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
         If Not StatusStrip Is Nothing AndAlso Not StatusLabel Is Nothing AndAlso Not ProgressBar Is Nothing Then
             ' Label takes half, and the bar takes the rest less a 30 px margin when wider than

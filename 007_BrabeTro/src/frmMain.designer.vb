@@ -900,6 +900,7 @@ Partial Class frmMain
         '
         'Listview
         '
+        Me.Listview.ContextMenuStrip = Me.cmnuB
         Me.Listview.Dock = System.Windows.Forms.DockStyle.Fill
         Me.Listview.Location = New System.Drawing.Point(0, 0)
         Me.Listview.Name = "Listview"
