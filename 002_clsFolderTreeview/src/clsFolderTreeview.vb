@@ -520,10 +520,10 @@ Public Class ClsFolderTreeview
                                 gStatusProgressbar.Value = i + 1
                             End If
 
-                            ' The recycle bin and RegExBak matches are always skipped. Hidden,
+                            ' A folder gone since the listing, the recycle bin and RegExBak matches are always skipped. Hidden,
                             ' system or temporary folders are skipped only when InitDir does not
                             ' lie under them, so a hidden target folder stays reachable.
-                            If currentDir.IndexOf("$RECYCLE.BIN") <> -1 OrElse RegExBak.IsMatch(currentDir) _
+                            If Not Directory.Exists(currentDir) OrElse currentDir.IndexOf("$RECYCLE.BIN") <> -1 OrElse RegExBak.IsMatch(currentDir) _
                                 OrElse (InitDir.IndexOf(currentDir, StringComparison.CurrentCultureIgnoreCase) = -1 _
                                 AndAlso (File.GetAttributes(currentDir) And (FileAttributes.Hidden Or FileAttributes.System Or FileAttributes.Temporary)) <> 0) Then
 
@@ -1454,11 +1454,11 @@ addDummy:
 
         If _EditMenu IsNot Nothing AndAlso Me.ContextMenuStrip IsNot Nothing Then
             If Me.ContextMenuStrip.Items.Count = 0 AndAlso SelectedContextMenu Is Me.ContextMenuStrip Then
-                ' Adding an item to another ToolStripItemCollection removes it from its old owner.
-                ' Taking item 0 on each pass therefore moves every item, and the loop ends once
-                ' the edit menu is empty.
+                ' Item 0 is taken out of the edit menu before it is added (Mono's Add does not
+                ' remove it from its old owner), so the loop ends once the edit menu is empty.
                 While _EditMenu.DropDownItems.Count > 0
                     Dim i = _EditMenu.DropDownItems(0)
+                    _EditMenu.DropDownItems.RemoveAt(0)
                     Me.ContextMenuStrip.Items.Add(i)
                 End While
 
@@ -1466,6 +1466,7 @@ addDummy:
 
                 While _EditMenu.DropDownItems.Count > 0
                     Dim i = _EditMenu.DropDownItems(0)
+                    _EditMenu.DropDownItems.RemoveAt(0)
                     SelectedContextMenu.Items.Add(i)
                 End While
             End If

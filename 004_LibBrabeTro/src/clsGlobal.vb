@@ -1157,10 +1157,13 @@ Partial Public Class ClsGlobal
     ''' TimeOut milliseconds counts as missing instead of blocking the caller.
     ''' </summary>
     Public Shared Function DirectoryExists(ByVal Path As String, Optional ByVal TimeOut As Integer = 5000) As Boolean
+        ' A thread of its own, not the thread pool: watcher events can keep every pool thread busy.
         Dim d As New DirectoryExistsDelegate(AddressOf DirExists)
-        Dim ar As IAsyncResult = d.BeginInvoke(Path, Nothing, Nothing)
-        If Not ar.AsyncWaitHandle.WaitOne(TimeOut) Then Return False
-        Return d.EndInvoke(ar)
+        Dim result As Boolean
+        Dim t As New Threading.Thread(Sub() result = d(Path)) With {.IsBackground = True}
+        t.Start()
+        If Not t.Join(TimeOut) Then Return False
+        Return result
     End Function
     ''' <summary>
     ''' Any exception counts as the folder not existing.
