@@ -879,6 +879,8 @@ Public Class frmViewer
 
     Private Sub mnuProperties_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuProperties.Click
         Dim img As Image = UcpB.Image
+        ' Under Mono a picture read from a stream has no EXIF properties: they are read from the file.
+        If img IsNot Nothing AndAlso img.PropertyIdList.Length = 0 AndAlso File.Exists(_PicPath) Then img = Image.FromFile(_PicPath)
         Try
             _frmMain.blnDontUpdate = True
             If frmImgProp.ShowPictureProperties(img, _SelLVItem.Name) Then

@@ -1,0 +1,254 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Drawing.Imaging
+
+''' <summary>
+''' The folder, file, check/select and view jobs of the main window, run through frmMain's own
+''' handlers on the running window under Xvfb. The window is started once, as My.Application
+''' starts it; the licence dialog is accepted through its Yes button.
+''' </summary>
+Public Class MainFoldersTests
+    Implements IClassFixture(Of Closer)
+    Private Const Flags As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static
+    Private Shared _main As BrabeTro.frmMain
+    Private Shared ReadOnly Dir As String = Path.Combine(Path.GetDirectoryName(GetType(MainFoldersTests).Assembly.Location), "mainfolders")
+
+    Private Shared Function Mb(ByVal o As Object, ByVal name As String) As Object
+        Dim p As PropertyInfo = o.GetType.GetProperty(name, Flags)
+        If p IsNot Nothing Then Return p.GetValue(o, Nothing)
+        Return o.GetType.GetField(name, Flags).GetValue(o)
+    End Function
+
+    Private Shared Sub Click(ByVal name As String)
+        Dim t As Date = Now.AddSeconds(5)
+        Do While (LibBrabeTro.clsGrafics.IsDrawing > 0 OrElse Lv.isLoading) AndAlso Now < t
+            Pump(50)
+        Loop
+        _main.GetType.GetMethod(name, Flags).Invoke(_main, New Object() {_main, EventArgs.Empty})
+        Pump(400)
+    End Sub
+
+    ''' <summary>LoadListView skips a load while thumbnails are drawn, so it waits for them.</summary>
+    Private Shared Sub Load(ByVal folder As String)
+        Dim t As Date = Now.AddSeconds(10)
+        Do
+            Do While (LibBrabeTro.clsGrafics.IsDrawing > 0 OrElse Lv.isLoading) AndAlso Now < t
+                Pump(50)
+            Loop
+            Main().GetType.GetMethod("LoadListView", Flags).Invoke(_main, New Object() {folder})
+            Pump(300)
+        Loop Until Lv.path = folder OrElse Now > t
+    End Sub
+
+    ''' <summary>Opens a folder as a double click on it in the list does.</summary>
+    Private Shared Sub Open(ByVal folder As String)
+        Dim t As Date = Now.AddSeconds(5)
+        Do While (LibBrabeTro.clsGrafics.IsDrawing > 0 OrElse Lv.isLoading) AndAlso Now < t
+            Pump(50)
+        Loop
+        _main.GetType.GetMethod("Listview_SelectFolder", Flags).Invoke(_main, New Object() {Lv, New PictureListView.ucPictureListview.SelectFolderEventArgs(folder)})
+        Pump(800)
+    End Sub
+
+    Private Shared Sub Pump(ByVal ms As Integer)
+        Dim t As Date = Now.AddMilliseconds(ms)
+        Do While Now < t
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+    End Sub
+
+    Private Shared Sub AnswerDialogs(ByVal sender As Object, ByVal e As EventArgs)
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray
+            If f Is _main OrElse Not f.Modal Then Continue For
+            Dim yes As Button = FindYes(f)
+            If yes IsNot Nothing Then yes.PerformClick() Else f.Close()
+        Next
+    End Sub
+
+    Private Shared Function FindYes(ByVal c As Control) As Button
+        For Each child As Control In c.Controls
+            If TypeOf child Is Button AndAlso CType(child, Button).DialogResult = DialogResult.Yes Then Return CType(child, Button)
+            Dim b As Button = FindYes(child)
+            If b IsNot Nothing Then Return b
+        Next
+        Return Nothing
+    End Function
+
+    Private Shared Function Lv() As PictureListView.ucPictureListview
+        Return CType(Mb(Main(), "Listview"), PictureListView.ucPictureListview)
+    End Function
+
+    ''' <summary>Starts the main window once on a folder with two pictures and a subfolder.</summary>
+    Private Shared Function Main() As BrabeTro.frmMain
+        If _main IsNot Nothing Then Return _main
+        Dim appDir As String = Path.GetDirectoryName(GetType(BrabeTro.frmMain).Assembly.Location)
+        File.Delete(Path.Combine(appDir, "BrabeTroSettings.XML"))
+        File.Delete(Path.Combine(appDir, "Database", "PPSqlite.sqlite"))
+        If Directory.Exists(Dir) Then Directory.Delete(Dir, True)
+        Directory.CreateDirectory(Path.Combine(Dir, "sub"))
+        For Each n As String In {"a.jpg", "b.jpg", Path.Combine("sub", "c.jpg")}
+            Using b As New Bitmap(40, 30)
+                b.Save(Path.Combine(Dir, n), ImageFormat.Jpeg)
+            End Using
+        Next
+        Dim appType As Type = GetType(BrabeTro.frmMain).Assembly.GetType("BrabeTro.My.MyApplication")
+        Dim app As Object = Activator.CreateInstance(appType, True)
+        appType.GetMethod("OnCreateMainForm", Flags).Invoke(app, Nothing)
+        _main = CType(appType.GetProperty("MainForm", Flags).GetValue(app, Nothing), BrabeTro.frmMain)
+        Dim answer As New Timer With {.Interval = 300}
+        AddHandler answer.Tick, AddressOf AnswerDialogs
+        answer.Start()
+        _main.Show()
+        Dim t As Date = Now.AddSeconds(90)
+        Do Until _main.Initialized OrElse Now > t
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+        Return _main
+    End Function
+
+    ''' <summary>Loads Dir fresh (through the sub folder first, so the list really reloads).</summary>
+    Private Shared Sub LoadDir()
+        Load(Path.Combine(Dir, "sub"))
+        Load(Dir)
+        Pump(500)
+    End Sub
+
+    <Fact>
+    Public Sub Browse_LoadsFolderWithSubfolder_BackForwardAndUpFollowTheHistory()
+        LoadDir()
+        Assert.Equal(3, Lv.Items.Count)
+        Open(Dir)
+        Open(Path.Combine(Dir, "sub"))
+        Assert.Equal(Path.Combine(Dir, "sub"), Lv.path)
+        Click("BackToolStripButton_Click")
+        Pump(800)
+        Assert.Equal(Dir, Lv.path)
+        Click("ForwardToolStripButton_Click")
+        Pump(800)
+        Assert.Equal(Path.Combine(Dir, "sub"), Lv.path)
+        Click("btnDirUp_Click")
+        Pump(800)
+        Assert.Equal(Dir, Lv.path)
+    End Sub
+
+    <Fact>
+    Public Sub Sort_CyclesAscendingDescendingNone_AndViewSwitchesDetailsAndLargeIcons()
+        LoadDir()
+        Lv.LastSort(0) = SortOrder.None
+        Click("mnuSort_Click")
+        Assert.Equal(SortOrder.Ascending, Lv.Sorting)
+        Click("mnuSort_Click")
+        Assert.Equal(SortOrder.Descending, Lv.Sorting)
+        Assert.Equal("sub", Lv.Items(0).Text)
+        Click("DetailsToolStripMenuItem_Click")
+        Assert.Equal(View.Details, Lv.View)
+        Click("LargeIconsToolStripMenuItem_Click")
+        Assert.Equal(View.LargeIcon, Lv.View)
+    End Sub
+
+    <Fact>
+    Public Sub ViewMenu_HidesAndShowsToolbarStatusBarAndFolders()
+        Main()
+        Dim split As SplitContainer = CType(Mb(_main, "SplitContainer"), SplitContainer)
+        Click("ToolBarToolStripMenuItem_Click")
+        Click("StatusBarToolStripMenuItem_Click")
+        Click("FoldersToolStripMenuItem_Click")
+        Assert.False(CType(Mb(_main, "ToolStrip"), ToolStrip).Visible)
+        Assert.False(CType(Mb(_main, "StatusStrip"), StatusStrip).Visible)
+        Assert.True(split.Panel1Collapsed)
+        Click("ToolBarToolStripMenuItem_Click")
+        Click("StatusBarToolStripMenuItem_Click")
+        Click("FoldersToolStripMenuItem_Click")
+        Assert.True(CType(Mb(_main, "ToolStrip"), ToolStrip).Visible)
+        Assert.True(CType(Mb(_main, "StatusStrip"), StatusStrip).Visible)
+        Assert.False(split.Panel1Collapsed)
+    End Sub
+
+    <Fact>
+    Public Sub ListContextMenu_IsTheEditMenu_SoRenameAndSelectReachTheList()
+        LoadDir()
+        Assert.Same(Mb(_main, "cmnuB"), Lv.ContextMenuStrip)
+        GetType(Control).GetMethod("OnEnter", Flags).Invoke(Lv, New Object() {EventArgs.Empty})
+        Dim edit As ToolStripMenuItem = CType(Mb(_main, "EditToolStripMenuItem"), ToolStripMenuItem)
+        _main.GetType.GetMethod("EditToolStripMenuItem_DropDownOpening", Flags).Invoke(_main, New Object() {edit, EventArgs.Empty})
+        Assert.Contains(Mb(_main, "mnuRename"), edit.DropDownItems.Cast(Of Object))
+        Assert.Contains(Mb(_main, "SelectAllToolStripMenuItem"), edit.DropDownItems.Cast(Of Object))
+    End Sub
+
+    <Fact>
+    Public Sub NewFolderUndoAndRedo_MoveTheFolderToItsBackupAndBack()
+        LoadDir()
+        Undo.Clear()
+        Redo.Clear()
+        Dim nf As String = Path.Combine(Dir, "new")
+        Directory.CreateDirectory(nf)
+        AddToUndo(nf, "", "Erstellen", clsUndo.EnumActionType.Create)
+        _main.UndoToolStripMenuItem_Click(_main, EventArgs.Empty)
+        Pump(800)
+        Assert.False(Directory.Exists(nf))
+        Assert.Equal(1, Redo.Count)
+        Assert.False(CType(Mb(_main, "UndoToolStripMenuItem"), ToolStripMenuItem).Enabled)
+        _main.RedoToolStripMenuItem_Click(_main, EventArgs.Empty)
+        Pump(800)
+        Assert.True(Directory.Exists(nf))
+        Assert.Equal(1, Undo.Count)
+        Assert.Equal(0, Redo.Count)
+        Directory.Delete(nf)
+        Pump(800)
+    End Sub
+
+    <Fact>
+    Public Sub CopyAndPaste_CopiesThePictureIntoTheOtherFolder_UndoRemovesIt()
+        LoadDir()
+        Undo.Clear()
+        GetType(Control).GetMethod("OnEnter", Flags).Invoke(Lv, New Object() {EventArgs.Empty})
+        Lv.SelectedItems.Clear()
+        Lv.Items(Path.Combine(Dir, "a.jpg")).Selected = True
+        Pump(500)
+        Click("CopyToolStripMenuItem_Click")
+        Assert.True(Clipboard.ContainsFileDropList())
+        Load(Path.Combine(Dir, "sub"))
+        Pump(1000)
+        GetType(Control).GetMethod("OnEnter", Flags).Invoke(Lv, New Object() {EventArgs.Empty})
+        Click("PasteToolStripMenuItem_Click")
+        Pump(800)
+        Dim copied As String = Path.Combine(Dir, "sub", "a.jpg")
+        Assert.True(File.Exists(copied))
+        Assert.True(File.Exists(Path.Combine(Dir, "a.jpg")))
+        Assert.Equal(clsUndo.EnumActionType.Copy, Undo(Undo.Count - 1).ActionType)
+        _main.UndoToolStripMenuItem_Click(_main, EventArgs.Empty)
+        Pump(800)
+        Assert.False(File.Exists(copied))
+    End Sub
+
+    <Fact>
+    Public Sub SelectAll_CheckSelected_SelectChecked_Uncheck()
+        LoadDir()
+        Click("SelectAllToolStripMenuItem_Click")
+        Assert.Equal(3, Lv.SelectedItems.Count)
+        Click("mnuCheckSelected_Click")
+        Dim a As ListViewItem = Lv.Items(Path.Combine(Dir, "a.jpg"))
+        Dim b As ListViewItem = Lv.Items(Path.Combine(Dir, "b.jpg"))
+        Assert.True(a.Checked AndAlso b.Checked)
+        Lv.SelectedItems.Clear()
+        Pump(300)
+        Click("mnuSelectChecked_Click")
+        Assert.True(a.Selected AndAlso b.Selected)
+        Click("mnuUncheck_Click")
+        Assert.Equal(0, Lv.CheckedItems.Count)
+    End Sub
+End Class
+
+''' <summary>Closes the main window after the last test, so the runner can end.</summary>
+Public Class Closer
+    Implements IDisposable
+    Public Sub Dispose() Implements IDisposable.Dispose
+        gShutdown = True
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray
+            f.Dispose()
+        Next
+        Application.Exit()
+    End Sub
+End Class

@@ -1,0 +1,426 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Drawing.Imaging
+
+''' <summary>
+''' The viewer's jobs (zoom, full screen, slide show, crop, edit, histogram, red eyes, flip, auto-rotate,
+''' save, properties), auto-rotate and numbering from the list, print preview, page setup and open with,
+''' run from the main window as My.Application starts it (licence accepted through its dialog), on made-up
+''' pictures under Xvfb. Each modal window is answered by Answer (a test sets it), else by its Yes/OK button.
+''' </summary>
+Public Class MainViewerTests
+    Implements IDisposable, IClassFixture(Of EndOfRun)
+
+    Private Const Flags As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static
+    Private Shared _main As BrabeTro.frmMain
+    Private Shared Answer As Func(Of Form, Boolean)
+    Private Shared Shown As New List(Of String)
+    Private ReadOnly Dir As String = Path.Combine(Path.GetDirectoryName(GetType(MainViewerTests).Assembly.Location), "mvt" & Guid.NewGuid().ToString("N"))
+
+    Public Sub New()
+        Directory.CreateDirectory(Dir)
+        Answer = Nothing
+        Shown.Clear()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Answer = Nothing
+        If _main Is Nothing Then Return
+        ' Checked and unsaved pictures stay in the list across folders (the program's rule): drop them.
+        CType(Mb(_main, "_frmViewer"), Form).Hide()
+        For Each it As ListViewItem In CType(Mb(_main, "Listview"), ListView).Items
+            it.Checked = False
+            If TypeOf it.Tag Is LVItemProps Then CType(it.Tag, LVItemProps).Img = Nothing
+        Next
+        CType(Mb(_main, "Listview"), Object).colUnsavedItems.Clear()
+    End Sub
+
+#Region "Helpers"
+    Private Shared Function Mb(ByVal o As Object, ByVal name As String) As Object
+        Dim p As PropertyInfo = o.GetType.GetProperty(name, Flags)
+        If p IsNot Nothing Then Return p.GetValue(o, Nothing)
+        Return o.GetType.GetField(name, Flags).GetValue(o)
+    End Function
+
+    Private Shared Function Run(ByVal o As Object, ByVal name As String, ParamArray args() As Object) As Object
+        Return o.GetType.GetMethod(name, Flags).Invoke(o, args)
+    End Function
+
+    Private Shared Sub Click(ByVal o As Object, ByVal name As String)
+        Run(o, name, o, EventArgs.Empty)
+        Pump(300)
+    End Sub
+
+    Private Shared Sub Pump(ByVal ms As Integer)
+        Dim t As Date = Now.AddMilliseconds(ms)
+        Do While Now < t
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+    End Sub
+
+    Private Shared Sub AnswerDialogs(ByVal sender As Object, ByVal e As EventArgs)
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray
+            If f Is _main OrElse Not f.Modal OrElse Not f.Visible Then Continue For
+            Shown.Add(f.GetType.Name & ":" & f.Text)
+            If Answer IsNot Nothing AndAlso Answer(f) Then Continue For
+            Dim b As Button = If(If(FindButton(f, DialogResult.Yes), FindButton(f, DialogResult.OK)), FindButton(f, DialogResult.None))
+            If b IsNot Nothing Then b.PerformClick() Else f.Close()
+        Next
+    End Sub
+
+    Private Shared Function FindButton(ByVal c As Control, ByVal r As DialogResult) As Button
+        For Each child As Control In c.Controls
+            If TypeOf child Is Button AndAlso If(r = DialogResult.None, {"Yes", "Ja", "OK"}.Contains(child.Text.Replace("&", "")), CType(child, Button).DialogResult = r) Then Return CType(child, Button)
+            Dim b As Button = FindButton(child, r)
+            If b IsNot Nothing Then Return b
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>Answers a text prompt (InputBox, file dialog) with text through its first text box.</summary>
+    Private Shared Function Typed(ByVal text As String) As Func(Of Form, Boolean)
+        Return Function(f As Form)
+                   Dim tb As Control = If(All(f).FirstOrDefault(Function(c) TypeOf c Is TextBox), All(f).OfType(Of ComboBox).FirstOrDefault(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown))
+                   If tb Is Nothing Then Return False
+                   tb.Text = text
+                   If f.AcceptButton IsNot Nothing Then f.AcceptButton.PerformClick() : Return True
+                   Return False
+               End Function
+    End Function
+
+    Private Shared Function All(ByVal c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(All(x)))
+    End Function
+
+    Private Function MakeJpeg(ByVal name As String, ByVal w As Integer, ByVal h As Integer) As String
+        Dim f As String = Path.Combine(Dir, name)
+        Using b As New Bitmap(w, h)
+            Using g As Graphics = Graphics.FromImage(b)
+                g.Clear(Color.SteelBlue)
+                g.FillEllipse(Brushes.Red, 0, 0, w \ 2, h \ 2)
+            End Using
+            b.Save(f, ImageFormat.Jpeg)
+        End Using
+        Return f
+    End Function
+
+    Private Shared Function SizeOf(ByVal f As String) As Size
+        Using img As Image = Image.FromFile(f)
+            Return img.Size
+        End Using
+    End Function
+
+    Private Shared Function Main() As BrabeTro.frmMain
+        If _main IsNot Nothing Then Return _main
+        Dim appDir As String = Path.GetDirectoryName(GetType(BrabeTro.frmMain).Assembly.Location)
+        File.Delete(Path.Combine(appDir, "BrabeTroSettings.XML"))
+        File.Delete(Path.Combine(appDir, "Database", "PPSqlite.sqlite"))
+        Dim appType As Type = GetType(BrabeTro.frmMain).Assembly.GetType("BrabeTro.My.MyApplication")
+        Dim app As Object = Activator.CreateInstance(appType, True)
+        appType.GetMethod("OnCreateMainForm", Flags).Invoke(app, Nothing)
+        _main = CType(Mb(app, "MainForm"), BrabeTro.frmMain)
+        Dim answerTimer As New Timer With {.Interval = 300}
+        AddHandler answerTimer.Tick, AddressOf AnswerDialogs
+        answerTimer.Start()
+        _main.Show()
+        _main.Activate()
+        Dim t As Date = Now.AddSeconds(90)
+        Do Until _main.Initialized OrElse Now > t
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+        Return _main
+    End Function
+
+    ''' <summary>Shows Dir in the list with the named items selected (and checked, for printing).</summary>
+    Private Function Folder(ParamArray selected() As String) As ListView
+        Dim frm As BrabeTro.frmMain = Main()
+        Dim lv As ListView = CType(Mb(frm, "Listview"), ListView)
+        Dim t As Date = Now.AddSeconds(10)
+        Do Until CStr(CType(lv, Object).path) = Dir OrElse Now > t
+            Run(frm, "LoadListView", Dir)
+            Pump(300)
+        Loop
+        Do Until lv.Items.Cast(Of ListViewItem).Count(Function(i) i.Name.StartsWith(Dir)) >= Directory.GetFiles(Dir).Length OrElse Now > t
+            Pump(100)
+        Loop
+        Pump(300)
+        lv.SelectedItems.Clear()
+        If selected.Length > 0 Then CType(lv, Object).SelImagePath = Path.Combine(Dir, selected(0))
+        For Each it As ListViewItem In lv.Items
+            it.Selected = selected.Any(Function(n) Path.Combine(Dir, n) = it.Name)
+        Next
+        Pump(300)
+        Return lv
+    End Function
+
+    ''' <summary>Opens the viewer on the first of the named pictures.</summary>
+    Private Function Viewer(ParamArray names() As String) As Form
+        For Each n As String In names.Where(Function(x) Not File.Exists(Path.Combine(Dir, x)))
+            MakeJpeg(n, 80, 60)
+        Next
+        Folder(names(0))
+        Click(Main(), "mnuStartViewer_Click")
+        Dim v As Form = CType(Mb(Main(), "_frmViewer"), Form)
+        Dim lv As Object = Mb(Main(), "Listview")
+        Assert.True(Path.Combine(Dir, names(0)) = CStr(Mb(v, "PicPath")), CStr(Mb(v, "PicPath")) & " sel=" & If(lv.SelLVItem Is Nothing, "-", lv.SelLVItem.Name & " " & lv.SelLVItem.Index) & " items=" & String.Join(",", CType(lv, ListView).Items.Cast(Of ListViewItem).Select(Function(i) i.Name)) & " " & String.Join("|", Shown))
+        Return v
+    End Function
+
+    Private Shared Function Box(ByVal v As Form) As clsZoomPictureBox.UCPBox
+        Return CType(Mb(v, "UcpB"), clsZoomPictureBox.UCPBox)
+    End Function
+
+    ''' <summary>Selects the rectangle r of the shown picture, as a mouse drag in the box reports it.</summary>
+    Private Shared Sub SelectArea(ByVal v As Form, ByVal r As Rectangle)
+        Dim img As Image = CType(Box(v).Image, Bitmap).Clone(r, PixelFormat.Format32bppArgb)
+        Run(v, "UcpB_PicSelected", Box(v), New clsZoomPictureBox.UCPBox.PictureSelectedEventArgs(r, img))
+    End Sub
+
+    Private Shared Function Props(ByVal v As Form) As LVItemProps
+        Return CType(CType(Mb(v, "_SelLVItem"), ListViewItem).Tag, LVItemProps)
+    End Function
+
+    ''' <summary>Writes a JPEG whose EXIF block (APP1) holds orientation 6: the camera was turned right.</summary>
+    Private Function MakeTurnedJpeg(ByVal name As String) As String
+        Dim f As String = MakeJpeg(name, 80, 60)
+        Dim jpg As Byte() = File.ReadAllBytes(f)
+        Dim app1 As Byte() = {&HFF, &HE1, 0, 34, &H45, &H78, &H69, &H66, 0, 0, &H49, &H49, &H2A, 0, 8, 0, 0, 0, 1, 0, &H12, 1, 3, 0, 1, 0, 0, 0, 6, 0, 0, 0, 0, 0, 0, 0}
+        File.WriteAllBytes(f, jpg.Take(2).Concat(app1).Concat(jpg.Skip(2)).ToArray)
+        Return f
+    End Function
+#End Region
+
+#Region "Viewer"
+    <Fact>
+    Public Sub Viewer_Zoom_200PercentPlusTenThenFit()
+        Dim v As Form = Viewer("a.jpg")
+
+        Run(v, "btnScale_Click", Mb(v, "btnScale200"), EventArgs.Empty)
+        Assert.Equal(2.0F, Box(v).Scale)
+        Click(v, "btnZoomPlus_Click")
+        Assert.Equal(2.2F, Box(v).Scale, 3)
+        Assert.Contains("220%", v.Text)
+        Click(v, "btnZoom_Click")
+        Assert.NotEqual(2.2F, Box(v).Scale)
+    End Sub
+
+    <Fact>
+    Public Sub Viewer_FullScreen_HidesMenuAndBorder_EscapeLeaves()
+        Dim v As Form = Viewer("a.jpg")
+        Click(v, "mnuFullScreen_Click")
+        Assert.Equal(FormBorderStyle.None, v.FormBorderStyle)
+        Assert.False(CType(Mb(v, "MenuStrip1"), Control).Visible)
+        Run(v, "frmViewer_KeyUp", v, New KeyEventArgs(Keys.Escape))
+        Assert.Equal(FormBorderStyle.Sizable, v.FormBorderStyle)
+        Assert.True(CType(Mb(v, "MenuStrip1"), Control).Visible)
+    End Sub
+
+    <Fact>
+    Public Sub Viewer_SlideShow_FreeValueAdvancesToNextPicture()
+        Dim v As Form = Viewer("a.jpg", "b.jpg")
+        Answer = Typed((0.3).ToString)
+        Click(v, "mnuSlideShowSecsFree_Click")
+        Assert.Equal(300, CInt(Mb(v, "SlideShowTimerMS")))
+        Assert.True(CType(Mb(v, "mnuSlideShowSecsFree"), ToolStripMenuItem).Checked)
+        Click(v, "btnSlideShow_Click")
+        Pump(800)
+        Click(v, "btnSlideShowStop_Click")
+        Assert.NotEqual(Path.Combine(Dir, "a.jpg"), CStr(Mb(v, "PicPath")))
+        Assert.NotEqual("", CStr(Mb(v, "PicPath")))
+    End Sub
+
+    <Theory>
+    <InlineData("abc")>
+    <InlineData("101")>
+    Public Sub Viewer_SlideShow_FreeValueOutOfRange_KeepsInterval(ByVal text As String)
+        Dim v As Form = Viewer("a.jpg")
+        Dim before As Integer = CInt(Mb(v, "SlideShowTimerMS"))
+        Answer = Typed(text)
+        Click(v, "mnuSlideShowSecsFree_Click")
+        Assert.Equal(before, CInt(Mb(v, "SlideShowTimerMS")))
+    End Sub
+
+    <Fact>
+    Public Sub Viewer_CropThenSave_WritesSelectionToFile()
+        Dim v As Form = Viewer("a.jpg")
+        SelectArea(v, New Rectangle(10, 10, 40, 30))
+        Click(v, "mnuClip_Click")
+        Assert.Equal(New Size(40, 30), Box(v).Image.Size)
+        Assert.Equal("Undo", CStr(CType(Mb(v, "mnuClip"), ToolStripMenuItem).Tag))
+        Click(v, "mnuSave_Click")
+        Assert.Equal(New Size(40, 30), SizeOf(Path.Combine(Dir, "a.jpg")))
+    End Sub
+
+    <Fact>
+    Public Sub Viewer_CropThenUndoClip_ShowsFileAgain()
+        Dim v As Form = Viewer("a.jpg")
+        SelectArea(v, New Rectangle(10, 10, 40, 30))
+        Click(v, "mnuClip_Click")
+        Click(v, "mnuClip_Click")
+        Assert.Null(Props(v).Img)
+        Assert.Equal(New Size(80, 60), Box(v).Image.Size)
+    End Sub
+
+    <Fact>
+    Public Sub Viewer_SaveAs_WritesChangedPictureUnderNewName()
+        Dim v As Form = Viewer("a.jpg")
+        SelectArea(v, New Rectangle(0, 0, 20, 20))
+        Click(v, "mnuClip_Click")
+        Dim target As String = Path.Combine(Dir, "copy.jpg")
+        Answer = Typed(target)
+        Click(v, "mnuSaveAs_Click")
+        Assert.True(File.Exists(target), String.Join("|", Shown))
+        Assert.Equal(New Size(20, 20), SizeOf(target))
+    End Sub
+
+    <Fact>
+    Public Sub Viewer_Edit_BrightnessKeptAsUnsavedPicture()
+        Dim v As Form = Viewer("a.jpg")
+        Dim before As Color = CType(Box(v).Image, Bitmap).GetPixel(70, 50)
+        Answer = Function(f As Form)
+                     If TypeOf f Is clsZoomPictureBox.frmEdit Then CType(Mb(f, "tbarBrightness"), TrackBar).Value = 60
+                     Return False
+                 End Function
+        Click(v, "mnuEdit_Click")
+        Assert.NotNull(Props(v).Img)
+        Assert.True(CType(Box(v).Image, Bitmap).GetPixel(70, 50).GetBrightness > before.GetBrightness, String.Join("|", Shown))
+    End Sub
+
+    <Fact>
+    Public Sub Viewer_Histogram_ShowsHistogramWindow()
+        Dim v As Form = Viewer("a.jpg")
+        Click(v, "mnuHist_Click")
+        Dim h As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) TypeOf f Is frmShowHist)
+        Assert.NotNull(h)
+        h.Close()
+    End Sub
+
+    <Fact>
+    Public Sub Viewer_RedEyes_SelectionLosesRed()
+        Dim v As Form = Viewer("a.jpg")
+        Dim r As New Rectangle(0, 0, 40, 30)
+        SelectArea(v, r)
+        Answer = Function(f As Form)
+                     If TypeOf f IsNot clsZoomPictureBox.frmRemoveRedEyes Then Return False
+                     Dim sel As Image = New Bitmap(CType(Mb(f, "_SourceBitmap"), Bitmap))
+                     Run(f, "pBox_PicSelected", Mb(f, "pBox"), New clsZoomPictureBox.UCPBox.PictureSelectedEventArgs(New Rectangle(0, 0, 40, 30), sel))
+                     Run(f, "btnRemove_Click", f, EventArgs.Empty)
+                     Return False
+                 End Function
+        Click(v, "mnuRemoveRedEyes_Click")
+        Dim c As Color = CType(Box(v).Image, Bitmap).GetPixel(20, 15)
+        Assert.True(c.R < 150, c.ToString & String.Join("|", Shown))
+        Assert.NotNull(Props(v).Img)
+    End Sub
+
+    <Fact>
+    Public Sub Viewer_FlipHorizontal_OnCroppedPicture()
+        Dim v As Form = Viewer("a.jpg")
+        SelectArea(v, New Rectangle(0, 0, 40, 30))
+        Click(v, "mnuClip_Click")
+        Assert.True(CType(Mb(v, "mnuFlipHoriz"), ToolStripMenuItem).Enabled)
+        Click(v, "mnuFlipHoriz_Click")
+        Dim b As Bitmap = CType(Props(v).Img, Bitmap)
+        Assert.True(b.GetPixel(35, 5).R > b.GetPixel(5, 5).R)
+    End Sub
+
+    <Fact>
+    Public Sub Viewer_AutoRotate_TurnsByExifOrientation()
+        MakeTurnedJpeg("t.jpg")
+        Dim v As Form = Viewer("t.jpg")
+        Click(v, "mnuAutoRotate_Click")
+        Assert.Equal(New Size(60, 80), SizeOf(Path.Combine(Dir, "t.jpg")))
+    End Sub
+
+#End Region
+
+#Region "List"
+    <Fact>
+    Public Sub List_AutoRotate_TurnsSelectedFile()
+        Dim f As String = MakeTurnedJpeg("t.jpg")
+        Folder("t.jpg")
+        Click(Main(), "mnuAutoRotate_Click")
+        Assert.Equal(New Size(60, 80), SizeOf(f))
+    End Sub
+
+    <Fact>
+    Public Sub List_AutoRotate_WithoutOrientation_LeavesFile()
+        Dim f As String = MakeJpeg("a.jpg", 80, 60)
+        Folder("a.jpg")
+        Dim stamp As Date = File.GetLastWriteTime(f)
+        Click(Main(), "mnuAutoRotate_Click")
+        Assert.Equal(stamp, File.GetLastWriteTime(f))
+        Assert.Single(Directory.GetFiles(Dir))
+    End Sub
+
+    <Fact>
+    Public Sub List_Numbering_StartsAtEnteredNumber_CancelSwitchesOff()
+        Dim lv As Object = Folder()
+        Answer = Typed("5")
+        Click(Main(), "mnuNumber_Click")
+        Assert.True(CBool(lv.Number))
+        Assert.Equal(5, CInt(lv.NumberCount))
+        Click(Main(), "mnuNumber_Click")
+        Assert.False(CBool(lv.Number))
+    End Sub
+#End Region
+
+#Region "Print preview, page setup"
+    <Fact>
+    Public Sub PrintPreview_FromViewer_ShowsPreviewOfCheckedPictures()
+        Dim v As Form = Viewer("a.jpg", "b.jpg")
+        CType(Mb(Main(), "Listview"), Object).SelLVItem.Checked = True
+        Dim pages As Integer = -1
+        Answer = Function(f As Form)
+                     If TypeOf f Is BrabeTro.frmPrintPreview Then pages = CInt(Mb(Main(), "NumPages"))
+                     Return False
+                 End Function
+        Click(v, "mnuPrintPreview_Click")
+        Assert.True(pages > 0, String.Join("|", Shown))
+    End Sub
+
+    <Fact>
+    Public Sub PageSetup_FromViewer_ShowsDialog()
+        Dim v As Form = Viewer("a.jpg")
+        Click(v, "mnuPageSetup_Click")
+        Assert.NotEmpty(Shown)
+    End Sub
+#End Region
+
+#Region "Open with"
+    <Fact>
+    Public Sub OpenWith_AddedApplication_StartsWithPictureAndIsSaved()
+        Dim script As String = Path.Combine(Dir, "app.sh")
+        File.WriteAllText(script, "#!/bin/sh" & vbLf & "echo ""$1"" > """ & Dir & "/opened.txt""" & vbLf)
+        Process.Start("chmod", "+x """ & script & """").WaitForExit()
+        Dim v As Form = Viewer("a.jpg")
+        Answer = Typed(script)
+        Click(v, "mnuAddApplication_Click")
+        Dim m As ToolStripMenuItem = CType(Mb(v, "mnuOpenWith"), ToolStripMenuItem).DropDownItems.OfType(Of ToolStripMenuItem).Last
+        Assert.Equal(script, CStr(m.Tag))
+        Assert.Contains(script, File.ReadAllText(gPhotoPrinterSettingsPath))
+        ' Right click marks it for auto-start: a double click in the viewer then starts it.
+        Run(v, "mnuOpenWithApp_MouseDown", m, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0))
+        Assert.True(m.Checked)
+        v.GetType.GetMethod("UcpB_StartViewer", Flags, Nothing, Type.EmptyTypes, Nothing).Invoke(v, Nothing)
+        Dim t As Date = Now.AddSeconds(5)
+        Do Until File.Exists(Path.Combine(Dir, "opened.txt")) OrElse Now > t
+            Pump(100)
+        Loop
+        Assert.Contains("a.jpg", File.ReadAllText(Path.Combine(Dir, "opened.txt")))
+    End Sub
+#End Region
+End Class
+
+''' <summary>After the last test: the program's shutdown flag, so that folder-watcher events no longer start
+''' work while the run unloads.</summary>
+Public Class EndOfRun
+    Implements IDisposable
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ClsGlobal.gShutdown = True
+        Application.Exit()
+        Threading.Thread.Sleep(2000)
+    End Sub
+End Class
