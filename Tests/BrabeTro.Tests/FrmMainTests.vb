@@ -7,6 +7,7 @@ Imports System.Drawing.Imaging
 ''' once, as My.Application starts it; the start's dialogs are answered as a user who accepts would.
 ''' </summary>
 Public Class FrmMainTests
+    Implements IClassFixture(Of EndOfRun)
     Private Const Flags As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static
     Private Shared _main As Form
     Private Shared _app As Object
@@ -138,5 +139,15 @@ Public Class FrmMainTests
         Run(frm, "mnuAddFav_Click", frm.mnuAddFav, EventArgs.Empty)
         Assert.Equal(before + 1, frm.DBPP.Favorites.Count)
         Assert.Equal(items + 1, frm.mnuFavorites.DropDownItems.Count)
+    End Sub
+End Class
+
+''' <summary>After the last test: the program's shutdown flag and the end of its message loop, so the run unloads.</summary>
+Public Class EndOfRun
+    Implements IDisposable
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ClsGlobal.gShutdown = True
+        Application.Exit()
+        Threading.Thread.Sleep(2000)
     End Sub
 End Class

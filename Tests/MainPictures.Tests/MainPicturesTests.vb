@@ -301,6 +301,7 @@ Public Class EndOfRun
     Implements IDisposable
     Public Sub Dispose() Implements IDisposable.Dispose
         ClsGlobal.gShutdown = True
+        Application.Exit()
         Threading.Thread.Sleep(2000)
     End Sub
 End Class

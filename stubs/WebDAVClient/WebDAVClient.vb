@@ -45,6 +45,8 @@ Public Class WebDAVClient
         Dim request As HttpWebRequest = CType(WebRequest.Create(uri), HttpWebRequest)
         request.Method = method
         request.AllowAutoRedirect = False
+        ' Idle connections close before the server's keep-alive timeout (apache: 5 s), so none is reused stale.
+        request.ServicePoint.MaxIdleTime = 2000
         If Not String.IsNullOrEmpty(contentType) AndAlso (method = "PUT" OrElse method = "PROPFIND") Then request.ContentType = contentType
         If Not String.IsNullOrEmpty(User) Then
             request.Credentials = New NetworkCredential(User, Pass)
