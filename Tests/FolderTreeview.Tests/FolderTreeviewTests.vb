@@ -94,19 +94,24 @@ Public Class FolderTreeviewTests
         Node("a").EnsureVisible()
         Application.DoEvents()
         Dim pa As Point = ScreenPoint(Node("a")), pc As Point = ScreenPoint(Node("c"))
-        ' A real drag under X: press on c, move away, release on a.
-        Dim args As String = String.Format("mousemove {0} {1} sleep 0.3 mousedown 1 sleep 0.3", pc.X, pc.Y)
-        For i As Integer = 1 To 6
-            args &= String.Format(" mousemove {0} {1} sleep 0.1", pc.X + 2 * i, pc.Y - 3 * i)
+        ' A real drag under X: press on c, move away, release on a (tried again when X lost the drag).
+        For attempt As Integer = 1 To 3
+            If deleted IsNot Nothing Then Exit For
+            f.Activate()
+            Dim args As String = String.Format("mousemove {0} {1} sleep 0.3 mousedown 1 sleep 0.3", pc.X, pc.Y)
+            For i As Integer = 1 To 6
+                args &= String.Format(" mousemove {0} {1} sleep 0.1", pc.X + 2 * i, pc.Y - 3 * i)
+            Next
+            args &= String.Format(" mousemove {0} {1} sleep 0.5 mousemove {2} {3} sleep 0.5 mouseup 1", pa.X, pa.Y, pa.X + 2, pa.Y + 1)
+            Dim p = Process.Start(New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False})
+            Dim t0 As Date = Now
+            While deleted Is Nothing AndAlso (Now - t0).TotalSeconds < 10
+                Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            End While
+            p.WaitForExit()
         Next
-        args &= String.Format(" mousemove {0} {1} sleep 0.5 mousemove {2} {3} sleep 0.5 mouseup 1", pa.X, pa.Y, pa.X + 2, pa.Y + 1)
-        Dim p = Process.Start(New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False})
-        Dim t0 As Date = Now
-        While deleted Is Nothing AndAlso (Now - t0).TotalSeconds < 15
-            Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        End While
-        p.WaitForExit()
+        Assert.NotNull(deleted)
         Assert.Equal({Path.Combine(base, "c")}, deleted.fdl)
     End Sub
 End Class

@@ -143,6 +143,24 @@ Public Class MainDataTests
     End Function
 
     <Fact>
+    Public Sub Database_NewThenOpen_SwitchesTheWindowsCatalogue()
+        Dim frm = Main()
+        Dim before As String = CStr(Mb(frm, "WorkingDB"))
+        Dim newDB As String = Path.Combine(Root, "new.sqlite")
+        AnswerFile(newDB)
+        Click("mnuNewDB_Click")
+        Assert.True(File.Exists(newDB))
+        Assert.Equal(newDB, GetSetting("PhotoPrinter", "Settings", "DBPath", "", ""))
+        Assert.Contains(newDB, frm.DBPP.ConPP.ConnectionString)
+        AnswerFile(before)
+        Click("mnuOpenDatabase_Click")
+        Assert.Contains(before, frm.DBPP.ConPP.ConnectionString)
+        ' Cancelling the dialog keeps the catalogue.
+        AnswerFile(Nothing)
+        Click("mnuOpenDatabase_Click")
+        Assert.Contains(before, frm.DBPP.ConPP.ConnectionString)
+    End Sub
+    <Fact>
     Public Sub Database_OnOff_StoresTheChoiceAndAsksForARestart()
         Dim frm = Main()
         Dim db As ToolStripMenuItem = CType(Mb(frm, "mnuDataBase"), ToolStripMenuItem)

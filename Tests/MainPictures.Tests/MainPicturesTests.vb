@@ -301,6 +301,10 @@ Public Class EndOfRun
     Implements IDisposable
     Public Sub Dispose() Implements IDisposable.Dispose
         ClsGlobal.gShutdown = True
+        ' Disposed here, the windows' controls are not left to Mono's finalizers after the display is gone.
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray
+            f.Dispose()
+        Next
         Application.Exit()
         Threading.Thread.Sleep(2000)
     End Sub
