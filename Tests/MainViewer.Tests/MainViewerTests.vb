@@ -28,6 +28,8 @@ Public Class MainViewerTests
         If _main Is Nothing Then Return
         ' Checked and unsaved pictures stay in the list across folders (the program's rule): drop them.
         CType(Mb(_main, "_frmViewer"), Form).Hide()
+        ' File-watcher events of this test's pictures reach the hidden viewer, not the next test's.
+        Pump(1500)
         For Each it As ListViewItem In CType(Mb(_main, "Listview"), ListView).Items
             it.Checked = False
             If TypeOf it.Tag Is LVItemProps Then CType(it.Tag, LVItemProps).Img = Nothing
