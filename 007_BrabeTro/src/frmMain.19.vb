@@ -168,9 +168,8 @@ Partial Public Class frmMain
 #Region "Evaluate commandline (PhotoPrinter Context)"
 
     Friend Sub EvaluateCommandLine(ByRef CommandLineArgs As System.Collections.ObjectModel.ReadOnlyCollection(Of String))
-        ' IsMatch is not anchored, so any argument containing a dash followed by a word character
-        ' counts as an option. Options not recognised below are ignored.
-        Static r As New Regex("-\w+")
+        ' An argument that starts with a dash is an option. Options not recognised below are ignored.
+        Static r As New Regex("^-\w+")
         Dim dblStart As Long = Now.Ticks
         Dim sp As TimeSpan
         Dim blnLoadData As Boolean

@@ -26,6 +26,8 @@ Public Class MainPicturesTests
     Public Sub Dispose() Implements IDisposable.Dispose
         ' The folder stays: the program watches it, and a deleted watched folder is not a job here.
         Answer = Nothing
+        ' File-watcher events of this test's pictures are handled before the next test starts.
+        If _main IsNot Nothing Then Pump(1500)
     End Sub
 
 #Region "Helpers"
