@@ -171,12 +171,12 @@ Partial Public Class frmMain
                             End If
                         End If
                     Else
-                        ' For Rename, OrigPath holds the current name and OldName the previous
-                        ' one. After the move back, the redo entry swaps them.
-                        If ClsGlobal.DirectoryExists(clsUndo.OrigPath) AndAlso clsUndo.ActionType = LibBrabeTro.clsUndo.EnumActionType.Rename Then
+                        ' For Rename and Move, OrigPath holds the current name and OldName the
+                        ' previous one. After the move back, the redo entry swaps them.
+                        If ClsGlobal.DirectoryExists(clsUndo.OrigPath) AndAlso (clsUndo.ActionType = LibBrabeTro.clsUndo.EnumActionType.Rename OrElse clsUndo.ActionType = LibBrabeTro.clsUndo.EnumActionType.Move) Then
                             My.Computer.FileSystem.MoveDirectory(clsUndo.OrigPath, clsUndo.OldName)
                             ClsGlobal.AddToRedo(clsUndo.OldName, "", clsUndo.Action, clsUndo.ActionType, clsUndo.SelLVItem, Listview.SelImagePath, Parent, Nothing, clsUndo.OrigPath)
-                        ElseIf File.Exists(clsUndo.OrigPath) AndAlso clsUndo.ActionType = LibBrabeTro.clsUndo.EnumActionType.Rename Then
+                        ElseIf File.Exists(clsUndo.OrigPath) AndAlso (clsUndo.ActionType = LibBrabeTro.clsUndo.EnumActionType.Rename OrElse clsUndo.ActionType = LibBrabeTro.clsUndo.EnumActionType.Move) Then
                             File.Move(clsUndo.OrigPath, clsUndo.OldName)
                             ClsGlobal.AddToRedo(clsUndo.OldName, "", clsUndo.Action, clsUndo.ActionType, clsUndo.SelLVItem, Listview.SelImagePath, Parent, Nothing, clsUndo.OrigPath)
                         End If

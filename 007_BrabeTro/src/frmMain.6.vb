@@ -354,9 +354,9 @@ Partial Public Class frmMain
         End If
     End Sub
     Friend Sub mnuDefaultApp_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuDefaultApp.Click
-        ' Acts only when the last recorded mouse event was the left button; otherwise the click is
-        ' ignored.
-        If _lastMouseEvent IsNot Nothing AndAlso _lastMouseEvent.Button = Windows.Forms.MouseButtons.Left Then
+        ' A click on the item acts only when the last recorded mouse event was the left button; a call
+        ' from the form itself (auto-start on a double click in the list) always acts.
+        If sender Is Me OrElse (_lastMouseEvent IsNot Nothing AndAlso _lastMouseEvent.Button = Windows.Forms.MouseButtons.Left) Then
             If Listview.SelLVItem Is Nothing Then Exit Sub
             Cursor = Cursors.WaitCursor
             If IO.File.Exists(Listview.SelLVItem.Name) Then

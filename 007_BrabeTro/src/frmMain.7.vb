@@ -73,7 +73,7 @@ Partial Public Class frmMain
         Dim AppMenu As ToolStripMenuItem = CType(CType(sender, ToolStripItem).OwnerItem, ToolStripMenuItem)
         Dim strAppKey As String = AppMenu.Name
         If AppMenu.Checked Then
-            mnuOpenWithAutoStart_Click(sender, e)
+            If AppMenu.OwnerItem Is _frmViewer.mnuOpenWith Then _frmViewer.mnuOpenWithAutoStart_Click(sender, e) Else mnuOpenWithAutoStart_Click(sender, e)
         End If
         DeleteSetting("PhotoPrinter", "RegApps", strAppKey)
         mnuOpenWith.DropDownItems.RemoveByKey(strAppKey)
