@@ -130,8 +130,12 @@ Public Class FrmMainTests
     Public Sub Favourites_AddFavourite_StoresRowAndMenuItem()
         Dim frm As BrabeTro.frmMain = CType(Main(), BrabeTro.frmMain)
         Dim lv As ListView = CType(Mb(frm, "Listview"), ListView)
-        Run(frm, "LoadListView", Dir)
-        Pump(1000)
+        ' LoadListView skips a load while thumbnails are still drawn: it is asked again until the list shows Dir.
+        Dim t As Date = Now.AddSeconds(10)
+        Do
+            Run(frm, "LoadListView", Dir)
+            Pump(500)
+        Loop Until lv.Items.Count > 0 OrElse Now > t
         Dim plv As Object = lv
         plv.SelImagePath = lv.Items(0).Name
         Dim before As Integer = frm.DBPP.Favorites.Count

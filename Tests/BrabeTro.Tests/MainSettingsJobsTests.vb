@@ -1,0 +1,135 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Xml
+
+''' <summary>
+''' The settings jobs of the running main window: language switch, language import and edit,
+''' search and rename of files. Dialogs that the class's timer would close unanswered are
+''' answered from their Load, before the timer can reach them.
+''' </summary>
+Partial Public Class FrmMainTests
+
+    ''' <summary>Runs the answer once, from the message loop the dialog has just entered.</summary>
+    Private Shared Sub AnswerOnLoad(ByVal f As Form, ByVal answer As Action)
+        Dim h As EventHandler = Nothing
+        h = Sub(s, e)
+                RemoveHandler f.Load, h
+                f.BeginInvoke(answer)
+            End Sub
+        AddHandler f.Load, h
+    End Sub
+
+    Private Shared Function Menu(ByVal frm As Form, ByVal name As String) As ToolStripMenuItem
+        Return CType(Mb(frm, name), ToolStripMenuItem)
+    End Function
+
+    ''' <summary>Titles of the translation prompts (form.key) seen while a language test runs; each is taken with its default.</summary>
+    Private Shared ReadOnly Prompts As New List(Of String)
+
+    Private Shared Sub AnswerPrompts(ByVal sender As Object, ByVal e As EventArgs)
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray
+            If f.GetType IsNot GetType(Form) OrElse Not f.Visible OrElse Not f.Controls.OfType(Of TextBox).Any Then Continue For
+            Prompts.Add(f.Text)
+            f.Controls.OfType(Of Button).First(Function(b) b.Text = "OK").PerformClick()
+        Next
+    End Sub
+
+    ''' <summary>A switch back to German leaves the session as it started: nothing left to translate.</summary>
+    Private Shared Sub BackToGerman(ByVal frm As BrabeTro.frmMain)
+        If Language <> "Deutsch" Then Run(frm, "LanguageToolStripMenuItem_Click", Menu(frm, "mnuLangDeutsch"), EventArgs.Empty)
+        GetType(ClsGlobal).GetField("_lastLanguage", Flags).SetValue(Nothing, "Deutsch")
+    End Sub
+
+    <Fact>
+    Public Sub Language_EnglishThenDeutsch_ChangesTheMenusAndStoresTheChoice()
+        Dim frm As BrabeTro.frmMain = CType(Main(), BrabeTro.frmMain)
+        Dim lang As ToolStripMenuItem = Menu(frm, "mnuLanguage")
+        Dim answer As New Timer With {.Interval = 50}
+        AddHandler answer.Tick, AddressOf AnswerPrompts
+        answer.Start()
+        Try
+            Run(frm, "LanguageToolStripMenuItem_Click", Menu(frm, "mnuLangEnglish"), EventArgs.Empty)
+            Assert.Equal("&Language", lang.Text)
+            Assert.Equal("&Donate", Menu(frm, "mnuDonate").Text)
+            Assert.True(Menu(frm, "mnuLangEnglish").Checked)
+            Assert.False(Menu(frm, "mnuLangDeutsch").Checked)
+            Assert.Equal("English", GetSetting("PhotoPrinter", "Settings", "Language", "", ""))
+            Run(frm, "LanguageToolStripMenuItem_Click", Menu(frm, "mnuLangDeutsch"), EventArgs.Empty)
+            Assert.Equal("&Sprache", lang.Text)
+            Assert.Equal("Deutsch", GetSetting("PhotoPrinter", "Settings", "Language", "", ""))
+        Finally
+            BackToGerman(frm)
+            answer.Dispose()
+        End Try
+        Assert.Equal("", String.Join(", ", Prompts))
+    End Sub
+
+    <Fact>
+    Public Sub Language_ImportThenEditAndSave_TheEditedTextIsStoredAndUsed()
+        Dim frm As BrabeTro.frmMain = CType(Main(), BrabeTro.frmMain)
+        Dim file As String = Path.Combine(Dir, "lang.xml")
+        ' An earlier run's entry, saved into the program's language file, would be asked about before it is overwritten.
+        Dim earlier As XmlNode = LangSettings.SelectSingleNode("/root/frmMain/NoCamFound")
+        If earlier IsNot Nothing Then earlier.ParentNode.RemoveChild(earlier)
+        System.IO.File.WriteAllText(file, "<?xml version=""1.0""?><root><frmMain><NoCamFound><Deutsch>Keine Kamera gefunden!</Deutsch><English>No camera</English></NoCamFound></frmMain></root>")
+        ' The class's timer closes this first editor; frmMain keeps the window for the next calls.
+        Run(frm, "mnuEditLang_Click", frm, EventArgs.Empty)
+        Pump(500)
+        Dim editor As Form = CType(Mb(frm, "_frmImportLang"), Form)
+        Dim open As Object = Mb(editor, "cdlg1")
+        Dim fileDialog As Form = CType(GetType(CommonDialog).GetField("form", Flags).GetValue(open), Form)
+        AnswerOnLoad(fileDialog, Sub()
+                                     CType(GetType(FileDialog).GetField("fileNameComboBox", Flags).GetValue(open), ComboBox).Text = file
+                                     CType(GetType(FileDialog).GetField("openSaveButton", Flags).GetValue(open), Button).PerformClick()
+                                 End Sub)
+        AnswerOnLoad(editor, Sub()
+                                 Run(editor, "mnuImport_Click", editor, EventArgs.Empty)
+                                 Run(editor, "mnuFileSave_Click", editor, EventArgs.Empty)
+                                 Run(editor, "mnuExit_Click", editor, EventArgs.Empty)
+                             End Sub)
+        Run(frm, "mnuImportLang_Click", frm, EventArgs.Empty)
+        Assert.Equal("No camera", LangSettings.SelectSingleNode("/root/frmMain/NoCamFound/English").InnerText)
+
+        AnswerOnLoad(editor, Sub()
+                                 Dim tv As TreeView = CType(Mb(editor, "tvLang"), TreeView)
+                                 Dim node As TreeNode = tv.Nodes.Find("#text", True).First(Function(n) CType(n.Tag, XmlNode).Value = "No camera")
+                                 Run(editor, "tvLang_AfterLabelEdit", tv, New NodeLabelEditEventArgs(node, "No camera found"))
+                                 Run(editor, "mnuFileSave_Click", editor, EventArgs.Empty)
+                                 Run(editor, "mnuExit_Click", editor, EventArgs.Empty)
+                             End Sub)
+        Run(frm, "mnuEditLang_Click", frm, EventArgs.Empty)
+        Dim saved As New XmlDocument
+        saved.Load(LangSettingsPath)
+        Assert.Equal("No camera found", saved.SelectSingleNode("/root/frmMain/NoCamFound/English").InnerText)
+        Dim answer As New Timer With {.Interval = 50}
+        AddHandler answer.Tick, AddressOf AnswerPrompts
+        answer.Start()
+        Try
+            Run(frm, "LanguageToolStripMenuItem_Click", Menu(frm, "mnuLangEnglish"), EventArgs.Empty)
+            Assert.Equal("No camera found", GetLang("NoCamFound", "Keine Kamera gefunden!", frm))
+        Finally
+            BackToGerman(frm)
+            answer.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SearchReplace_RenamesTheMatchingFilesOfTheShownFolder()
+        Dim frm As BrabeTro.frmMain = CType(Main(), BrabeTro.frmMain)
+        Dim folder As String = Path.Combine(Dir, "rename")
+        Directory.CreateDirectory(folder)
+        For Each name As String In {"IMG_0001.txt", "IMG_0002.txt", "notes.txt"}
+            System.IO.File.WriteAllText(Path.Combine(folder, name), name)
+        Next
+        Run(frm, "LoadListView", folder)
+        Pump(800)
+        Run(frm, "mnuSearchReplace_Click", frm, EventArgs.Empty)
+        Dim sr As frmSRFiles = CType(Mb(frm, "_frmSR"), frmSRFiles)
+        sr.txtSearch.Text = "IMG_"
+        sr.btnSearch.PerformClick()
+        sr.txtreplace.Text = "Urlaub_"
+        sr.btnSRAll.PerformClick()
+        sr.Hide()
+        Assert.Equal({"Urlaub_0001.txt", "Urlaub_0002.txt", "notes.txt"}, Directory.GetFiles(folder).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f, StringComparer.Ordinal).ToArray)
+    End Sub
+End Class
