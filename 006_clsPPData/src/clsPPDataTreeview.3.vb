@@ -183,7 +183,7 @@ Partial Public Class clsPPDataTreeview
         RefreshDNodeProps(dnp)
         Dim dr As dsPP.CategoriesRow = dnp.CategoryRow
         Dim drPCat As ParentCategoriesRow = dnp.ParentCategoryRow
-        If dr Is Nothing Then Exit Sub
+        If dr Is Nothing OrElse drPCat Is Nothing Then Exit Sub
         ' A node may still point at rows that were deleted or removed from the dataset; selection
         ' goes ahead, but no event is raised and nothing is loaded.
         If dr.RowState = DataRowState.Detached OrElse _

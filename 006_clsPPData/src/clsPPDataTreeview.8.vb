@@ -317,7 +317,7 @@ Partial Public Class clsPPDataTreeview
         End If
 
         If Me.SelectedNode Is Nothing Then
-
+            LoadData(_lvData, pCatID, "")
         Else
             LoadData(_lvData, pCatID, Me.SelectedNode.FullPath)
 

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports System.Drawing.Imaging
 
 ''' <summary>
@@ -8,48 +7,7 @@ Imports System.Drawing.Imaging
 ''' </summary>
 Public Class FrmMainTests
     Implements IClassFixture(Of EndOfRun)
-    Private Const Flags As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static
-    Private Shared _main As Form
-    Private Shared _app As Object
     Private Shared ReadOnly Dir As String = Path.Combine(Path.GetDirectoryName(GetType(FrmMainTests).Assembly.Location), "pics" & Guid.NewGuid().ToString("N"))
-
-    Private Shared Function Mb(ByVal o As Object, ByVal name As String) As Object
-        Dim t As Type = If(TypeOf o Is Type, CType(o, Type), o.GetType)
-        Dim inst As Object = If(TypeOf o Is Type, Nothing, o)
-        Dim p As PropertyInfo = t.GetProperty(name, Flags)
-        If p IsNot Nothing Then Return p.GetValue(inst, Nothing)
-        Return t.GetField(name, Flags).GetValue(inst)
-    End Function
-
-    Private Shared Function Run(ByVal o As Object, ByVal name As String, ParamArray args() As Object) As Object
-        Return o.GetType.GetMethod(name, Flags).Invoke(o, args)
-    End Function
-
-    Private Shared Sub Pump(ByVal ms As Integer)
-        Dim t As Date = Now.AddMilliseconds(ms)
-        Do While Now < t
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        Loop
-    End Sub
-
-    ''' <summary>Clicks Yes in the licence dialog and closes any other modal window of the start.</summary>
-    Private Shared Sub AnswerDialogs(ByVal sender As Object, ByVal e As EventArgs)
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray
-            If f Is _main OrElse Not f.Modal Then Continue For
-            Dim yes As Button = FindButton(f, DialogResult.Yes)
-            If yes IsNot Nothing Then yes.PerformClick() Else f.Close()
-        Next
-    End Sub
-
-    Private Shared Function FindButton(ByVal c As Control, ByVal r As DialogResult) As Button
-        For Each child As Control In c.Controls
-            If TypeOf child Is Button AndAlso CType(child, Button).DialogResult = r Then Return CType(child, Button)
-            Dim b As Button = FindButton(child, r)
-            If b IsNot Nothing Then Return b
-        Next
-        Return Nothing
-    End Function
 
     Private Shared Sub MakeJpeg(ByVal file As String, ByVal c As Color)
         Using b As New Bitmap(80, 60)
@@ -60,30 +18,14 @@ Public Class FrmMainTests
         End Using
     End Sub
 
-    ''' <summary>Starts the program's main window once, from a fresh settings file and catalogue.</summary>
+    ''' <summary>Starts the program's main window once, on a folder with two pictures; only its Yes buttons answer.</summary>
     Private Shared Function Main() As Form
         If _main IsNot Nothing Then Return _main
-        Dim appDir As String = Path.GetDirectoryName(GetType(BrabeTro.frmMain).Assembly.Location)
-        File.Delete(Path.Combine(appDir, "BrabeTroSettings.XML"))
-        File.Delete(Path.Combine(appDir, "Database", "PPSqlite.sqlite"))
         Directory.CreateDirectory(Dir)
         MakeJpeg(Path.Combine(Dir, "a.jpg"), Color.Blue)
         MakeJpeg(Path.Combine(Dir, "b.jpg"), Color.Green)
-
-        Dim appType As Type = GetType(BrabeTro.frmMain).Assembly.GetType("BrabeTro.My.MyApplication")
-        _app = Activator.CreateInstance(appType, True)
-        appType.GetMethod("OnCreateMainForm", Flags).Invoke(_app, Nothing)
-        _main = CType(Mb(_app, "MainForm"), Form)
-        Dim answer As New Timer With {.Interval = 300}
-        AddHandler answer.Tick, AddressOf AnswerDialogs
-        answer.Start()
-        _main.Show()
-        _main.Activate()
-        Dim t As Date = Now.AddSeconds(90)
-        Do Until CType(_main, BrabeTro.frmMain).Initialized OrElse Now > t
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        Loop
+        Buttons = {DialogResult.Yes}
+        StartMain()
         Return _main
     End Function
 
@@ -143,19 +85,5 @@ Public Class FrmMainTests
         Run(frm, "mnuAddFav_Click", frm.mnuAddFav, EventArgs.Empty)
         Assert.Equal(before + 1, frm.DBPP.Favorites.Count)
         Assert.Equal(items + 1, frm.mnuFavorites.DropDownItems.Count)
-    End Sub
-End Class
-
-''' <summary>After the last test: the program's shutdown flag and the end of its message loop, so the run unloads.</summary>
-Public Class EndOfRun
-    Implements IDisposable
-    Public Sub Dispose() Implements IDisposable.Dispose
-        ClsGlobal.gShutdown = True
-        ' Disposed here, the windows' controls are not left to Mono's finalizers after the display is gone.
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray
-            f.Dispose()
-        Next
-        Application.Exit()
-        Threading.Thread.Sleep(2000)
     End Sub
 End Class

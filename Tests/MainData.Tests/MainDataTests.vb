@@ -6,9 +6,7 @@ Imports System.Drawing.Imaging
 ''' The WIA and TWAIN stand-ins read their device folders from the environment, set before the start.
 ''' </summary>
 Public Class MainDataTests
-    Implements IClassFixture(Of Closer)
-    Private Const Flags As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static
-    Private Shared _main As BrabeTro.frmMain
+    Implements IClassFixture(Of EndOfRun)
     ''' <summary>Beside the test assembly: the shared temp folder is too busy for the tree's folder watchers.</summary>
     Private Shared ReadOnly Root As String = Path.Combine(Path.GetDirectoryName(GetType(MainDataTests).Assembly.Location), "maindata")
     Private Shared ReadOnly Pics As String = Path.Combine(Root, "pics")
@@ -17,12 +15,6 @@ Public Class MainDataTests
     ''' <summary>The next dialog's answer: True when it handled the form. Texts of the message boxes seen.</summary>
     Private Shared _answer As Func(Of Form, Boolean)
     Private Shared ReadOnly Seen As New List(Of String)
-
-    Private Shared Function Mb(ByVal o As Object, ByVal name As String) As Object
-        Dim p As PropertyInfo = o.GetType.GetProperty(name, Flags)
-        If p IsNot Nothing Then Return p.GetValue(o, Nothing)
-        Return o.GetType.GetField(name, Flags).GetValue(o)
-    End Function
 
     Private Shared Function Run(ByVal name As String, ParamArray args() As Object) As Object
         Try
@@ -43,14 +35,6 @@ Public Class MainDataTests
         Run(handler, _main, EventArgs.Empty)
     End Sub
 
-    Private Shared Sub Pump(ByVal ms As Integer)
-        Dim t As Date = Now.AddMilliseconds(ms)
-        Do While Now < t
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        Loop
-    End Sub
-
     Private Shared Sub Picture(ByVal file As String, ByVal c As Color)
         Directory.CreateDirectory(Path.GetDirectoryName(file))
         Using b As New Bitmap(80, 60), g As Graphics = Graphics.FromImage(b)
@@ -58,34 +42,6 @@ Public Class MainDataTests
             b.Save(file, ImageFormat.Jpeg)
         End Using
     End Sub
-
-    ''' <summary>Answers modal windows: the test's answer first, else Yes, else the accept button, else close.</summary>
-    Private Shared Sub AnswerDialogs(ByVal sender As Object, ByVal e As EventArgs)
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray
-            If f Is _main OrElse Not f.Modal OrElse Not f.Visible Then Continue For
-            Dim text As FieldInfo = f.GetType.GetField("msgbox_text", Flags)
-            If text IsNot Nothing Then Seen.Add(CStr(text.GetValue(f)))
-            Dim a As Func(Of Form, Boolean) = _answer
-            If a IsNot Nothing AndAlso a(f) Then _answer = Nothing : Continue For
-            Dim yes As Button = FindButton(f, DialogResult.Yes)
-            If yes IsNot Nothing Then
-                yes.PerformClick()
-            ElseIf f.AcceptButton IsNot Nothing Then
-                f.AcceptButton.PerformClick()
-            Else
-                f.Close()
-            End If
-        Next
-    End Sub
-
-    Private Shared Function FindButton(ByVal c As Control, ByVal r As DialogResult) As Button
-        For Each child As Control In c.Controls
-            If TypeOf child Is Button AndAlso CType(child, Button).DialogResult = r Then Return CType(child, Button)
-            Dim b As Button = FindButton(child, r)
-            If b IsNot Nothing Then Return b
-        Next
-        Return Nothing
-    End Function
 
     ''' <summary>Answers the next file dialog with this file name (Nothing = Cancel).</summary>
     Private Shared Sub AnswerFile(ByVal file As String)
@@ -108,12 +64,10 @@ Public Class MainDataTests
                   End Function
     End Sub
 
-    ''' <summary>Starts the program's main window once, from a fresh settings file and catalogue.</summary>
+    ''' <summary>Starts the program's main window once, from a fresh settings file and catalogue, on the pictures folder.
+    ''' Its modal windows are answered by _answer first (dropped once it handled one), else Yes, else the accept button, else closed.</summary>
     Private Shared Function Main() As BrabeTro.frmMain
         If _main IsNot Nothing Then Return _main
-        Dim appDir As String = Path.GetDirectoryName(GetType(BrabeTro.frmMain).Assembly.Location)
-        File.Delete(Path.Combine(appDir, "BrabeTroSettings.XML"))
-        File.Delete(Path.Combine(appDir, "Database", "PPSqlite.sqlite"))
         If Directory.Exists(Root) Then Directory.Delete(Root, True)
         Picture(Path.Combine(Pics, "a.jpg"), Color.Blue)
         Picture(Path.Combine(Pics, "b.jpg"), Color.Green)
@@ -122,21 +76,17 @@ Public Class MainDataTests
         Environment.SetEnvironmentVariable("BRABETRO_WIA_SCANNER", Scanner)
         Environment.SetEnvironmentVariable("BRABETRO_WIA_CAMERA", Camera)
         Environment.SetEnvironmentVariable("BRABETRO_TWAIN_SCANNER", Path.Combine(Root, "twain"))
-
-        Dim appType As Type = GetType(BrabeTro.frmMain).Assembly.GetType("BrabeTro.My.MyApplication")
-        Dim app As Object = Activator.CreateInstance(appType, True)
-        appType.GetMethod("OnCreateMainForm", Flags).Invoke(app, Nothing)
-        _main = CType(Mb(app, "MainForm"), BrabeTro.frmMain)
-        Dim answer As New Timer With {.Interval = 200}
-        AddHandler answer.Tick, AddressOf AnswerDialogs
-        answer.Start()
-        _main.Show()
-        _main.Activate()
-        Dim t As Date = Now.AddSeconds(90)
-        Do Until _main.Initialized OrElse Now > t
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        Loop
+        Answer = Function(f)
+                     Dim text As FieldInfo = f.GetType.GetField("msgbox_text", Flags)
+                     If text IsNot Nothing Then Seen.Add(CStr(text.GetValue(f)))
+                     Dim a As Func(Of Form, Boolean) = _answer
+                     If a IsNot Nothing AndAlso a(f) Then _answer = Nothing : Return True
+                     If FindButton(f, DialogResult.Yes) IsNot Nothing OrElse f.AcceptButton Is Nothing Then Return False
+                     f.AcceptButton.PerformClick()
+                     Return True
+                 End Function
+        Buttons = {DialogResult.Yes}
+        StartMain(200)
         Run("LoadListView", Pics)
         Pump(1000)
         Return _main
@@ -296,17 +246,5 @@ Public Class MainDataTests
         ' Saved into the temp folder, then handed to the shell, which this machine lacks for a .msi.
         Assert.Contains(Directory.GetFiles(Path.GetTempPath, "SetupBrabeTroTest*.msi"), Function(f) File.GetLastWriteTime(f) >= started AndAlso File.ReadAllText(f) = "setup")
         File.Delete(setup)
-    End Sub
-End Class
-
-''' <summary>Closes the main window after the tests, so the runner ends.</summary>
-Public Class Closer
-    Implements IDisposable
-    Public Sub Dispose() Implements IDisposable.Dispose
-        gShutdown = True
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray
-            f.Dispose()
-        Next
-        Application.Exit()
     End Sub
 End Class

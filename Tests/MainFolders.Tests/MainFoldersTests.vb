@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports System.Drawing.Imaging
 
 ''' <summary>
@@ -8,16 +7,8 @@ Imports System.Drawing.Imaging
 ''' starts it; the licence dialog is accepted through its Yes button.
 ''' </summary>
 Public Class MainFoldersTests
-    Implements IClassFixture(Of Closer)
-    Private Const Flags As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static
-    Private Shared _main As BrabeTro.frmMain
+    Implements IClassFixture(Of EndOfRun)
     Private Shared ReadOnly Dir As String = Path.Combine(Path.GetDirectoryName(GetType(MainFoldersTests).Assembly.Location), "mainfolders")
-
-    Private Shared Function Mb(ByVal o As Object, ByVal name As String) As Object
-        Dim p As PropertyInfo = o.GetType.GetProperty(name, Flags)
-        If p IsNot Nothing Then Return p.GetValue(o, Nothing)
-        Return o.GetType.GetField(name, Flags).GetValue(o)
-    End Function
 
     Private Shared Sub Click(ByVal name As String)
         Dim t As Date = Now.AddSeconds(5)
@@ -50,41 +41,17 @@ Public Class MainFoldersTests
         Pump(800)
     End Sub
 
-    Private Shared Sub Pump(ByVal ms As Integer)
-        Dim t As Date = Now.AddMilliseconds(ms)
-        Do While Now < t
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        Loop
-    End Sub
-
-    Private Shared Sub AnswerDialogs(ByVal sender As Object, ByVal e As EventArgs)
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray
-            If f Is _main OrElse Not f.Modal Then Continue For
-            Dim yes As Button = FindYes(f)
-            If yes IsNot Nothing Then yes.PerformClick() Else f.Close()
-        Next
-    End Sub
-
     Private Shared Function FindYes(ByVal c As Control) As Button
-        For Each child As Control In c.Controls
-            If TypeOf child Is Button AndAlso CType(child, Button).DialogResult = DialogResult.Yes Then Return CType(child, Button)
-            Dim b As Button = FindYes(child)
-            If b IsNot Nothing Then Return b
-        Next
-        Return Nothing
+        Return FindButton(c, DialogResult.Yes)
     End Function
 
     Private Shared Function Lv() As PictureListView.ucPictureListview
         Return CType(Mb(Main(), "Listview"), PictureListView.ucPictureListview)
     End Function
 
-    ''' <summary>Starts the main window once on a folder with two pictures and a subfolder.</summary>
+    ''' <summary>Starts the main window once on a folder with two pictures and a subfolder; only its Yes buttons answer.</summary>
     Private Shared Function Main() As BrabeTro.frmMain
         If _main IsNot Nothing Then Return _main
-        Dim appDir As String = Path.GetDirectoryName(GetType(BrabeTro.frmMain).Assembly.Location)
-        File.Delete(Path.Combine(appDir, "BrabeTroSettings.XML"))
-        File.Delete(Path.Combine(appDir, "Database", "PPSqlite.sqlite"))
         If Directory.Exists(Dir) Then Directory.Delete(Dir, True)
         Directory.CreateDirectory(Path.Combine(Dir, "sub"))
         For Each n As String In {"a.jpg", "b.jpg", Path.Combine("sub", "c.jpg")}
@@ -92,19 +59,8 @@ Public Class MainFoldersTests
                 b.Save(Path.Combine(Dir, n), ImageFormat.Jpeg)
             End Using
         Next
-        Dim appType As Type = GetType(BrabeTro.frmMain).Assembly.GetType("BrabeTro.My.MyApplication")
-        Dim app As Object = Activator.CreateInstance(appType, True)
-        appType.GetMethod("OnCreateMainForm", Flags).Invoke(app, Nothing)
-        _main = CType(appType.GetProperty("MainForm", Flags).GetValue(app, Nothing), BrabeTro.frmMain)
-        Dim answer As New Timer With {.Interval = 300}
-        AddHandler answer.Tick, AddressOf AnswerDialogs
-        answer.Start()
-        _main.Show()
-        Dim t As Date = Now.AddSeconds(90)
-        Do Until _main.Initialized OrElse Now > t
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        Loop
+        Buttons = {DialogResult.Yes}
+        StartMain()
         Return _main
     End Function
 
@@ -238,17 +194,5 @@ Public Class MainFoldersTests
         Assert.True(a.Selected AndAlso b.Selected)
         Click("mnuUncheck_Click")
         Assert.Equal(0, Lv.CheckedItems.Count)
-    End Sub
-End Class
-
-''' <summary>Closes the main window after the last test, so the runner can end.</summary>
-Public Class Closer
-    Implements IDisposable
-    Public Sub Dispose() Implements IDisposable.Dispose
-        gShutdown = True
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray
-            f.Dispose()
-        Next
-        Application.Exit()
     End Sub
 End Class

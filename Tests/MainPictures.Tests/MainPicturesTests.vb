@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports System.Drawing.Imaging
 Imports System.Drawing.Printing
 
@@ -11,10 +10,6 @@ Imports System.Drawing.Printing
 Public Class MainPicturesTests
     Implements IDisposable, IClassFixture(Of EndOfRun)
 
-    Private Const Flags As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static
-    Private Shared _main As BrabeTro.frmMain
-    Private Shared Answer As Func(Of Form, Boolean)
-    Private Shared Shown As New List(Of String)
     Private ReadOnly Dir As String = Path.Combine(Path.GetDirectoryName(GetType(MainPicturesTests).Assembly.Location), "mpt" & Guid.NewGuid().ToString("N"))
 
     Public Sub New()
@@ -31,52 +26,9 @@ Public Class MainPicturesTests
     End Sub
 
 #Region "Helpers"
-    Private Shared Function Mb(ByVal o As Object, ByVal name As String) As Object
-        Dim t As Type = If(TypeOf o Is Type, CType(o, Type), o.GetType)
-        Dim inst As Object = If(TypeOf o Is Type, Nothing, o)
-        Dim p As PropertyInfo = t.GetProperty(name, Flags)
-        If p IsNot Nothing Then Return p.GetValue(inst, Nothing)
-        Return t.GetField(name, Flags).GetValue(inst)
-    End Function
-
     Private Shared Sub SetMb(ByVal o As Object, ByVal name As String, ByVal value As Object)
         o.GetType.GetField(name, Flags).SetValue(o, value)
     End Sub
-
-    Private Shared Function Run(ByVal o As Object, ByVal name As String, ParamArray args() As Object) As Object
-        Return o.GetType.GetMethod(name, Flags).Invoke(o, args)
-    End Function
-
-    Private Shared Sub Click(ByVal o As Object, ByVal name As String)
-        Run(o, name, o, EventArgs.Empty)
-    End Sub
-
-    Private Shared Sub Pump(ByVal ms As Integer)
-        Dim t As Date = Now.AddMilliseconds(ms)
-        Do While Now < t
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        Loop
-    End Sub
-
-    Private Shared Sub AnswerDialogs(ByVal sender As Object, ByVal e As EventArgs)
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray
-            If f Is _main OrElse Not f.Modal OrElse Not f.Visible Then Continue For
-            Shown.Add(f.GetType.Name & ":" & f.Text)
-            If Answer IsNot Nothing AndAlso Answer(f) Then Continue For
-            Dim b As Button = If(If(FindButton(f, DialogResult.Yes), FindButton(f, DialogResult.OK)), FindButton(f, DialogResult.None))
-            If b IsNot Nothing Then b.PerformClick() Else f.Close()
-        Next
-    End Sub
-
-    Private Shared Function FindButton(ByVal c As Control, ByVal r As DialogResult) As Button
-        For Each child As Control In c.Controls
-            If TypeOf child Is Button AndAlso If(r = DialogResult.None, {"Yes", "Ja", "OK"}.Contains(child.Text.Replace("&", "")), CType(child, Button).DialogResult = r) Then Return CType(child, Button)
-            Dim b As Button = FindButton(child, r)
-            If b IsNot Nothing Then Return b
-        Next
-        Return Nothing
-    End Function
 
     Private Function MakeJpeg(ByVal name As String, ByVal w As Integer, ByVal h As Integer) As String
         Dim f As String = Path.Combine(Dir, name)
@@ -88,35 +40,6 @@ Public Class MainPicturesTests
             b.Save(f, ImageFormat.Jpeg)
         End Using
         Return f
-    End Function
-
-    Private Shared Function SizeOf(ByVal f As String) As Size
-        Using img As Image = Image.FromFile(f)
-            Return img.Size
-        End Using
-    End Function
-
-    ''' <summary>Starts the main window once, from a fresh settings file and catalogue.</summary>
-    Private Shared Function Main() As BrabeTro.frmMain
-        If _main IsNot Nothing Then Return _main
-        Dim appDir As String = Path.GetDirectoryName(GetType(BrabeTro.frmMain).Assembly.Location)
-        File.Delete(Path.Combine(appDir, "BrabeTroSettings.XML"))
-        File.Delete(Path.Combine(appDir, "Database", "PPSqlite.sqlite"))
-        Dim appType As Type = GetType(BrabeTro.frmMain).Assembly.GetType("BrabeTro.My.MyApplication")
-        Dim app As Object = Activator.CreateInstance(appType, True)
-        appType.GetMethod("OnCreateMainForm", Flags).Invoke(app, Nothing)
-        _main = CType(Mb(app, "MainForm"), BrabeTro.frmMain)
-        Dim answerTimer As New Timer With {.Interval = 300}
-        AddHandler answerTimer.Tick, AddressOf AnswerDialogs
-        answerTimer.Start()
-        _main.Show()
-        _main.Activate()
-        Dim t As Date = Now.AddSeconds(90)
-        Do Until _main.Initialized OrElse Now > t
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        Loop
-        Return _main
     End Function
 
     ''' <summary>Shows Dir in the list, with the named items selected.</summary>
@@ -295,19 +218,4 @@ Public Class MainPicturesTests
         Assert.Contains("a.jpg", mail)
     End Sub
 #End Region
-End Class
-
-''' <summary>After the last test: the program's shutdown flag, so that folder-watcher events (the tree watches the
-''' temp folder, where other programs write) no longer start work while the run unloads.</summary>
-Public Class EndOfRun
-    Implements IDisposable
-    Public Sub Dispose() Implements IDisposable.Dispose
-        ClsGlobal.gShutdown = True
-        ' Disposed here, the windows' controls are not left to Mono's finalizers after the display is gone.
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray
-            f.Dispose()
-        Next
-        Application.Exit()
-        Threading.Thread.Sleep(2000)
-    End Sub
 End Class

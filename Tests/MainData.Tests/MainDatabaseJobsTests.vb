@@ -1,0 +1,154 @@
+''' <summary>
+''' The catalogue jobs of the running main window: its category tree and list, the search (frmQuery),
+''' the import of another catalogue and the favourites menu.
+''' </summary>
+Partial Public Class MainDataTests
+
+    Private Shared ReadOnly Property Tree As clsPPData.clsPPDataTreeview
+        Get
+            Return CType(Mb(Main(), "clsTVData"), clsPPData.clsPPDataTreeview)
+        End Get
+    End Property
+
+    Private Shared Function Invoke(ByVal o As Object, ByVal name As String, ParamArray args() As Object) As Object
+        Try
+            Return o.GetType.GetMethods(Flags).First(Function(m) m.Name = name AndAlso m.GetParameters.Length = args.Length).Invoke(o, args)
+        Catch ex As TargetInvocationException
+            Throw ex.InnerException
+        End Try
+    End Function
+
+    ''' <summary>Answers the next text prompt (InputBox) with text.</summary>
+    Private Shared Sub AnswerText(ByVal text As String)
+        _answer = Function(f)
+                      Dim box As TextBox = f.Controls.OfType(Of TextBox).FirstOrDefault
+                      If box Is Nothing Then Return False
+                      box.Text = text
+                      f.AcceptButton.PerformClick()
+                      Return True
+                  End Function
+    End Sub
+
+    ''' <summary>A category under the root, added through the tree's menu as a user names it.</summary>
+    Private Shared Function AddCategory(ByVal name As String) As TreeNode
+        Tree.SelectedNode = Tree.Nodes(0)
+        AnswerText(name)
+        Invoke(Tree, "CMnuAddCat_Click", Tree, EventArgs.Empty)
+        Return Tree.Nodes(0).Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = name)
+    End Function
+
+    ''' <summary>Drops the shown folder's pictures on a category node and picks "copy" in the tree's copy/move menu.</summary>
+    Private Shared Sub DropPictures(ByVal node As TreeNode)
+        Run("LoadListView", Pics)
+        Pump(800)
+        Dim files As String() = {Path.Combine(Pics, "a.jpg"), Path.Combine(Pics, "b.jpg")}
+        Dim menu As New Timer With {.Interval = 200}
+        AddHandler menu.Tick, Sub()
+                                  If Not CType(Mb(Tree, "cmnuCopyMove"), ContextMenuStrip).Visible Then Exit Sub
+                                  menu.Stop()
+                                  CType(Mb(Tree, "cmnuCopy"), ToolStripItem).PerformClick()
+                              End Sub
+        menu.Start()
+        node.EnsureVisible()
+        Dim p As Point = Tree.PointToScreen(New Point(node.Bounds.X + 5, node.Bounds.Y + 5))
+        Invoke(Tree, "clsTVDragDrop", Tree, New DragEventArgs(New DataObject(DataFormats.FileDrop, files), 0, p.X, p.Y, DragDropEffects.Copy Or DragDropEffects.Move, DragDropEffects.None))
+        menu.Dispose()
+    End Sub
+
+    ''' <summary>The list's pictures from the catalogue (unsaved and checked items of other jobs stay in front of any view).</summary>
+    Private Shared Function Shown() As clsPPData.clsPictureDataListview.DataLVItem()
+        Return CType(LV.Items, ListView.ListViewItemCollection).OfType(Of clsPPData.clsPictureDataListview.DataLVItem).ToArray
+    End Function
+
+    Private Shared Function Count(ByVal sql As String) As Integer
+        Return Main().DBPP.ExecuteScalarInt(sql)
+    End Function
+
+    <Fact>
+    Public Sub Categories_AddDropShowAndDelete_FromTheWindowsTreeAndList()
+        Dim frm = Main()
+        Dim node As TreeNode = AddCategory("Holidays")
+        Dim id As Long = CType(node.Tag, clsPPData.clsPPDataTreeview.DataNodeProps).CategoryRow.ID
+        DropPictures(node)
+        Assert.Equal(2, Count("SELECT COUNT(*) FROM CategoriesOfPictures WHERE CategoryID = " & id))
+        Tree.SelectedNode = node
+        Pump(500)
+        Assert.Contains("Holidays", frm.Text)
+        Assert.Equal({"a.jpg", "b.jpg"}, Shown.Select(Function(i) Path.GetFileName(i.Name)).OrderBy(Function(s) s).ToArray)
+        Invoke(Tree, "cMnuDelete_Click", Tree, EventArgs.Empty)
+        Assert.DoesNotContain(Tree.Nodes(0).Nodes.Cast(Of TreeNode), Function(n) n.Text = "Holidays")
+        Assert.Equal(0, Count("SELECT COUNT(*) FROM ParentCategories WHERE CategoryID = " & id))
+        Run("LoadListView", Pics)
+    End Sub
+
+    <Fact>
+    Public Sub Database_Search_ShowsTheMatchingPicturesAndTheRootStaysSelectable()
+        Dim frm = Main()
+        Dim node As TreeNode = AddCategory("Searched")
+        DropPictures(node)
+        _answer = Function(f)
+                      If f.GetType.Name <> "frmQuery" Then Return False
+                      CType(Mb(f, "txtName"), TextBox).Text = "b.jp"
+                      Return False
+                  End Function
+        Click("mnuSearchDatabase_Click")
+        Pump(500)
+        Assert.Equal({"Searched"}, Tree.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToArray)
+        Assert.Equal({Path.Combine(Pics, "b.jpg")}, Shown.Select(Function(i) i.Name).ToArray)
+        ' The root's own link row is not among the results; selecting the root must not fail.
+        Tree.SelectedNode = Tree.Nodes(0)
+        Tree.cmnuRefresh_Click(Tree, EventArgs.Empty)
+        Tree.SelectedNode = Tree.Nodes(0).Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Searched")
+        Invoke(Tree, "cMnuDelete_Click", Tree, EventArgs.Empty)
+        Run("LoadListView", Pics)
+    End Sub
+
+    <Fact>
+    Public Sub Database_Import_BringsTheOtherCataloguesCategoryAndPicture()
+        Dim frm = Main()
+        Dim other As String = Path.Combine(Root, "other.sqlite")
+        Dim pic As String = Path.Combine(Root, "trip", "c.jpg")
+        Picture(pic, Color.Orange)
+        File.Copy(Path.Combine(Path.GetDirectoryName(GetType(BrabeTro.frmMain).Assembly.Location), "Database", "PPSqliteEmpty.sqlite"), other, True)
+        Using db As New clsPPData.dsPP(other, Nothing, Nothing)
+            db.ExecuteCommand("INSERT INTO Categories VALUES (1, 'Trip'); INSERT INTO ParentCategories VALUES (1, 1, 0, '', 0); " &
+                              "INSERT INTO Pictures VALUES (0, '" & pic & "', 'sunny', '', 'c.jpg', '2026-01-02 03:04:05', '2026-01-02 03:04:05', 80, 60, 100, 0); " &
+                              "INSERT INTO CategoriesOfPictures VALUES (0, 0, 1, 0)")
+        End Using
+        ' As after the start, no category is selected: the tree is still refreshed.
+        Tree.SelectedNode = Nothing
+        AnswerFile(other)
+        Click("mnuImportDatabase_Click")
+        Assert.Empty(Seen)
+        Assert.Equal(1, Count("SELECT COUNT(*) FROM CategoriesOfPictures o JOIN Categories c ON c.ID = o.CategoryID JOIN Pictures p ON p.ID = o.PictureID WHERE c.Name = 'Trip' AND p.Comment = 'sunny'"))
+        Assert.Contains(Tree.Nodes(0).Nodes.Cast(Of TreeNode), Function(n) n.Text = "Trip")
+    End Sub
+
+    <Fact>
+    Public Sub Favourites_AddFolderAndOpenItsFavourite_FromTheMenu()
+        Dim frm = Main()
+        Dim elsewhere As String = Path.Combine(Root, "elsewhere")
+        Picture(Path.Combine(elsewhere, "e.jpg"), Color.Gray)
+        Run("LoadListView", Pics)
+        Pump(800)
+        AnswerText("Colours")
+        Run("mnuAddFavFolder_Click", frm.mnuFavAddFolder, EventArgs.Empty)
+        Dim folder As ToolStripMenuItem = frm.mnuFavorites.DropDownItems.OfType(Of ToolStripMenuItem).Last
+        Assert.Equal("Colours", folder.Text)
+        Dim b As String = Path.Combine(Pics, "b.jpg")
+        LV.SelImagePath = b
+        folder.DropDownItems.Cast(Of ToolStripItem).Single(Function(i) i.Name.StartsWith("fldrAddFAv")).PerformClick()
+        Dim fav As ToolStripItem = folder.DropDownItems.Cast(Of ToolStripItem).Single(Function(i) i.Text = "b.jpg")
+        Run("LoadListView", elsewhere)
+        Pump(800)
+        ' The viewer borrows the menu's items; opening the main menu takes them back.
+        Dim viewer As Object = Mb(frm, "_frmViewer")
+        Invoke(viewer, "mnuFavorites_DropDownOpening", viewer, EventArgs.Empty)
+        Assert.Empty(frm.mnuFavorites.DropDownItems)
+        Run("mnuFavorites_DropDownOpening", frm.mnuFavorites, EventArgs.Empty)
+        Assert.Contains(folder, frm.mnuFavorites.DropDownItems.Cast(Of ToolStripItem))
+        fav.PerformClick()
+        Pump(800)
+        Assert.Equal(Pics, CStr(LV.path))
+    End Sub
+End Class
