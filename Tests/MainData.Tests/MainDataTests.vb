@@ -50,7 +50,8 @@ Public Class MainDataTests
                       If file Is Nothing Then f.CancelButton.PerformClick() : Return True
                       Dim name As ComboBox = f.Controls.OfType(Of ComboBox).First(Function(c) c.GetType Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown)
                       name.Text = file
-                      f.AcceptButton.PerformClick()
+                      ' Clicked from the dialog's own loop, not in the answering tick: a box that the click raises gets answered too.
+                      f.BeginInvoke(New MethodInvoker(AddressOf f.AcceptButton.PerformClick))
                       Return True
                   End Function
     End Sub

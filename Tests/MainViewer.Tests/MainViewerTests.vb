@@ -44,7 +44,8 @@ Public Class MainViewerTests
                    Dim tb As Control = If(All(f).FirstOrDefault(Function(c) TypeOf c Is TextBox), All(f).OfType(Of ComboBox).FirstOrDefault(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown))
                    If tb Is Nothing Then Return False
                    tb.Text = text
-                   If f.AcceptButton IsNot Nothing Then f.AcceptButton.PerformClick() : Return True
+                   ' Clicked from the dialog's own loop, not in the answering tick: a box that the click raises gets answered too.
+                   If f.AcceptButton IsNot Nothing Then f.BeginInvoke(New MethodInvoker(AddressOf f.AcceptButton.PerformClick)) : Return True
                    Return False
                End Function
     End Function
