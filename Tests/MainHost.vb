@@ -64,6 +64,41 @@ Friend Module MainHost
         End Using
     End Function
 
+    ''' <summary>Writes a w x h JPEG (blue, with a red ellipse in its upper left quarter) as dir/name.</summary>
+    Friend Function MakeJpeg(ByVal dir As String, ByVal name As String, ByVal w As Integer, ByVal h As Integer) As String
+        Dim f As String = IO.Path.Combine(dir, name)
+        Using b As New Bitmap(w, h)
+            Using g As Graphics = Graphics.FromImage(b)
+                g.Clear(Color.SteelBlue)
+                g.FillEllipse(Brushes.Red, 0, 0, w \ 2, h \ 2)
+            End Using
+            b.Save(f, Imaging.ImageFormat.Jpeg)
+        End Using
+        Return f
+    End Function
+
+    ''' <summary>Shows dir in the list with the named items selected, once the list holds an item for each of its files.</summary>
+    Friend Function ShowFolder(ByVal dir As String, ParamArray selected() As String) As ListView
+        Dim frm As BrabeTro.frmMain = Main()
+        Dim lv As ListView = CType(Mb(frm, "Listview"), ListView)
+        Dim t As Date = Now.AddSeconds(10)
+        Do Until CStr(CType(lv, Object).path) = dir OrElse Now > t
+            Run(frm, "LoadListView", dir)
+            Pump(300)
+        Loop
+        Do Until lv.Items.Cast(Of ListViewItem).Count(Function(i) i.Name.StartsWith(dir)) >= IO.Directory.GetFiles(dir).Length OrElse Now > t
+            Pump(100)
+        Loop
+        Pump(300)
+        lv.SelectedItems.Clear()
+        If selected.Length > 0 Then CType(lv, Object).SelImagePath = IO.Path.Combine(dir, selected(0))
+        For Each it As ListViewItem In lv.Items
+            it.Selected = selected.Any(Function(n) IO.Path.Combine(dir, n) = it.Name)
+        Next
+        Pump(300)
+        Return lv
+    End Function
+
     Friend Function Main() As BrabeTro.frmMain
         If _main Is Nothing Then StartMain()
         Return _main

@@ -11,33 +11,32 @@ Public Class MainFoldersTests
     Private Shared ReadOnly Dir As String = Path.Combine(Path.GetDirectoryName(GetType(MainFoldersTests).Assembly.Location), "mainfolders")
 
     Private Shared Sub Click(ByVal name As String)
-        Dim t As Date = Now.AddSeconds(5)
+        WaitIdle(Now.AddSeconds(5))
+        MainHost.Click(_main, name)
+        Pump(400)
+    End Sub
+
+    ''' <summary>Waits until the list draws no thumbnails and loads nothing, or until t.</summary>
+    Private Shared Sub WaitIdle(ByVal t As Date)
         Do While (LibBrabeTro.clsGrafics.IsDrawing > 0 OrElse Lv.isLoading) AndAlso Now < t
             Pump(50)
         Loop
-        _main.GetType.GetMethod(name, Flags).Invoke(_main, New Object() {_main, EventArgs.Empty})
-        Pump(400)
     End Sub
 
     ''' <summary>LoadListView skips a load while thumbnails are drawn, so it waits for them.</summary>
     Private Shared Sub Load(ByVal folder As String)
         Dim t As Date = Now.AddSeconds(10)
         Do
-            Do While (LibBrabeTro.clsGrafics.IsDrawing > 0 OrElse Lv.isLoading) AndAlso Now < t
-                Pump(50)
-            Loop
-            Main().GetType.GetMethod("LoadListView", Flags).Invoke(_main, New Object() {folder})
+            WaitIdle(t)
+            Run(Main(), "LoadListView", folder)
             Pump(300)
         Loop Until Lv.path = folder OrElse Now > t
     End Sub
 
     ''' <summary>Opens a folder as a double click on it in the list does.</summary>
     Private Shared Sub Open(ByVal folder As String)
-        Dim t As Date = Now.AddSeconds(5)
-        Do While (LibBrabeTro.clsGrafics.IsDrawing > 0 OrElse Lv.isLoading) AndAlso Now < t
-            Pump(50)
-        Loop
-        _main.GetType.GetMethod("Listview_SelectFolder", Flags).Invoke(_main, New Object() {Lv, New PictureListView.ucPictureListview.SelectFolderEventArgs(folder)})
+        WaitIdle(Now.AddSeconds(5))
+        Run(_main, "Listview_SelectFolder", Lv, New PictureListView.ucPictureListview.SelectFolderEventArgs(folder))
         Pump(800)
     End Sub
 

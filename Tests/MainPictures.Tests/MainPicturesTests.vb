@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Drawing.Imaging
 Imports System.Drawing.Printing
 
 ''' <summary>
@@ -31,30 +30,11 @@ Public Class MainPicturesTests
     End Sub
 
     Private Function MakeJpeg(ByVal name As String, ByVal w As Integer, ByVal h As Integer) As String
-        Dim f As String = Path.Combine(Dir, name)
-        Using b As New Bitmap(w, h)
-            Using g As Graphics = Graphics.FromImage(b)
-                g.Clear(Color.SteelBlue)
-                g.FillEllipse(Brushes.Red, 0, 0, w \ 2, h \ 2)
-            End Using
-            b.Save(f, ImageFormat.Jpeg)
-        End Using
-        Return f
+        Return MainHost.MakeJpeg(Dir, name, w, h)
     End Function
 
-    ''' <summary>Shows Dir in the list, with the named items selected.</summary>
     Private Function Folder(ParamArray selected() As String) As ListView
-        Dim frm As BrabeTro.frmMain = Main()
-        Dim lv As ListView = CType(Mb(frm, "Listview"), ListView)
-        Run(frm, "LoadListView", Dir)
-        Pump(1200)
-        lv.SelectedItems.Clear()
-        If selected.Length > 0 Then CType(lv, Object).SelImagePath = Path.Combine(Dir, selected(0))
-        For Each it As ListViewItem In lv.Items
-            it.Selected = selected.Contains(it.Text)
-        Next
-        Pump(300)
-        Return lv
+        Return ShowFolder(Dir, selected)
     End Function
 
     Private Shared Function Env(ByVal name As String) As String

@@ -55,37 +55,11 @@ Public Class MainViewerTests
     End Function
 
     Private Function MakeJpeg(ByVal name As String, ByVal w As Integer, ByVal h As Integer) As String
-        Dim f As String = Path.Combine(Dir, name)
-        Using b As New Bitmap(w, h)
-            Using g As Graphics = Graphics.FromImage(b)
-                g.Clear(Color.SteelBlue)
-                g.FillEllipse(Brushes.Red, 0, 0, w \ 2, h \ 2)
-            End Using
-            b.Save(f, ImageFormat.Jpeg)
-        End Using
-        Return f
+        Return MainHost.MakeJpeg(Dir, name, w, h)
     End Function
 
-    ''' <summary>Shows Dir in the list with the named items selected (and checked, for printing).</summary>
     Private Function Folder(ParamArray selected() As String) As ListView
-        Dim frm As BrabeTro.frmMain = Main()
-        Dim lv As ListView = CType(Mb(frm, "Listview"), ListView)
-        Dim t As Date = Now.AddSeconds(10)
-        Do Until CStr(CType(lv, Object).path) = Dir OrElse Now > t
-            Run(frm, "LoadListView", Dir)
-            Pump(300)
-        Loop
-        Do Until lv.Items.Cast(Of ListViewItem).Count(Function(i) i.Name.StartsWith(Dir)) >= Directory.GetFiles(Dir).Length OrElse Now > t
-            Pump(100)
-        Loop
-        Pump(300)
-        lv.SelectedItems.Clear()
-        If selected.Length > 0 Then CType(lv, Object).SelImagePath = Path.Combine(Dir, selected(0))
-        For Each it As ListViewItem In lv.Items
-            it.Selected = selected.Any(Function(n) Path.Combine(Dir, n) = it.Name)
-        Next
-        Pump(300)
-        Return lv
+        Return ShowFolder(Dir, selected)
     End Function
 
     ''' <summary>Opens the viewer on the first of the named pictures.</summary>
