@@ -234,18 +234,21 @@ Public Class MainDataTests
     Public Sub Update_Http_OlderSetupIsIgnored_NewerIsSaved()
         Dim frm = Main()
         Dim serverRoot As String = If(Environment.GetEnvironmentVariable("BRABETRO_UPDATE_ROOT"), "/tmp/brabetro-update")
-        Dim setup As String = Path.Combine(serverRoot, "setup", "SetupBrabeTroTest.msi")
+        ' Not installed by ClickOnce (stubs/ClickOnce), nor below the local application data: the setup route.
+        Dim name As String = If(clsApi.Is64Bit, "SetupBrabeTro64.msi", "SetupBrabeTro.msi")
+        Dim setup As String = Path.Combine(serverRoot, If(clsApi.Is64Bit, "setup64", "setup"), name)
         Directory.CreateDirectory(Path.GetDirectoryName(setup))
         File.WriteAllText(setup, "setup")
         Net.WebRequest.DefaultWebProxy = New Net.WebProxy(If(Environment.GetEnvironmentVariable("BRABETRO_UPDATE_PROXY"), "http://127.0.0.1:8089/"))
         File.SetLastWriteTime(setup, Now.AddYears(-5))
-        frm.CheckForUpdateHttp("http://downloads.example/setup/SetupBrabeTroTest.msi", "SetupBrabeTroTest.msi")
+        Click("mnuUpdate_Click")
         Assert.False(gblnUpdateHTTP)
+        Assert.Equal(2, Seen.Count) ' not from the start menu, then no update found
         File.SetLastWriteTime(setup, Now.AddDays(2))
         Dim started As Date = Now.AddSeconds(-2)
-        frm.CheckForUpdateHttp("http://downloads.example/setup/SetupBrabeTroTest.msi", "SetupBrabeTroTest.msi")
+        Click("mnuUpdate_Click")
         ' Saved into the temp folder, then handed to the shell, which this machine lacks for a .msi.
-        Assert.Contains(Directory.GetFiles(Path.GetTempPath, "SetupBrabeTroTest*.msi"), Function(f) File.GetLastWriteTime(f) >= started AndAlso File.ReadAllText(f) = "setup")
+        Assert.Contains(Directory.GetFiles(Path.GetTempPath, Path.GetFileNameWithoutExtension(name) & "*.msi"), Function(f) File.GetLastWriteTime(f) >= started AndAlso File.ReadAllText(f) = "setup")
         File.Delete(setup)
     End Sub
 End Class

@@ -33,5 +33,12 @@ Namespace My
         Protected Overrides Sub OnCreateMainForm()
             Me.MainForm = Global.BrabeTro.frmMain
         End Sub
+
+        ' Mono's application base has no Deployment: the ClickOnce stand-in (stubs/ClickOnce) answers.
+        Public Shadows ReadOnly Property Deployment As Global.System.Deployment.Application.ApplicationDeployment
+            Get
+                Return Global.System.Deployment.Application.ApplicationDeployment.CurrentDeployment
+            End Get
+        End Property
     End Class
 End Namespace
