@@ -1070,6 +1070,7 @@ Public Class clsFTPFolderTreeview
         Dim serveradr As String
         If MessageBox.Show(String.Format(ClsGlobal.GetLang("ReallyDeleteFTP", "Möchten Sie wirklich den Server {0} aus der Liste löschen?", "general"), SelectedNode.Text), "Remove", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
             serveradr = SelectedNode.Name.Replace("ftp://", "").Replace("http://", "").Replace("https://", "").Replace("/", "")
+            serveradr = clsXML.CreateXMLKey(serveradr.Remove(serveradr.LastIndexOf("@"c), 1).Insert(serveradr.LastIndexOf("@"c), "_")) ' the key the server was added under: user & "_" & address
             ClsGlobal.DeleteSetting("PhotoPrinter", "Server" & serveradr, "")
             ClsGlobal.DeleteSetting("PhotoPrinter", "FTPServer", "Server" & clsXML.CreateXMLKey(serveradr))
             SelectedNode.Remove()

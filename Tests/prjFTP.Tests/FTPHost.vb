@@ -17,6 +17,8 @@ Public Class FTPHost
     Private Shared _env As Dictionary(Of String, String)
     ''' <summary>Messages the program showed while the test ran; each is closed so the test goes on, and fails it.</summary>
     Public ReadOnly Messages As New List(Of String)
+    ''' <summary>The answer the next message box gets, as to a question the test expects; then it is cleared.</summary>
+    Public Reply As DialogResult
     Private WithEvents _watch As New Timer With {.Interval = 300}
 
     Public Class TestTree
@@ -91,6 +93,7 @@ Public Class FTPHost
     Private Sub _watch_Tick(sender As Object, e As EventArgs) Handles _watch.Tick
         For Each f As Form In Application.OpenForms
             If f.Modal AndAlso f.GetType.Name.Contains("MessageBox") Then
+                If Reply <> DialogResult.None Then f.DialogResult = Reply : Reply = DialogResult.None : Exit For
                 Dim fi As Reflection.FieldInfo = f.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                 Messages.Add(f.Text & ": " & If(fi Is Nothing, "", CStr(fi.GetValue(f))))
                 f.Close()
@@ -136,14 +139,18 @@ Public Class FTPHost
         Return p
     End Function
 
-    ''' <summary>Answers the next modal form of type T with answer, as a user would, while the caller waits in it.</summary>
+    ''' <summary>
+    ''' Answers the next modal form of type T with answer, as a user would, while the caller waits in it. Shown again
+    ''' (the program found the answer failed, e.g. a logon that could not connect), it is cancelled, as a user giving
+    ''' up, so the test fails on what the program reported instead of waiting for ever.
+    ''' </summary>
     Public Shared Function Answer(Of T As Form)(act As Action(Of T)) As Timer
         Dim tm As New Timer With {.Interval = 200}
+        Dim answered As Form = Nothing
         AddHandler tm.Tick, Sub()
                                 For Each f As Form In Application.OpenForms
-                                    If TypeOf f Is T AndAlso f.Visible AndAlso f.Modal Then
-                                        tm.Stop()
-                                        act(DirectCast(f, T))
+                                    If TypeOf f Is T AndAlso f.Visible AndAlso f.Modal AndAlso (answered Is Nothing OrElse f Is answered) Then
+                                        If f Is answered Then f.DialogResult = DialogResult.Cancel Else answered = f : act(DirectCast(f, T))
                                         Exit For
                                     End If
                                 Next

@@ -1,0 +1,39 @@
+Imports LibBrabeTro
+Imports LibBrabeTro.clsFTPWebDav
+
+Partial Public Class FTPJobsTests
+
+    <Fact>
+    Public Sub RemoveServer_FromTreeMenu_DeletesTheEntriesItsAddingSaved()
+        Using h As New FTPHost
+            Dim run As FTPProps = h.Root(False)
+            Dim saved = Function() If(ClsGlobal.EnumSetting("PhotoPrinter", "FTPServer"), {}).Where(Function(e) e.Contains(h.Run)).ToList
+            Dim ftpRoot As TreeNode = h.TV.Nodes.Find("ftp://", True)(0)
+            ftpRoot.Expand()
+            If ftpRoot.Nodes.Count > 0 Then h.TV.ClickNode(ftpRoot) ' with servers listed, the first click after expanding only clears the last expanded node
+            For i As Integer = 1 To 2 ' the same server folder twice: the second entry is saved as "…_number2"
+                Using FTPHost.Answer(Of frmLogonFTP)(
+                    Sub(f)
+                        FTPHost.Ctl(Of CheckBox)(f, "chkPassive").Checked = True
+                        FTPHost.Ctl(Of TextBox)(f, "txtServer").Text = run.FullUri.ToString
+                        FTPHost.Ctl(Of TextBox)(f, "txtUserName").Text = run.Credentials.UserName
+                        FTPHost.Ctl(Of TextBox)(f, "txtPassword").Text = run.Credentials.Password
+                        FTPHost.Ctl(Of Button)(f, "OK").PerformClick()
+                    End Sub)
+                    h.TV.ClickNode(ftpRoot)
+                End Using
+            Next
+            Dim entries As List(Of String) = saved()
+            Assert.Equal(2, entries.Count)
+            For Each n As TreeNode In ftpRoot.Nodes.Cast(Of TreeNode).Where(Function(x) x.Name.Contains(h.Run)).ToList
+                h.TV.SelectedNode = n
+                h.TV.CMnuPPFTPFolder.Show(h.TV, Point.Empty)
+                h.Reply = DialogResult.Yes ' "Really remove the server from the list?"
+                h.TV.CMnuPPFTPFolder.Items("cmnuRemoveServer").PerformClick()
+                h.TV.CMnuPPFTPFolder.Close()
+            Next
+            Assert.Empty(saved())
+            Assert.All(entries, Sub(s) Assert.Equal("", ClsGlobal.GetSetting("PhotoPrinter", s, "Address", "", "")))
+        End Using
+    End Sub
+End Class
