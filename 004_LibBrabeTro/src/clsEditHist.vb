@@ -4,7 +4,7 @@ Imports System.Runtime.InteropServices
 
 ''' <summary>
 ''' Applies a levels correction to a 24bpp bitmap. Rows are split into strips and each strip runs as
-''' a thread-pool work item. Every channel uses two 256-entry lookup tables: High first, then Low.
+''' a worker thread of its own. Every channel uses two 256-entry lookup tables: High first, then Low.
 ''' </summary>
 Public Class clsThreadEditHist
     Private _colEditHist As New ObjectModel.Collection(Of clsEditHist)
@@ -198,7 +198,9 @@ Public Class clsThreadEditHist
                 End With
                 colEditHist.Add(clsEditHist)
                 ' Each worker sets the event, but completion is detected by polling Finished.
-                ThreadPool.QueueUserWorkItem(AddressOf clsEditHist.EditHistStart, manual)
+                ' A thread of its own, not the thread pool: watcher events can keep every pool thread
+                ' waiting on the UI thread, which waits below for the workers.
+                Call New Thread(AddressOf clsEditHist.EditHistStart).Start(manual)
             Next
             Do
                 If Finished Then Exit Do

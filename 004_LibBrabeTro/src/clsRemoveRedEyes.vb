@@ -3,7 +3,7 @@ Imports System.Drawing.Imaging
 Imports System.Runtime.InteropServices
 
 ''' <summary>
-''' Removes red eyes inside a circle on a 24bpp bitmap, splitting rows among pool workers.
+''' Removes red eyes inside a circle on a 24bpp bitmap, splitting rows among worker threads.
 ''' </summary>
 Public Class clsThreadRedEyes
     Private _colRedEyes As New ObjectModel.Collection(Of clsRemoveRedEyes)
@@ -90,7 +90,9 @@ Public Class clsThreadRedEyes
                 .ThreshHold = ThreshHold
             End With
             colRedEyes.Add(clsRemoveRedEyes)
-            ThreadPool.QueueUserWorkItem(AddressOf clsRemoveRedEyes.RedEyesStart, manual)
+            ' A thread of its own, not the thread pool: watcher events can keep every pool thread
+            ' waiting on the UI thread, which waits below for the workers.
+            Call New Thread(AddressOf clsRemoveRedEyes.RedEyesStart).Start(manual)
         Next
         Do
             If Finished Then Exit Do

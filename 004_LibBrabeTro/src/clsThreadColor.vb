@@ -6,7 +6,7 @@ Imports System.Runtime.InteropServices
 
 ''' <summary>
 ''' Adds a fixed offset to each colour channel of a bitmap in place. The rows are split into bands
-''' and each band is handled by a thread-pool worker.
+''' and each band is handled by a worker thread.
 ''' </summary>
 Public Class clsThreadColor
     ''' <summary>
@@ -159,7 +159,9 @@ Public Class clsThreadColor
             End With
 
             Me.colEditColor.Add(mxc)
-            ThreadPool.QueueUserWorkItem(AddressOf mxc.EditColorStart, arEvts)
+            ' A thread of its own, not the thread pool: watcher events can keep every pool thread
+            ' waiting on the UI thread, which waits below for the workers.
+            Call New Thread(AddressOf mxc.EditColorStart).Start(arEvts)
         Next i
 
         ' Every worker writes through ptr, so UnlockBits has to wait until all of them report

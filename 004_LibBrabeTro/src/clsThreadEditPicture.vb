@@ -129,7 +129,9 @@ Public Class clsThreadEditPicture
 
                 colEdit.Add(ed)
 
-                ThreadPool.QueueUserWorkItem(AddressOf .EditPictureStart, WaitEvent)
+                ' A thread of its own, not the thread pool: watcher events can keep every pool thread
+                ' waiting on the UI thread, which waits below for the workers.
+                Call New Thread(AddressOf .EditPictureStart).Start(WaitEvent)
             End With
 
 

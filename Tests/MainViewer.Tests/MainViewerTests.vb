@@ -132,7 +132,11 @@ Public Class MainViewerTests
         Assert.Equal(300, CInt(Mb(v, "SlideShowTimerMS")))
         Assert.True(CType(Mb(v, "mnuSlideShowSecsFree"), ToolStripMenuItem).Checked)
         Click(v, "btnSlideShow_Click")
-        Pump(800)
+        ' Watched until the next picture shows, as a user would: a busy list can hold back the timer's tick.
+        Dim t As Date = Now.AddSeconds(10)
+        Do Until CStr(Mb(v, "PicPath")) = Path.Combine(Dir, "b.jpg") OrElse Now > t
+            Pump(100)
+        Loop
         Click(v, "btnSlideShowStop_Click")
         Assert.NotEqual(Path.Combine(Dir, "a.jpg"), CStr(Mb(v, "PicPath")))
         Assert.NotEqual("", CStr(Mb(v, "PicPath")))
