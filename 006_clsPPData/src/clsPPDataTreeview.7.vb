@@ -342,7 +342,10 @@ Partial Public Class clsPPDataTreeview
 
     Private Sub cmnuCopyClip_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmnuCopyClip.Click
         If SelectedNode IsNot Nothing Then
-            Dim dataObj As New DataObject(SelectedNode)
+            ' The clipboard holds a node that bears the selected node's Name as its Text, without
+            ' Tag: Mono serializes clipboard data even within the program, and the Tag's rows can't
+            ' be serialized. Paste finds the cut or copied node by it.
+            Dim dataObj As New DataObject(New TreeNode(SelectedNode.Name))
             Clipboard.SetDataObject(dataObj)
             ' Copy and cut exclude each other: copy clears the cut node, and cut clears the copied
             ' node. Paste relies on this to tell a move from a copy.
@@ -354,7 +357,7 @@ Partial Public Class clsPPDataTreeview
 
     Private Sub cmnuCut_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmnuCut.Click
         If SelectedNode IsNot Nothing Then
-            Dim dataObj As New DataObject(SelectedNode)
+            Dim dataObj As New DataObject(New TreeNode(SelectedNode.Name))
             Clipboard.SetDataObject(dataObj)
             gcutNode = SelectedNode
             gcopiedNode = Nothing
@@ -394,12 +397,12 @@ Partial Public Class clsPPDataTreeview
         Try
             Dim nds As TreeNode = Clipboard.GetDataObject.GetData(GetType(TreeNode))
             Dim CopiedDataProps As DataNodeProps = nds.Tag
-            ' A TreeNode read back from the clipboard can arrive without its Tag. The data is then
-            ' recovered from the cut or copied node with the same Name.
+            ' The TreeNode read back from the clipboard has no Tag. The data is recovered from the
+            ' cut or copied node whose Name it bears as its Text.
             If CopiedDataProps Is Nothing Then
-                If gcutNode IsNot Nothing AndAlso nds.Name = gcutNode.Name Then
+                If gcutNode IsNot Nothing AndAlso nds.Text = gcutNode.Name Then
                     CopiedDataProps = gcutNode.Tag
-                ElseIf gcopiedNode IsNot Nothing AndAlso nds.Name = gcopiedNode.Name Then
+                ElseIf gcopiedNode IsNot Nothing AndAlso nds.Text = gcopiedNode.Name Then
                     CopiedDataProps = gcopiedNode.Tag
                 End If
             End If
@@ -409,7 +412,7 @@ Partial Public Class clsPPDataTreeview
                     ' For a cut, the copy is inserted first and only then are the original node,
                     ' its other nodes and its row removed. After that the new category is added to
                     ' the tree.
-                    If gcutNode IsNot Nothing AndAlso nds.Name = gcutNode.Name Then
+                    If gcutNode IsNot Nothing AndAlso nds.Text = gcutNode.Name Then
                         gcutNode.Remove()
                         RemoveNodesOfParentCategory(CopiedDataProps.ParentCategoryRow, False, False)
                         DBPP.DeleteParentCat(CopiedDataProps.ParentCategoryRow, Nothing, False, False)

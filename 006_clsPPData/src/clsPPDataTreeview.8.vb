@@ -246,10 +246,10 @@ Partial Public Class clsPPDataTreeview
 
                     'Now assure that new prop is != NULL
                     If newprops Is Nothing Then
-                        If Not gcutNode Is Nothing AndAlso CopyNode.Name = gcutNode.Name Then
+                        If Not gcutNode Is Nothing AndAlso CopyNode.Text = gcutNode.Name Then
 
                             newprops = DirectCast(gcutNode.Tag, DataNodeProps)
-                        ElseIf Not gcopiedNode Is Nothing AndAlso CopyNode.Name = gcopiedNode.Name Then
+                        ElseIf Not gcopiedNode Is Nothing AndAlso CopyNode.Text = gcopiedNode.Name Then
 
                             newprops = DirectCast(gcopiedNode.Tag, DataNodeProps)
                         End If
@@ -271,7 +271,7 @@ Partial Public Class clsPPDataTreeview
                             ' are removed only after the new link exists. That way the category is
                             ' never left without a parent. gcutNode is cleared so the same cut is
                             ' not applied twice.
-                            If Not gcutNode Is Nothing AndAlso CopyNode.Name = gcutNode.Name Then
+                            If Not gcutNode Is Nothing AndAlso CopyNode.Text = gcutNode.Name Then
                                 gcutNode.Remove()
                                 Me.RemoveNodesOfParentCategory(newprops.ParentCategoryRow)
                                 Me.DBPP.DeleteParentCat(newprops.ParentCategoryRow, Nothing)

@@ -1389,10 +1389,10 @@ Public Class clsPictureDataListview
         'Damit daten hierher und in formmain an unterschiedlichen stellen kopiert werden
         If colDataLVItem.Count > 0 Then
 
-            ' One data object carries both the items and the file list.
-            Dim dataObj As New DataObject(colDataLVItem)
-            dataObj.SetFileDropList(colFiles)
-            Clipboard.SetDataObject(dataObj)
+            ' The clipboard carries the file list; the items stay in _colCopy, which Paste takes
+            ' when the clipboard yields none (Mono serializes clipboard data even within the
+            ' program, and the items with their rows can't be serialized).
+            Clipboard.SetFileDropList(colFiles)
             '***************
             'danach differenzierung zwischen paste und paste special?
             _colCopy = colDataLVItem
@@ -1411,8 +1411,8 @@ Public Class clsPictureDataListview
 
     End Sub
     ''' <summary>
-    ''' Paste takes one of two paths. Without a file drop on the clipboard, a copied collection of
-    ''' DataLVItems is linked into this category. With a file drop, files and folders are inserted
+    ''' Paste takes one of two paths. Without a file drop on the clipboard, or after a cut in this
+    ''' list, a copied collection of DataLVItems is linked into this category. With a file drop, files and folders are inserted
     ''' into the parent category. Each path uses one transaction.
     ''' </summary>
     Friend Sub CMnuPaste_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CMnuPaste.Click
@@ -1435,7 +1435,9 @@ Public Class clsPictureDataListview
         Else
             LibBrabeTro.ClsGlobal.gStatus = "clsPictureDataListview.CMnuPaste_Click Clipboard does not contain data Object!" : colData = _colCopy
         End If
-        If Not System.Windows.Forms.Clipboard.GetDataObject.GetDataPresent(DataFormats.FileDrop, True) Then
+        ' A cut from this list, whose files are on the clipboard, takes the collection way too: it
+        ' takes the pictures out of their old category, where the file way would only link them here.
+        If Not System.Windows.Forms.Clipboard.GetDataObject.GetDataPresent(DataFormats.FileDrop, True) OrElse (colData IsNot Nothing AndAlso colData.blnCut AndAlso LibBrabeTro.ClsGlobal.StringCollectionEquals(System.Windows.Forms.Clipboard.GetFileDropList, cutFileList)) Then
             If Not colData Is Nothing Then
                 Try
                     For Each DLVItem As DataLVItem In colData
