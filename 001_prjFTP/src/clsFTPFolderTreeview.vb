@@ -678,11 +678,11 @@ Public Class clsFTPFolderTreeview
     End Sub
     Public Sub InsertDataObject(ByVal Data As System.Windows.Forms.IDataObject, ByVal CopyMove As ClsGlobal.enumCopyMove, ByVal path As String)
         Dim lvFTPItems As List(Of FTPProps)
-        lvFTPItems = Data.GetData(GetType(FTPProps))
+        lvFTPItems = TryCast(Data.GetData(GetType(FTPProps)), List(Of FTPProps))
 
         If lvFTPItems Is Nothing Then
             Dim ftp As FTPProps
-            ftp = Data.GetData(GetType(FTPProps))
+            ftp = TryCast(Data.GetData(GetType(FTPProps)), FTPProps)
             If ftp Is Nothing Then
                 ftp = _CopiedFTPProps
             End If
@@ -959,7 +959,7 @@ Public Class clsFTPFolderTreeview
         Else
             cmnuRemoveServer.Enabled = False
         End If
-        If Not Clipboard.GetDataObject.GetDataPresent(GetType(FTPProps)) AndAlso Not Clipboard.ContainsData(GetType(clsPictureFTPListview.clsColFTPLVItems).ToString) AndAlso Not Clipboard.ContainsFileDropList AndAlso Not Clipboard.ContainsImage Then 'bmp or anything else
+        If Clipboard.GetDataObject Is Nothing OrElse Not Clipboard.GetDataObject.GetDataPresent(GetType(FTPProps)) AndAlso Not Clipboard.ContainsData(GetType(clsPictureFTPListview.clsColFTPLVItems).ToString) AndAlso Not Clipboard.ContainsFileDropList AndAlso Not Clipboard.ContainsImage Then 'bmp or anything else
             cmnuPaste.Enabled = False
         Else
             cmnuPaste.Enabled = True
@@ -1084,13 +1084,13 @@ Public Class clsFTPFolderTreeview
         Dim DirProps As FTPProps = SelectedNode.Tag
         Dim ftp As FTPProps
         If Clipboard.GetDataObject().GetDataPresent(GetType(clsPictureFTPListview.clsColFTPLVItems)) Then
-            ClipboardFtpItems = DirectCast(Clipboard.GetDataObject().GetData(GetType(clsPictureFTPListview.clsColFTPLVItems)), clsPictureFTPListview.clsColFTPLVItems)
+            ClipboardFtpItems = TryCast(Clipboard.GetDataObject().GetData(GetType(clsPictureFTPListview.clsColFTPLVItems)), clsPictureFTPListview.clsColFTPLVItems)
             If ClipboardFtpItems Is Nothing Then
                 gStatus = "clsFTPFolderTreeview.CMnuPaste_Click Clipboard empty!"
                 ClipboardFtpItems = lvFTP.colCopy
             End If
         ElseIf Clipboard.GetDataObject().GetDataPresent(GetType(FTPProps)) Then
-            ftp = CType(Clipboard.GetDataObject().GetData(GetType(FTPProps)), FTPProps)
+            ftp = TryCast(Clipboard.GetDataObject().GetData(GetType(FTPProps)), FTPProps)
             If ftp Is Nothing Then
                 ftp = _CopiedFTPProps
             End If
@@ -1204,7 +1204,9 @@ Public Class clsFTPFolderTreeview
 
     Private Sub cmnuCopy_Click1(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmnuCut.Click, cmnuCopy.Click
 
-        Clipboard.SetDataObject(DirectCast(SelectedNode.Tag, FTPProps))
+        ' The clipboard gets the node's name under the FTPProps type, and _CopiedFTPProps keeps the
+        ' props for paste: Mono serializes clipboard data even within the program.
+        Clipboard.SetDataObject(New DataObject(GetType(FTPProps).FullName, SelectedNode.Name))
         _CopiedFTPProps = DirectCast(SelectedNode.Tag, FTPProps)
         cmnuPaste.Enabled = True
         If sender Is cmnuCut Then

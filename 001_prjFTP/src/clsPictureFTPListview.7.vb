@@ -111,9 +111,10 @@ Partial Public Class clsPictureFTPListview
             End Try
         End If
         If colCopy.Count > 0 Then
-            Clipboard.SetDataObject(colCopy)
-            ' _colCopy keeps the collection for paste when the clipboard returns no usable
-            ' object.
+            ' The clipboard gets the items' names under the collection's type, which enables
+            ' Paste, and _colCopy keeps the collection for paste: Mono serializes clipboard data
+            ' even within the program, and the items can't be serialized.
+            Clipboard.SetDataObject(New DataObject(GetType(clsColFTPLVItems).FullName, String.Join(vbLf, colCopy)))
             _colCopy = colCopy
         Else
             _colCopy = Nothing
@@ -140,8 +141,8 @@ Partial Public Class clsPictureFTPListview
         Dim ftppropsCopy As clsFTPWebDav.FTPProps
 
         If Clipboard.GetDataObject().GetDataPresent(GetType(clsPictureFTPListview.clsColFTPLVItems)) Then
-            ColCopy = CType(Clipboard.GetDataObject().GetData(GetType(clsColFTPLVItems)), clsColFTPLVItems)
-            ' GetData returns Nothing when the clipboard cannot hand back the object, so the
+            ColCopy = TryCast(Clipboard.GetDataObject().GetData(GetType(clsColFTPLVItems)), clsColFTPLVItems)
+            ' The clipboard holds the items' names, not the items (see CMnuCopy_Click), so the
             ' in-process copy kept in _colCopy is used instead.
             If ColCopy Is Nothing Then
                 gStatus = "clsPictureFTPListview.CMnuPaste_Click Clipboard empty!"
@@ -149,7 +150,7 @@ Partial Public Class clsPictureFTPListview
             End If
         ElseIf Clipboard.GetDataObject().GetDataPresent(GetType(clsFTPWebDav.FTPProps)) Then
 
-            ftppropsCopy = CType(Clipboard.GetDataObject().GetData(GetType(clsFTPWebDav.FTPProps)), clsFTPWebDav.FTPProps)
+            ftppropsCopy = TryCast(Clipboard.GetDataObject().GetData(GetType(clsFTPWebDav.FTPProps)), clsFTPWebDav.FTPProps)
             If ftppropsCopy Is Nothing Then
                 ftppropsCopy = tvFTP.CopiedFTPProps
             End If

@@ -256,9 +256,9 @@ Partial Public Class frmMain
                     If(Listview.blnCut, enumCopyMove.Move, enumCopyMove.Copy),
                     Listview.path)
             ElseIf Clipboard.GetDataObject().GetDataPresent(GetType(clsColFTPLVItems)) Then
-                Dim colFTPListviewFilesSub As clsColFTPLVItems = Clipboard.GetDataObject().GetData(GetType(clsColFTPLVItems))
-                ' When the clipboard data cannot be read back, the list view's own copied FTP
-                ' items are used instead.
+                Dim colFTPListviewFilesSub As clsColFTPLVItems = TryCast(Clipboard.GetDataObject().GetData(GetType(clsColFTPLVItems)), clsColFTPLVItems)
+                ' The clipboard holds only the items' names (Mono can't serialize the items), so
+                ' the list view's own copied FTP items are used instead.
                 If colFTPListviewFilesSub Is Nothing Then
                     gStatus = "frmMain.PasteToolStripMenuItem_Click Clipboard empty!"
                     colFTPListviewFilesSub = Listview.colCopyFTP
