@@ -27,10 +27,8 @@ Partial Public Class FTPJobsTests
             Assert.Equal(2, entries.Count)
             For Each n As TreeNode In ftpRoot.Nodes.Cast(Of TreeNode).Where(Function(x) x.Name.Contains(h.Run)).ToList
                 h.TV.SelectedNode = n
-                h.TV.CMnuPPFTPFolder.Show(h.TV, Point.Empty)
                 h.Reply = DialogResult.Yes ' "Really remove the server from the list?"
-                h.TV.CMnuPPFTPFolder.Items("cmnuRemoveServer").PerformClick()
-                h.TV.CMnuPPFTPFolder.Close()
+                Menu(h.TV, "CMnuPPFTPFolder", "cmnuRemoveServer")
             Next
             Assert.Empty(saved())
             Assert.All(entries, Sub(s) Assert.Equal("", ClsGlobal.GetSetting("PhotoPrinter", s, "Address", "", "")))
