@@ -570,7 +570,7 @@ Public Class clsFTPFolderTreeview
                         If tnFTP Is Nothing Then
                             tnFTP = _tvFTP.Nodes.Add(axFTP.Credentials.UserName & "@" & strFTP, axFTP.Credentials.UserName & "@" & strFTP)
                         End If
-                        tnFTP.Tag = axFTP
+                        tnFTP.Tag = New FTPProps(axFTP.FullUri, "", "", axFTP.Credentials, axFTP.Passive, axFTP.ReadOnly, Nothing)
                         tnFTP.Name = axFTP.Credentials.UserName & "@" & strFTP
                         tnFTP.ImageKey = "INTERNET"
                         tnFTP.SelectedImageKey = "INTERNET"
