@@ -434,15 +434,16 @@ FTPUril.Scheme <> Uri.UriSchemeHttps Then
                 RemoveFromRedo(_SelLVItem)
                 ' Undo gets a clone because selitem.FTPProps is changed below.
                 AddToUndo(selitem.FTPProps.Clone, NewFTPProps, GetLang("Rename", "umbenennen"), clsUndo.EnumActionType.Rename, SelLVItem, SelImagePath)
-                ' The list item is looked up by its old full address, before selitem changes.
-                UpdateLVItem(NewFTPProps, selitem.FTPProps.FullUri.ToString, , False)
+                ' The list item and the tree node are looked up by their old key, before selitem changes.
+                Dim OldKey As String = selitem.FTPProps.Credentials.UserName & "@" & selitem.FTPProps.FullUri.ToString
+                UpdateLVItem(NewFTPProps, OldKey, , False)
                 If Not String.IsNullOrEmpty(NewFTPProps.File) Then
                     'Is File
                     selitem.FTPProps.File = st
                 Else
                     ' The tree node is removed under its old key before the folder name
                     ' changes, then inserted again under the new name.
-                    tvFTP.RemoveNodeByKey(selitem.FTPProps.Credentials.UserName & "@" & selitem.FTPProps.FullUri.ToString)
+                    tvFTP.RemoveNodeByKey(OldKey)
                     selitem.FTPProps.Folder = st
                     tvFTP.InsertFTPDir(selitem.FTPProps, True)
                 End If
