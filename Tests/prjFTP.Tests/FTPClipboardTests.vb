@@ -51,4 +51,24 @@ Partial Public Class FTPJobsTests
             Assert.True(FileExists(FTPHost.Child(ftp, "in", False), "clip.jpg"))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub CutInList_PasteInAnotherFolderOfTheSameServer_MovesThePicture()
+        Using h As New FTPHost
+            Dim ftp As FTPProps = h.Root(False)
+            ftp.Passive = False ' the logon form's default
+            Dim p As FTPProps = FTPHost.PutPicture(ftp, "mv.jpg")
+            MakeDir(ftp.FullUri, "in", ftp.Credentials, True)
+            Dim ftpIn As FTPProps = FTPHost.Child(ftp, "in", False)
+            h.LV.LoadFTPDir(ftp, True)
+            h.LV.Items(p.Credentials.UserName & "@" & p.FullUri.ToString).Selected = True
+            Menu(h.LV, "CMnuPPFTPListview", "CMnuCut")
+            h.LV.LoadFTPDir(ftpIn, True)
+            Dim t As Date = Now
+            Menu(h.LV, "CMnuPPFTPListview", "CMnuPaste")
+            Assert.True(Now - t < TimeSpan.FromSeconds(20), "paste hung") ' a hung FTP reply ends only with the request's 100 s timeout
+            Assert.True(FileExists(ftpIn, "mv.jpg"))
+            Assert.False(FileExists(p, ""))
+        End Using
+    End Sub
 End Class

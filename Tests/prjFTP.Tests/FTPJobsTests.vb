@@ -56,6 +56,12 @@ Public Class FTPJobsTests
             Dim key As String = cred.UserName & "@" & ClsGlobal.GetSetting("PhotoPrinter", entry, "Address", "", "")
             ' The new node is found under its "user@address" key at once, not only after a restart.
             Assert.Equal(key, h.TV.Nodes.Find(key, True)(0).Name)
+            ' Selected in the same session, it lists its folder (this run's folder in it), as frmMain loads it.
+            Dim selected As FTPProps = Nothing
+            AddHandler h.TV.FTPFolderSelected, Sub(s, e) selected = e.ftpProps
+            h.TV.SelectedNode = h.TV.Nodes.Find(key, True)(0)
+            h.LV.LoadFTPDir(selected, True)
+            Assert.Contains(h.Run, ListedNames(h.LV))
         End Using
         Try
             Using h As New FTPHost
@@ -162,6 +168,7 @@ Public Class FTPJobsTests
             h.LV.ucPictureListview_AfterLabelEdit(h.LV, New LabelEditEventArgs(item.Index, "new.jpg"))
             Assert.False(FileExists(root, "old.jpg"))
             Assert.True(FileExists(root, "new.jpg"))
+            Assert.Equal({"new.jpg"}, ListedNames(h.LV)) ' one entry, under the new name
             Assert.Equal(clsUndo.EnumActionType.Rename, LastUndo.ActionType)
             Assert.Equal("new.jpg", LastUndo.ftpPropsBak.File)
         End Using
