@@ -515,10 +515,9 @@ Partial Public Class UCPBox
     Private Const ScrollBorder As Integer = 20
 
     ''' <summary>
-    ''' Clears the selection and its grips. SelectionReset is raised only when a selection was there.
+    ''' Clears the selection and its grips. It raises no event: its callers clear their own state.
     ''' </summary>
     Public Sub ResetSelection()
-        Dim blnHadSelection As Boolean = _blnSel OrElse Not r.IsEmpty
         r = Rectangle.Empty
         rLast = Rectangle.Empty
         SetGrips()
@@ -528,7 +527,6 @@ Partial Public Class UCPBox
         blnMouseUp = False
         m_StartPoint = Point.Empty
         m_EndPoint = Point.Empty
-        If blnHadSelection Then RaiseEvent SelectionReset(Me, EventArgs.Empty)
     End Sub
 
     ''' <summary>
@@ -713,7 +711,8 @@ Partial Public Class UCPBox
 
     ''' <summary>
     ''' Draws the selection (rectangle or circle) with its grips. After a mouse-up it raises
-    ''' PicSelected with the selection in image pixels and a copy of that part of the image.
+    ''' PicSelected with the selection in image pixels and a copy of that part of the image; a
+    ''' mouse-up that leaves no area (the user clears the selection) raises SelectionReset too.
     ''' </summary>
     Private Sub Pbox_Paint(ByVal sender As Object, ByVal e As PaintEventArgs)
         If Not r.IsEmpty Then
@@ -740,6 +739,7 @@ Partial Public Class UCPBox
                 End Using
             End If
             RaiseEvent PicSelected(Me, New PictureSelectedEventArgs(ri, img))
+            If img Is Nothing Then RaiseEvent SelectionReset(Me, EventArgs.Empty)
         End If
     End Sub
 #End Region
