@@ -24,7 +24,9 @@ Partial Public Class ucPictureListview
             Dim d As New SetTextCallback(AddressOf DeleteLVItem)
             Me.Invoke(d, New Object() {Path})
         Else
-
+            ' Mono reports the save's rename of a picture to its backup as a deletion, which can
+            ' reach the list after the picture is written again: a file on disk stays listed.
+            If File.Exists(Path) Then Exit Sub
             Dim LVItem As ListViewItem = Items(Path)
             DeleteLVItem(LVItem)
         End If
