@@ -115,9 +115,9 @@ Public Class frmShowHist
 
     End Sub
     ''' <summary>
-    ''' Flips and scales the drawing so one unit across is one tone level (0–255) and the tallest
-    ''' bar nearly fills the height. Bars are drawn with negative lengths so they rise from the
-    ''' bottom edge.
+    ''' Scales the points to pixels before drawing (Px), so the pens keep their widths in pixels:
+    ''' one tone level (0–255) is fScale pixels across and the tallest bar nearly fills the
+    ''' height. Bars are given negative lengths so they rise from the bottom edge.
     ''' </summary>
     Private Sub frmShowHist_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
 
@@ -130,12 +130,14 @@ Public Class frmShowHist
         Dim penHistGrey As New Pen(cGrey, fScale + 0.99F)
 
         Dim penHC As New Pen(Color.Black, 3)
-        Dim P1 As New PointF(0, 0)
+        Dim sy As Single = Me.ClientRectangle.Height / (h.maxValue + 1)
+        Dim Px As Func(Of Single, Single, PointF) = Function(x, y) New PointF(x * fScale, Me.ClientRectangle.Height + y * sy)
+        Dim P1 As PointF = Px(0, 0)
         ' The correction curve stays at zero up to LowValue, climbs to full height at HighValue,
         ' then stays flat to 255.
-        Dim P2 As New PointF(hc.LowValue, 0)
-        Dim P3 As New PointF(hc.HighValue, -h.maxValue)
-        Dim P4 As New PointF(255, -h.maxValue)
+        Dim P2 As PointF = Px(hc.LowValue, 0)
+        Dim P3 As PointF = Px(hc.HighValue, -h.maxValue)
+        Dim P4 As PointF = Px(255, -h.maxValue)
 
         Dim arP() As PointF = {P1, P2, P3, P4}
 
@@ -143,21 +145,19 @@ Public Class frmShowHist
         p = e.Graphics
 
         p.PageUnit = GraphicsUnit.Pixel
-        p.TranslateTransform(0, Me.ClientRectangle.Height)
-        p.ScaleTransform(fScale, Me.ClientRectangle.Height / (h.maxValue + 1))
 
         p.DrawLines(penHC, arP)
 
         For iX = 0 To 255
 
             'Draw red
-            p.DrawLine(penHistRed, iX, 0, iX, -h.HistRed(iX))
+            p.DrawLine(penHistRed, Px(iX, 0), Px(iX, -h.HistRed(iX)))
             'Draw green
-            p.DrawLine(penHistGreen, iX, 0, iX, -h.HistGreen(iX))
+            p.DrawLine(penHistGreen, Px(iX, 0), Px(iX, -h.HistGreen(iX)))
             'Draw blue
-            p.DrawLine(penHistBlue, iX, 0, iX, -h.HistBlue(iX))
+            p.DrawLine(penHistBlue, Px(iX, 0), Px(iX, -h.HistBlue(iX)))
             'Draw black
-            p.DrawLine(penHistGrey, iX, 0, iX, -h.HistGrey(iX))
+            p.DrawLine(penHistGrey, Px(iX, 0), Px(iX, -h.HistGrey(iX)))
 
         Next iX
 
