@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Drawing.Imaging
 
 ''' <summary>
 ''' The viewer's jobs (zoom, full screen, slide show, crop, edit, histogram, red eyes, flip, auto-rotate,
@@ -79,10 +78,17 @@ Public Class MainViewerTests
         Return CType(Mb(v, "UcpB"), clsZoomPictureBox.UCPBox)
     End Function
 
-    ''' <summary>Selects the rectangle r of the shown picture, as a mouse drag in the box reports it.</summary>
+    ''' <summary>Selects the rectangle r of the shown picture by a left-button drag over it in the box.</summary>
     Private Shared Sub SelectArea(ByVal v As Form, ByVal r As Rectangle)
-        Dim img As Image = CType(Box(v).Image, Bitmap).Clone(r, PixelFormat.Format32bppArgb)
-        Run(v, "UcpB_PicSelected", Box(v), New clsZoomPictureBox.UCPBox.PictureSelectedEventArgs(r, img))
+        Dim pb As Control = CType(Mb(Box(v), "Pbox"), Control), img As Image = Box(v).Image
+        Dim s As Single = Math.Min(pb.ClientSize.Width / img.Width, pb.ClientSize.Height / img.Height)
+        Dim o As New PointF((pb.ClientSize.Width - img.Width * s) / 2, (pb.ClientSize.Height - img.Height * s) / 2)
+        For Each m As String In {"OnMouseDown", "OnMouseMove", "OnMouseUp"}
+            Dim p As Point = If(m = "OnMouseDown", r.Location, New Point(r.Right, r.Bottom))
+            GetType(Control).GetMethod(m, Flags).Invoke(pb, New Object() {New MouseEventArgs(MouseButtons.Left, 1, CInt(o.X + p.X * s), CInt(o.Y + p.Y * s), 0)})
+        Next
+        pb.Refresh()
+        Pump(300)
     End Sub
 
     Private Shared Function Props(ByVal v As Form) As LVItemProps
@@ -162,6 +168,9 @@ Public Class MainViewerTests
         Assert.Equal("Undo", CStr(CType(Mb(v, "mnuClip"), ToolStripMenuItem).Tag))
         Click(v, "mnuSave_Click")
         Assert.Equal(New Size(40, 30), SizeOf(Path.Combine(Dir, "a.jpg")))
+        ' Mono reports the save's rename of a.jpg to its backup as a deletion, which may arrive after the new file.
+        Run(Main(), "FSWatcher_Deleted", New FileSystemWatcher(Dir), New FileSystemEventArgs(WatcherChangeTypes.Deleted, Dir, "a.jpg"))
+        Assert.True(CType(Mb(Main(), "Listview"), ListView).Items.ContainsKey(Path.Combine(Dir, "a.jpg")))
     End Sub
 
     <Fact>
@@ -205,6 +214,13 @@ Public Class MainViewerTests
         Click(v, "mnuHist_Click")
         Dim h As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) TypeOf f Is frmShowHist)
         Assert.NotNull(h)
+        Using b As New Bitmap(h.ClientSize.Width, h.ClientSize.Height), g As Graphics = Graphics.FromImage(b)
+            g.Clear(h.BackColor)
+            Run(h, "frmShowHist_Paint", h, New PaintEventArgs(g, h.ClientRectangle))
+            ' Only the curve, 3 pixels wide, is dark (pens widened by a scaled Graphics drew dark bands).
+            Dim dark As Integer = Enumerable.Range(0, b.Width * b.Height).Count(Function(i) b.GetPixel(i Mod b.Width, i \ b.Width).GetBrightness < 0.3F)
+            Assert.True(dark < 3 * (b.Width + b.Height), dark & " of " & b.Width * b.Height)
+        End Using
         h.Close()
     End Sub
 
