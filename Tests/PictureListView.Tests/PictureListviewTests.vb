@@ -230,6 +230,7 @@ Public Class PictureListviewTests
     Public Sub DeleteLVItem_MovesSelectionOffTheDeletedItem()
         Load()
         LV.SelImagePath = Path.Combine(Dir, "b.jpg")
+        File.Delete(Path.Combine(Dir, "b.jpg"))
         LV.DeleteLVItem(Path.Combine(Dir, "b.jpg"))
         Assert.Null(Item("b.jpg"))
         Assert.NotEqual(Path.Combine(Dir, "b.jpg"), LV.SelImagePath)
