@@ -467,9 +467,9 @@ Public Class ClsFolderTreeview
         Me.Cursor = Cursors.WaitCursor
 
         Try
-            ' AddWatcher returns True only when creating the watcher failed, and the folder is
-            ' then left without children. A folder that is already watched returns False and is
-            ' loaded again.
+            ' AddWatcher returns True only when the folder has been deleted, and the folder is
+            ' then left without children. A folder that is already watched, or whose watcher could
+            ' not be started, returns False and is loaded (again).
             If Not AddWatcher(path) Then
                 Me.BeginUpdate()
                 Dim CurNode As TreeNode
@@ -522,10 +522,11 @@ Public Class ClsFolderTreeview
 
                             ' A folder gone since the listing, the recycle bin and RegExBak matches are always skipped. Hidden,
                             ' system or temporary folders are skipped only when InitDir does not
-                            ' lie under them, so a hidden target folder stays reachable.
+                            ' lie under them, so a hidden target folder stays reachable. A folder gone
+                            ' since Directory.Exists reads its attributes as -1 and is skipped too.
                             If Not Directory.Exists(currentDir) OrElse currentDir.IndexOf("$RECYCLE.BIN") <> -1 OrElse RegExBak.IsMatch(currentDir) _
                                 OrElse (InitDir.IndexOf(currentDir, StringComparison.CurrentCultureIgnoreCase) = -1 _
-                                AndAlso (File.GetAttributes(currentDir) And (FileAttributes.Hidden Or FileAttributes.System Or FileAttributes.Temporary)) <> 0) Then
+                                AndAlso (New DirectoryInfo(currentDir).Attributes And (FileAttributes.Hidden Or FileAttributes.System Or FileAttributes.Temporary)) <> 0) Then
 
                                 SkipDir = True
                                 ExpandNode = True
@@ -647,8 +648,8 @@ addDummy:
         gStatus = "clsFolderTreeview.AddWatcher AddWatcher"
         If Not colFSWatcher.Contains(Path) Then
             gStatus = "clsFolderTreeview.AddWatcher adding watcher for " & Path
-            Watcher = New FileSystemWatcher(Path)
             Try
+                Watcher = New FileSystemWatcher(Path)
                 Watcher.EnableRaisingEvents = True
                 Watcher.Filter = ""
                 Watcher.IncludeSubdirectories = False
@@ -675,7 +676,6 @@ addDummy:
                     Watcher.Dispose()
                 End If
                 Watcher = Nothing
-                AddWatcher = True
             End Try
 
 
