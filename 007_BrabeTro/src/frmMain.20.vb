@@ -320,7 +320,7 @@ Partial Public Class frmMain
                             ClsGlobal.SaveSetting("PhotoPrinter", "Settings", "LicenseAcceptedVersion", AppVersion)
 
                         Case Else
-                            Close()
+                            End
                     End Select
                 End If
             End If
