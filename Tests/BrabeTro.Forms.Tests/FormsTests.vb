@@ -131,6 +131,31 @@ Public Class FormsTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The program started from fresh settings as its own process on this display (its End would end the runner):
+    ''' the first start's windows are answered by their buttons (language OK, notice Weiter, any question No) and
+    ''' the licence window with Nein; the process then ends at once, without the "quit?" question.
+    ''' </summary>
+    <Fact>
+    Public Sub Start_LicenceRefused_EndsTheProgram()
+        Dim bin As String = Path.GetDirectoryName(GetType(frmLicense).Assembly.Location)
+        File.Delete(Path.Combine(bin, "BrabeTroSettings.XML"))
+        Using p As Process = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(bin, "BrabeTro.exe") & """") With {.UseShellExecute = False})
+            Dim refused As Boolean, t As Date = Now.AddSeconds(60)
+            Do Until refused OrElse p.HasExited OrElse Now > t
+                For Each b As String In {"OK", "Weiter", "No", "Nein"}
+                    Dim x As Process = Process.Start(New ProcessStartInfo("xdotool", "search --onlyvisible --name ^" & b & "$ mousemove --window %1 5 5 click 1") With {.UseShellExecute = False})
+                    x.WaitForExit()
+                    refused = refused OrElse x.ExitCode = 0 AndAlso b = "Nein"
+                Next
+                Threading.Thread.Sleep(1000)
+            Loop
+            Dim ended As Boolean = refused AndAlso p.WaitForExit(10000)
+            If Not p.HasExited Then p.Kill()
+            Assert.True(ended, If(refused, "runs on after No in the licence window", "no licence window"))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub Viewer_SlideShowTimerTakesTheFreeValueRange()
         Using v As New frmViewer
