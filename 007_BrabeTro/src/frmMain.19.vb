@@ -295,8 +295,9 @@ Partial Public Class frmMain
 
             gStatus = "frmMain.Evaluate CommandLine Load Listview"
 
-            If cLoad.Count < 1 OrElse blnImportWebCam Then
+            If cLoad.Count < 2 OrElse blnImportWebCam Then
                 If Not blnImportWebCam Then
+                    LoadListView(clsTV.InitialDir)
                     Try
                         'this is a hack!
                         _blnDontLoadLV = True

@@ -18,20 +18,28 @@ Public Class FrmMainTests
         End Using
     End Sub
 
-    ''' <summary>Starts the program's main window once, on a folder with two pictures; only its Yes buttons answer.</summary>
+    ''' <summary>What the window showed right after its start: title, the tree's selected folder, the list's item count and selected items.</summary>
+    Private Shared Started As String
+
+    ''' <summary>Starts the program's main window once, given one of a folder's two pictures as its command line; only its Yes buttons answer.</summary>
     Private Shared Function Main() As Form
         If _main IsNot Nothing Then Return _main
         Directory.CreateDirectory(Dir)
         MakeJpeg(Path.Combine(Dir, "a.jpg"), Color.Blue)
         MakeJpeg(Path.Combine(Dir, "b.jpg"), Color.Green)
         Buttons = {DialogResult.Yes}
+        Dim app As Object = Mb(GetType(BrabeTro.frmMain).Assembly.GetType("BrabeTro.My.MyProject"), "Application")
+        GetType(ApplicationServices.ConsoleApplicationBase).GetProperty("InternalCommandLine", Flags).SetValue(app, New ObjectModel.ReadOnlyCollection(Of String)({Path.Combine(Dir, "b.jpg")}), Nothing)
         StartMain()
+        Dim lv As ListView = CType(Mb(_main, "Listview"), ListView)
+        Started = String.Join("|", _main.Text, CType(Mb(_main, "clsTV"), TreeView).SelectedNode.Name, lv.Items.Count, String.Join(",", lv.SelectedItems.Cast(Of ListViewItem).Select(Function(i) i.Text)))
         Return _main
     End Function
 
     <Fact>
-    Public Sub Start_MyApplicationCreatesFrmMain_AcceptsLicence_InitDataOpensCatalogue()
+    Public Sub Start_MyApplicationCreatesFrmMain_AcceptsLicence_InitDataOpensCatalogue_StartsInThePicturesFolderWithThePictureSelected()
         Dim frm As BrabeTro.frmMain = CType(Main(), BrabeTro.frmMain)
+        Assert.Equal(Dir & "|" & Dir & "|2|b.jpg", Started)
         Dim forms As Object = Mb(GetType(BrabeTro.frmMain).Assembly.GetType("BrabeTro.My.MyProject"), "Forms")
         Assert.Same(Mb(forms, "frmMain"), frm)
         Assert.True(frm.Initialized)
