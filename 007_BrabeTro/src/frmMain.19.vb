@@ -317,6 +317,8 @@ Partial Public Class frmMain
                         LoadListView(imageDirectory)
 
                     ElseIf Not String.IsNullOrEmpty(strWIAImportDir) AndAlso mnuWIAScan.Enabled Then
+                        ' At the start no folder is shown yet, and the pictures go into My Pictures (as clsWIA does).
+                        If String.IsNullOrEmpty(imageDirectory) Then imageDirectory = Environment.GetFolderPath(Environment.SpecialFolder.MyPictures)
                         clsWIA.TransferImages(strWIAImportDir, imageDirectory, False)
                         If Not String.IsNullOrEmpty(imageDirectory) Then LoadListView(imageDirectory)
                     Else
