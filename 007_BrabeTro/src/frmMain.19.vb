@@ -295,8 +295,9 @@ Partial Public Class frmMain
 
             gStatus = "frmMain.Evaluate CommandLine Load Listview"
 
-            If cLoad.Count < 1 OrElse blnImportWebCam Then
+            If cLoad.Count < 2 OrElse blnImportWebCam Then
                 If Not blnImportWebCam Then
+                    LoadListView(clsTV.InitialDir)
                     Try
                         'this is a hack!
                         _blnDontLoadLV = True
@@ -316,6 +317,8 @@ Partial Public Class frmMain
                         LoadListView(imageDirectory)
 
                     ElseIf Not String.IsNullOrEmpty(strWIAImportDir) AndAlso mnuWIAScan.Enabled Then
+                        ' At the start no folder is shown yet, and the pictures go into My Pictures (as clsWIA does).
+                        If String.IsNullOrEmpty(imageDirectory) Then imageDirectory = Environment.GetFolderPath(Environment.SpecialFolder.MyPictures)
                         clsWIA.TransferImages(strWIAImportDir, imageDirectory, False)
                         If Not String.IsNullOrEmpty(imageDirectory) Then LoadListView(imageDirectory)
                     Else
