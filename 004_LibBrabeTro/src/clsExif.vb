@@ -195,7 +195,9 @@ Public Class clsExif
                     Case 272
                         _model = GetAscii(pImageProperty.Value)
                     Case 37510
-                        _userComment = GetAscii(pImageProperty.Value)
+                        ' A camera's comment (type Undefined) starts with an 8-byte character code (e.g. "ASCII" and three
+                        ' NULs) and has no NUL at its end; the program writes its own as an ASCII string.
+                        _userComment = If(pImageProperty.Type = ExifDataType.Undefined, Encoding.UTF8.GetString(pImageProperty.Value.Skip(8).ToArray()).Trim(ChrW(0), " "c), GetAscii(pImageProperty.Value))
                     Case 33434
                         ' Tags 33434 and 37377 both set the exposure time, and tags 33437 and
                         ' 37378 both set the aperture. Whichever comes later in PropertyItems

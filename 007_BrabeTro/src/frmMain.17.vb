@@ -362,6 +362,8 @@ Partial Public Class frmMain
                     Else
                         fstream = Nothing
                     End If
+                    ' Under Mono a picture read from a stream has no EXIF properties: they are read from the file.
+                    If newimage IsNot Nothing AndAlso newimage.PropertyIdList.Length = 0 AndAlso File.Exists(Listview.SelLVItem.Name) Then newimage = Image.FromFile(Listview.SelLVItem.Name)
                     ' Held True while the properties dialog and save run and reset in Finally.
                     _blnDontUpdate = True
                     If frmImgProp.ShowPictureProperties(newimage, Listview.SelLVItem.Name) Then

@@ -96,6 +96,29 @@ Public Class MainPicturesTests
     End Sub
 
     <Fact>
+    Public Sub Properties_JpegWithExif_ShowsItsValuesAndTheCommentWithoutPrefix()
+        File.Copy(Path.Combine(Path.GetDirectoryName(GetType(MainPicturesTests).Assembly.Location), "..", "..", "..", "Data", "exif.jpg"), Path.Combine(Dir, "exif.jpg"))
+        Folder("exif.jpg")
+        Dim values As New List(Of String)
+        Answer = Function(f As Form)
+                     If TypeOf f Is BrabeTro.frmImgProp Then
+                         ' Closed once, from the message loop: the close validates the text boxes, whose questions are answered No.
+                         If values.Count = 0 Then
+                             values.AddRange(f.Controls.OfType(Of TextBox).Select(Function(t) t.Text))
+                             f.BeginInvoke(New MethodInvoker(AddressOf f.Close))
+                         End If
+                         Return True
+                     End If
+                     Dim no As Button = FindButton(f, DialogResult.No)
+                     If no IsNot Nothing Then no.PerformClick()
+                     Return no IsNot Nothing
+                 End Function
+        Click(Main(), "mnuProperties_Click")
+        Assert.Contains("TestMake", values)
+        Assert.Contains("Testkommentar", values)
+    End Sub
+
+    <Fact>
     Public Sub ConvertRaw_RawProgramSetThroughSettingsForm_WritesJpeg()
         Dim stubs As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(MainPicturesTests).Assembly.Location), "..", "..", "..", "..", ".."))
         Dim raw As String = Path.Combine(Dir, "rb.dng")
