@@ -741,8 +741,9 @@ Public Class frmResizePictures
     Private Sub frmResizePictures_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ClsGlobal.gBLNEsc = False
         ' A user close only hides the form, so one instance is reused across calls. gShutdown
-        ' allows a real close.
-        If e.CloseReason = CloseReason.UserClosing And Not ClsGlobal.gShutdown Then e.Cancel = True : Me.Hide()
+        ' allows a real close. A modal close is let through: it hides the form without disposing
+        ' it, and Mono enables the owner again only when the close goes on.
+        If e.CloseReason = CloseReason.UserClosing And Not ClsGlobal.gShutdown And Not Me.Modal Then e.Cancel = True : Me.Hide()
     End Sub
 
     ''' <summary>

@@ -77,7 +77,7 @@ Public Class MainPicturesTests
 
 #Region "Resize, numbering, RAW"
     <Fact>
-    Public Sub Resize_SelectedPicture_To640_WritesNewFile()
+    Public Sub Resize_SelectedPicture_To640_WritesNewFile_MainWindowEnabledAfterOkAndCancel()
         Dim a As String = MakeJpeg("a.jpg", 1280, 960)
         Folder("a.jpg")
         Answer = Function(f As Form)
@@ -93,6 +93,17 @@ Public Class MainPicturesTests
         Assert.True(made.Length = 1, String.Join("|", Shown))
         Assert.Equal(New Size(640, 480), SizeOf(made(0)))
         Assert.Equal(New Size(1280, 960), SizeOf(a))
+        Assert.True(Main().Enabled)
+        ' Cancel closes the reused window too, and the main window is enabled again.
+        Answer = Function(f As Form)
+                     If TypeOf f IsNot BrabeTro.frmResizePictures Then Return False
+                     CType(Mb(f, "btnCancel"), Button).PerformClick()
+                     Return True
+                 End Function
+        Click(Main(), "mnuResize_Click")
+        Pump(500)
+        Assert.Equal(2, Directory.GetFiles(Dir, "*.jpg").Length)
+        Assert.True(Main().Enabled)
     End Sub
 
     <Fact>
