@@ -399,7 +399,6 @@ Partial Public Class frmMain
                 Finally
                     blnReprint = False
                 End Try
-                DoEvents(0)
             Next
             If blnLastPage Then
                 Exit For
@@ -677,7 +676,6 @@ Partial Public Class frmMain
                 Finally
                     blnReprint = False
                 End Try
-                DoEvents(0)
             Next
             If blnLastPage Then
                 Exit For

@@ -309,8 +309,6 @@ NextPic:
                     ' Clearing this here limits the forced load to the first cell.
                     blnprint = False
                 End Try
-                ' Keeps the UI responsive between cells.
-                DoEvents(0)
             Next
 
             If blnStop Then Exit For
@@ -364,6 +362,9 @@ NextPic:
                 PrintDocument1.PrinterSettings.PrintRange = System.Drawing.Printing.PrintRange.AllPages
                 Try
                     frm.ShowDialog()
+                    ' Mono's preview leaves its own print controller on the document, where the next preview and
+                    ' printing would draw into this closed preview.
+                    PrintDocument1.PrintController = New Printing.StandardPrintController
                     frm.PPC.InvalidatePreview()
                 Catch ex As Exception
                     MsgBox(ex.Message)

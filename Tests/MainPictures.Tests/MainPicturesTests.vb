@@ -186,6 +186,39 @@ Public Class MainPicturesTests
     End Sub
 
     <Fact>
+    Public Sub PrintPreview_TwoThenOnePerPage_ShowsPage1WithPictures_NextGoesToPage2()
+        For Each n As String In {"a", "b", "c", "d"}
+            MakeJpeg(n & ".jpg", 80, 60)
+        Next
+        For Each it As ListViewItem In Folder("a.jpg").Items
+            it.Checked = True
+        Next
+        Dim seen As New List(Of String)
+        Answer = Function(f As Form)
+                     If TypeOf f IsNot BrabeTro.frmPrintPreview Then Return False
+                     Dim ppc As PrintPreviewControl = CType(Mb(f, "PPC"), PrintPreviewControl)
+                     Dim red As Integer
+                     Using b As New Bitmap(ppc.Width, ppc.Height)
+                         ppc.DrawToBitmap(b, New Rectangle(Point.Empty, b.Size))
+                         For x As Integer = 0 To b.Width - 1 Step 3
+                             For y As Integer = 0 To b.Height - 1 Step 3
+                                 If b.GetPixel(x, y).R > 200 AndAlso b.GetPixel(x, y).G < 80 Then red += 1
+                             Next
+                         Next
+                     End Using
+                     seen.Add(f.Text.Last & ppc.StartPage & If(red > 0, " pictures", " grey"))
+                     If seen.Count Mod 2 = 1 Then CType(Mb(f, "btnPgRight"), Button).PerformClick() Else f.Close()
+                     Return True
+                 End Function
+        ' A second preview in the same run, as a user opens it again with another layout.
+        For Each perPage As Integer In {2, 1}
+            SetMb(Main(), "_picsPerPage", perPage)
+            Click(Main(), "PrintPreviewToolStripMenuItem_Click")
+        Next
+        Assert.Equal({"10 pictures", "21 pictures", "10 pictures", "21 pictures"}, seen)
+    End Sub
+
+    <Fact>
     Public Sub Print_NothingChecked_ReportsNoPictures()
         MakeJpeg("a.jpg", 80, 60)
         Dim lv As ListView = Folder("a.jpg")
