@@ -190,7 +190,8 @@ Public Class MainPicturesTests
         For Each n As String In {"a", "b", "c", "d"}
             MakeJpeg(n & ".jpg", 80, 60)
         Next
-        For Each it As ListViewItem In Folder("a.jpg").Items
+        Dim lv As ListView = Folder("a.jpg")
+        For Each it As ListViewItem In lv.Items
             it.Checked = True
         Next
         Dim seen As New List(Of String)
@@ -214,6 +215,10 @@ Public Class MainPicturesTests
         For Each perPage As Integer In {2, 1}
             SetMb(Main(), "_picsPerPage", perPage)
             Click(Main(), "PrintPreviewToolStripMenuItem_Click")
+        Next
+        ' Checked pictures stay in the list when another folder is shown.
+        For Each it As ListViewItem In lv.Items
+            it.Checked = False
         Next
         Assert.Equal({"10 pictures", "21 pictures", "10 pictures", "21 pictures"}, seen)
     End Sub
