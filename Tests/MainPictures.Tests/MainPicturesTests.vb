@@ -77,7 +77,7 @@ Public Class MainPicturesTests
 
 #Region "Resize, numbering, RAW"
     <Fact>
-    Public Sub Resize_SelectedPicture_To640_WritesNewFile()
+    Public Sub Resize_SelectedPicture_To640_WritesNewFile_MainWindowEnabledAfterOkAndCancel()
         Dim a As String = MakeJpeg("a.jpg", 1280, 960)
         Folder("a.jpg")
         Answer = Function(f As Form)
@@ -93,6 +93,40 @@ Public Class MainPicturesTests
         Assert.True(made.Length = 1, String.Join("|", Shown))
         Assert.Equal(New Size(640, 480), SizeOf(made(0)))
         Assert.Equal(New Size(1280, 960), SizeOf(a))
+        Assert.True(Main().Enabled)
+        ' Cancel closes the reused window too, and the main window is enabled again.
+        Answer = Function(f As Form)
+                     If TypeOf f IsNot BrabeTro.frmResizePictures Then Return False
+                     CType(Mb(f, "btnCancel"), Button).PerformClick()
+                     Return True
+                 End Function
+        Click(Main(), "mnuResize_Click")
+        Pump(500)
+        Assert.Equal(2, Directory.GetFiles(Dir, "*.jpg").Length)
+        Assert.True(Main().Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub Properties_JpegWithExif_ShowsItsValuesAndTheCommentWithoutPrefix()
+        File.Copy(Path.Combine(Path.GetDirectoryName(GetType(MainPicturesTests).Assembly.Location), "..", "..", "..", "Data", "exif.jpg"), Path.Combine(Dir, "exif.jpg"))
+        Folder("exif.jpg")
+        Dim values As New List(Of String)
+        Answer = Function(f As Form)
+                     If TypeOf f Is BrabeTro.frmImgProp Then
+                         ' Closed once, from the message loop: the close validates the text boxes, whose questions are answered No.
+                         If values.Count = 0 Then
+                             values.AddRange(f.Controls.OfType(Of TextBox).Select(Function(t) t.Text))
+                             f.BeginInvoke(New MethodInvoker(AddressOf f.Close))
+                         End If
+                         Return True
+                     End If
+                     Dim no As Button = FindButton(f, DialogResult.No)
+                     If no IsNot Nothing Then no.PerformClick()
+                     Return no IsNot Nothing
+                 End Function
+        Click(Main(), "mnuProperties_Click")
+        Assert.Contains("TestMake", values)
+        Assert.Contains("Testkommentar", values)
     End Sub
 
     <Fact>
@@ -149,6 +183,44 @@ Public Class MainPicturesTests
             Pump(200)
         Loop
         Assert.Equal(before + 1, Directory.GetFiles(pdfDir, "*.pdf").Length)
+    End Sub
+
+    <Fact>
+    Public Sub PrintPreview_TwoThenOnePerPage_ShowsPage1WithPictures_NextGoesToPage2()
+        For Each n As String In {"a", "b", "c", "d"}
+            MakeJpeg(n & ".jpg", 80, 60)
+        Next
+        Dim lv As ListView = Folder("a.jpg")
+        For Each it As ListViewItem In lv.Items
+            it.Checked = True
+        Next
+        Dim seen As New List(Of String)
+        Answer = Function(f As Form)
+                     If TypeOf f IsNot BrabeTro.frmPrintPreview Then Return False
+                     Dim ppc As PrintPreviewControl = CType(Mb(f, "PPC"), PrintPreviewControl)
+                     Dim red As Integer
+                     Using b As New Bitmap(ppc.Width, ppc.Height)
+                         ppc.DrawToBitmap(b, New Rectangle(Point.Empty, b.Size))
+                         For x As Integer = 0 To b.Width - 1 Step 3
+                             For y As Integer = 0 To b.Height - 1 Step 3
+                                 If b.GetPixel(x, y).R > 200 AndAlso b.GetPixel(x, y).G < 80 Then red += 1
+                             Next
+                         Next
+                     End Using
+                     seen.Add(f.Text.Last & ppc.StartPage & If(red > 0, " pictures", " grey"))
+                     If seen.Count Mod 2 = 1 Then CType(Mb(f, "btnPgRight"), Button).PerformClick() Else f.Close()
+                     Return True
+                 End Function
+        ' A second preview in the same run, as a user opens it again with another layout.
+        For Each perPage As Integer In {2, 1}
+            SetMb(Main(), "_picsPerPage", perPage)
+            Click(Main(), "PrintPreviewToolStripMenuItem_Click")
+        Next
+        ' Checked pictures stay in the list when another folder is shown.
+        For Each it As ListViewItem In lv.Items
+            it.Checked = False
+        Next
+        Assert.Equal({"10 pictures", "21 pictures", "10 pictures", "21 pictures"}, seen)
     End Sub
 
     <Fact>
