@@ -296,13 +296,18 @@ Partial Public Class frmMain
         If gShutdown Then Exit Sub
 
         ' Paste is enabled for file lists, images and the two FTP data types.
-        If Windows.Forms.Clipboard.ContainsFileDropList OrElse Windows.Forms.Clipboard.ContainsImage OrElse Windows.Forms.Clipboard.ContainsData(GetType(clsFTPWebDav.FTPProps).FullName) OrElse Windows.Forms.Clipboard.ContainsData(GetType(clsPictureFTPListview.clsColFTPLVItems).FullName) Then
-            ClsGlobal.gStatus = "frmMainfrmClip_ClipBoardChanged SetPasteTrue"
-            PasteToolStripMenuItem.Enabled = True
-        Else
-            ClsGlobal.gStatus = "frmMainfrmClip_ClipBoardChanged SetPasteFalse"
-            PasteToolStripMenuItem.Enabled = False
-        End If
+        Try
+            If Windows.Forms.Clipboard.ContainsFileDropList OrElse Windows.Forms.Clipboard.ContainsImage OrElse Windows.Forms.Clipboard.ContainsData(GetType(clsFTPWebDav.FTPProps).FullName) OrElse Windows.Forms.Clipboard.ContainsData(GetType(clsPictureFTPListview.clsColFTPLVItems).FullName) Then
+                ClsGlobal.gStatus = "frmMainfrmClip_ClipBoardChanged SetPasteTrue"
+                PasteToolStripMenuItem.Enabled = True
+            Else
+                ClsGlobal.gStatus = "frmMainfrmClip_ClipBoardChanged SetPasteFalse"
+                PasteToolStripMenuItem.Enabled = False
+            End If
+        Catch ex As Exception
+            ' A clipboard that cannot be read (what another program offers, under Mono) leaves Paste as it is.
+            ClsGlobal.gLog.WriteException(ex, Diagnostics.TraceEventType.Error, clsErrorHandling.MakeErrText(ex, "", False))
+        End Try
         ClsGlobal.gStatus = "frmMainfrmClip_ClipBoardChanged Exit"
     End Sub
 #End Region

@@ -73,4 +73,23 @@ Partial Public Class MainDataTests
         TreeMenu("cMnuDelete_Click", dest)
         Run("LoadListView", Pics)
     End Sub
+
+    ''' <summary>Plain text that another program (xclip) offers after a copy in the program: Mono's clipboard read throws,
+    ''' and the monitor's ticks go on.</summary>
+    <Fact>
+    Public Sub PlainTextCopiedInAnotherProgram_LeavesTheWindowRunning()
+        Dim frm = Main()
+        Run("LoadListView", Pics)
+        Pump(800)
+        For Each it As ListViewItem In LV.Items
+            it.Selected = Path.GetFileName(it.Name) = "a.jpg"
+        Next
+        Invoke(LV, "CMnuCopy_Click", Mb(LV, "CMnuCopy"), EventArgs.Empty)
+        Pump(1500)
+        Dim xclip As Process = Process.Start(New ProcessStartInfo("xclip", "-selection clipboard") With {.UseShellExecute = False, .RedirectStandardInput = True})
+        xclip.StandardInput.Write("hello" & vbLf)
+        xclip.StandardInput.Close()
+        Pump(3000)
+        Assert.True(frm.Visible)
+    End Sub
 End Class
