@@ -194,32 +194,30 @@ Partial Public Class frmMain
 
         If fav Is Nothing OrElse fav.IsPictureIDNull OrElse fav.PictureID = -1 Then
             clsTV.Select()
-            If Listview.Items.Count > 0 Then
-                If CType(Listview, PictureListView.ucPictureListview).path <> Path.GetDirectoryName(favfile) Then
-                    ' Tree nodes are searched by key (the directory path) through all levels.
-                    ' If none is found, the folder is loaded and the search is repeated once
-                    ' before giving up.
-                    Dim FoundNodes() As TreeNode = clsTV.Nodes.Find(Path.GetDirectoryName(favfile), True)
-                    Dim FoundNode As TreeNode
+            If CType(Listview, PictureListView.ucPictureListview).path <> Path.GetDirectoryName(favfile) Then
+                ' Tree nodes are searched by key (the directory path) through all levels.
+                ' If none is found, the folder is loaded and the search is repeated once
+                ' before giving up.
+                Dim FoundNodes() As TreeNode = clsTV.Nodes.Find(Path.GetDirectoryName(favfile), True)
+                Dim FoundNode As TreeNode
+                If FoundNodes.GetUpperBound(0) > -1 Then
+                    FoundNode = FoundNodes(0)
+                    clsTV.SelectedNode = FoundNode
+                Else
+                    Call LoadListView(Path.GetDirectoryName(favfile))
+                    FoundNodes = clsTV.Nodes.Find(Path.GetDirectoryName(favfile), True)
                     If FoundNodes.GetUpperBound(0) > -1 Then
                         FoundNode = FoundNodes(0)
-                        clsTV.SelectedNode = FoundNode
                     Else
-                        Call LoadListView(Path.GetDirectoryName(favfile))
-                        FoundNodes = clsTV.Nodes.Find(Path.GetDirectoryName(favfile), True)
-                        If FoundNodes.GetUpperBound(0) > -1 Then
-                            FoundNode = FoundNodes(0)
-                        Else
-                            MsgBox(GetLang("PathNotFound", "Der Pfad für den ausgewählten Favoriten wurde nicht gefunden!", Me))
-                            Exit Sub
-                        End If
+                        MsgBox(GetLang("PathNotFound", "Der Pfad für den ausgewählten Favoriten wurde nicht gefunden!", Me))
+                        Exit Sub
                     End If
                 End If
-                Listview.SelImagePath = favfile
-                If viewerVisible Then
-                    _frmViewer.GetImage(favfile, (CType(Listview, PictureListView.ucPictureListview).SelLVItem), Nothing)
-                    _frmViewer.Show()
-                End If
+            End If
+            Listview.SelImagePath = favfile
+            If viewerVisible Then
+                _frmViewer.GetImage(favfile, (CType(Listview, PictureListView.ucPictureListview).SelLVItem), Nothing)
+                _frmViewer.Show()
             End If
         Else
             clsTVData.Select()

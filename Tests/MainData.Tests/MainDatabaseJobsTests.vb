@@ -127,8 +127,8 @@ Partial Public Class MainDataTests
     <Fact>
     Public Sub Favourites_AddFolderAndOpenItsFavourite_FromTheMenu()
         Dim frm = Main()
-        Dim elsewhere As String = Path.Combine(Root, "elsewhere")
-        Picture(Path.Combine(elsewhere, "e.jpg"), Color.Gray)
+        ' The favourite is opened from an empty folder.
+        Dim elsewhere As String = Directory.CreateDirectory(Path.Combine(Root, "empty")).FullName
         Run("LoadListView", Pics)
         Pump(800)
         AnswerText("Colours")
