@@ -1372,8 +1372,8 @@ Partial Public Class ClsGlobal
         Static SemaPhoreQueue As New System.Threading.Semaphore(1, gmaxThreadCount + 2)
         Dim blnCanRead As Boolean = False
 
+        SemaPhoreQueue.WaitOne()
         Try
-            SemaPhoreQueue.WaitOne()
 
             ' Timer counts seconds, so MilliSeconds is divided by 1000 for the comparison;
             ' 1500 gives a budget of 1.5 seconds. At least one attempt is made even when the

@@ -493,6 +493,8 @@ NextPic:
             gStatus = "FSWatcher_Created Path: " & watcher.Path & " Fullpath: " & e.FullPath
             If DirectoryExists(e.FullPath) = False Then
                 WaitForReadWritable(e.FullPath, 1500)
+                ' Events that waited for the file while the program was closed leave the gone window alone.
+                If gShutdown Then Exit Sub
                 Dim lvItem As ListViewItem = Listview.GetItems(e.FullPath)
                 ' Files are inserted only when the list has no category or FTP source, or when the
                 ' existing item is not a data item.

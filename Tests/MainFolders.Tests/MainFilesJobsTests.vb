@@ -159,4 +159,38 @@ Partial Public Class MainFoldersTests
         Assert.Equal(0, Undo.Count)
         Assert.True(File.Exists(item.Name))
     End Sub
+
+    ''' <summary>File > Exit while another program writes a file in the folder above the shown one: the folder tree's
+    ''' watcher events that wait for the file, aborted as Mono ends their threads at exit or going on after it, log
+    ''' no error (an error box each).</summary>
+    <Fact>
+    Public Sub Exit_WhileAFileAboveIsWritten_WaitingWatcherEventsEndWithoutErrors()
+        LoadFiles()
+        Dim errors As New StringWriter
+        Dim listener As New TextWriterTraceListener(errors)
+        gLog.TraceSource.Listeners.Add(listener)
+        Dim waiting As New List(Of Threading.Thread)
+        Using writer As New FileStream(Path.Combine(Dir, "busy.txt"), FileMode.Create, FileAccess.Write, FileShare.ReadWrite)
+            For i As Integer = 1 To 2 * gmaxThreadCount + 8
+                waiting.Add(New Threading.Thread(Sub() Run(_main, "FSWatcher_Created", New FileSystemWatcher(Dir), New FileSystemEventArgs(WatcherChangeTypes.Created, Dir, "busy.txt"))))
+                waiting.Last.Start()
+            Next
+            Pump(500)
+            gShutdown = True
+            gNoMsgBox = True
+            Try
+                For Each t As Threading.Thread In waiting.Take(waiting.Count - 2)
+                    t.Abort()
+                Next
+                For Each t As Threading.Thread In waiting
+                    t.Join()
+                Next
+            Finally
+                gShutdown = False
+                gNoMsgBox = False
+                gLog.TraceSource.Listeners.Remove(listener)
+            End Try
+        End Using
+        Assert.DoesNotContain("SemaphoreFullException", errors.ToString)
+    End Sub
 End Class
