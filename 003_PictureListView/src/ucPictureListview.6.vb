@@ -429,7 +429,8 @@ SavePrompt:
         Dim blnCancel As Boolean
 
 
-        Dim strNewName As String = e.Label
+        ' Mono's ListView hands over a label ended with Return with the line break it typed.
+        Dim strNewName As String = Replace(e.Label, vbLf, "")
         Dim strNewPath As String
         Dim ColIgnore As StringCollection
         ' The label is Nothing when the edit is abandoned with Esc, and empty when it is cleared.

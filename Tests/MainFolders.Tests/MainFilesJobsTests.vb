@@ -130,12 +130,13 @@ Partial Public Class MainFoldersTests
         Assert.False(File.Exists(pasted))
     End Sub
 
-    ''' <summary>Renames as the list's label edit ends (the viewer joins its rename the same way).</summary>
+    ''' <summary>Renames as the list's label edit ends with Return, whose line break Mono's ListView hands over in the
+    ''' label (the viewer joins its rename the same way).</summary>
     <Fact>
     Public Sub Rename_RenamesTheFile_UndoRestoresTheOldName()
         LoadFiles()
         Dim y As String = Path.Combine(Files, "y.jpg"), renamed As String = Path.Combine(Files, "n.jpg")
-        Lv.ucPictureListview_AfterLabelEdit(Lv, New LabelEditEventArgs(Lv.Items(y).Index, "n.jpg"))
+        Lv.ucPictureListview_AfterLabelEdit(Lv, New LabelEditEventArgs(Lv.Items(y).Index, "n." & vbLf & "jpg"))
         Pump(300)
         Assert.True(File.Exists(renamed))
         Assert.False(File.Exists(y))
