@@ -174,4 +174,27 @@ Partial Public Class MainPicturesTests
         File.Delete(desktop)
     End Sub
 #End Region
+
+#Region "Shell extension and AutoPlay"
+    ''' <summary>A new user's Mono registry lacks the per-user keys a Windows profile has; the README's start step makes them,
+    ''' then Help's registrations write their keys and what -u runs removes them.</summary>
+    <Fact>
+    Public Sub Registrations_InTheRegistryTheReadmesStartPrepares_WriteTheirKeys_UninstallRemovesThem()
+        Dim autoPlay As String = "Software\Microsoft\Windows\CurrentVersion\Explorer\AutoPlayHandlers"
+        Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\Classes", False)
+        Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(autoPlay, False)
+        Dim repo As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(MainPicturesTests).Assembly.Location), "..", "..", "..", "..", ".."))
+        Dim prepare As String = File.ReadAllLines(Path.Combine(repo, "README.md")).Single(Function(l) l.Contains("mkdir") AndAlso l.Contains(".mono/registry")).Trim
+        Process.Start(New ProcessStartInfo("bash", "-c '" & prepare & "'") With {.UseShellExecute = False}).WaitForExit()
+        Dim key = Function(k As String) Microsoft.Win32.Registry.CurrentUser.OpenSubKey(k)
+        Click(Main(), "mnuRegisterShellExtension_Click")
+        Click(Main(), "mnuAddAutoPlayHandler_Click")
+        Assert.NotNull(key("Software\Classes\jpegfile\shell\OpenWithBrabeTro\command"))
+        Assert.NotNull(key(autoPlay & "\Handlers\BrabeTroAutoPlay"))
+        Click(Main(), "mnuRemoveAutoPlayHandler_Click")
+        Click(Main(), "mnuRemoveShellExtension_Click")
+        Assert.Null(key("Software\Classes\jpegfile\shell\OpenWithBrabeTro"))
+        Assert.Null(key(autoPlay & "\Handlers\BrabeTroAutoPlay"))
+    End Sub
+#End Region
 End Class
