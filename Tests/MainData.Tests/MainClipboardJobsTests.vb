@@ -84,7 +84,8 @@ Partial Public Class MainDataTests
         For Each it As ListViewItem In LV.Items
             it.Selected = Path.GetFileName(it.Name) = "a.jpg"
         Next
-        Invoke(LV, "CMnuCopy_Click", Mb(LV, "CMnuCopy"), EventArgs.Empty)
+        GetType(Control).GetMethod("OnEnter", Flags).Invoke(LV, {EventArgs.Empty})
+        Click("CopyToolStripMenuItem_Click")
         Pump(1500)
         Dim xclip As Process = Process.Start(New ProcessStartInfo("xclip", "-selection clipboard") With {.UseShellExecute = False, .RedirectStandardInput = True})
         xclip.StandardInput.Write("hello" & vbLf)
