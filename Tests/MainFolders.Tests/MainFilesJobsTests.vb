@@ -192,6 +192,7 @@ Partial Public Class MainFoldersTests
                 gLog.TraceSource.Listeners.Remove(listener)
             End Try
         End Using
+        File.Delete(Path.Combine(Dir, "busy.txt"))
         Assert.DoesNotContain("SemaphoreFullException", errors.ToString)
     End Sub
 End Class
