@@ -130,12 +130,13 @@ Partial Public Class MainFoldersTests
         Assert.False(File.Exists(pasted))
     End Sub
 
-    ''' <summary>Renames as the list's label edit ends (the viewer joins its rename the same way).</summary>
+    ''' <summary>Renames as the list's label edit ends with Return, whose line break Mono's ListView hands over in the
+    ''' label (the viewer joins its rename the same way).</summary>
     <Fact>
     Public Sub Rename_RenamesTheFile_UndoRestoresTheOldName()
         LoadFiles()
         Dim y As String = Path.Combine(Files, "y.jpg"), renamed As String = Path.Combine(Files, "n.jpg")
-        Lv.ucPictureListview_AfterLabelEdit(Lv, New LabelEditEventArgs(Lv.Items(y).Index, "n.jpg"))
+        Lv.ucPictureListview_AfterLabelEdit(Lv, New LabelEditEventArgs(Lv.Items(y).Index, "n." & vbLf & "jpg"))
         Pump(300)
         Assert.True(File.Exists(renamed))
         Assert.False(File.Exists(y))
@@ -158,5 +159,40 @@ Partial Public Class MainFoldersTests
         Assert.Equal(0, Lv.colUnsavedItems.Count)
         Assert.Equal(0, Undo.Count)
         Assert.True(File.Exists(item.Name))
+    End Sub
+
+    ''' <summary>File > Exit while another program writes a file in the folder above the shown one: the folder tree's
+    ''' watcher events that wait for the file, aborted as Mono ends their threads at exit or going on after it, log
+    ''' no error (an error box each).</summary>
+    <Fact>
+    Public Sub Exit_WhileAFileAboveIsWritten_WaitingWatcherEventsEndWithoutErrors()
+        LoadFiles()
+        Dim errors As New StringWriter
+        Dim listener As New TextWriterTraceListener(errors)
+        gLog.TraceSource.Listeners.Add(listener)
+        Dim waiting As New List(Of Threading.Thread)
+        Using writer As New FileStream(Path.Combine(Dir, "busy.txt"), FileMode.Create, FileAccess.Write, FileShare.ReadWrite)
+            For i As Integer = 1 To 2 * gmaxThreadCount + 8
+                waiting.Add(New Threading.Thread(Sub() Run(_main, "FSWatcher_Created", New FileSystemWatcher(Dir), New FileSystemEventArgs(WatcherChangeTypes.Created, Dir, "busy.txt"))))
+                waiting.Last.Start()
+            Next
+            Pump(500)
+            gShutdown = True
+            gNoMsgBox = True
+            Try
+                For Each t As Threading.Thread In waiting.Take(waiting.Count - 2)
+                    t.Abort()
+                Next
+                For Each t As Threading.Thread In waiting
+                    t.Join()
+                Next
+            Finally
+                gShutdown = False
+                gNoMsgBox = False
+                gLog.TraceSource.Listeners.Remove(listener)
+            End Try
+        End Using
+        File.Delete(Path.Combine(Dir, "busy.txt"))
+        Assert.DoesNotContain("SemaphoreFullException", errors.ToString)
     End Sub
 End Class
