@@ -313,8 +313,9 @@ Public Class clsPictureDataListview
 
     ''' <summary>
     ''' A DataLVItem without a cached image is drawn from its database thumbnails when it has no
-    ''' image index yet or Refresh is set. The method then returns without calling the base. Every
-    ''' other case, including a DataLVItem that already has an image, goes to the base drawing.
+    ''' image index yet or Refresh is set. The method then returns without calling the base, unless
+    ''' no thumbnail is stored: the base then draws it from the file, as it draws every other case,
+    ''' including a DataLVItem that already has an image.
     ''' </summary>
     Public Overloads Overrides Sub DrawLVItem(ByRef Item As System.Windows.Forms.ListViewItem, Optional ByVal Refresh As Boolean = False, Optional ByVal blnNoMultiTask As Boolean = False)
         Dim itemProps As LibBrabeTro.LVItemProps = CType(Item.Tag, LibBrabeTro.LVItemProps)
@@ -368,7 +369,7 @@ Public Class clsPictureDataListview
                         Cursor = Cursors.Default
                     End Try
 
-                    Exit Sub
+                    If Item.ImageIndex > -1 Then Exit Sub
                 End If
             End If
         End If

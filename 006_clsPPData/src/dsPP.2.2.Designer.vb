@@ -277,7 +277,7 @@ Partial Public Class dsPP
             End If
             sqlCmd.Transaction = dTrans
             Dim o As Object = sqlCmd.ExecuteScalar
-            _PicID = If(IsDBNull(o), 0, CInt(o))
+            _PicID = If(IsDBNull(o), 0, Math.Max(0, CInt(o)))
             _PicID += 1
             Return _PicID
         Catch ex As Exception

@@ -418,6 +418,7 @@ Partial Public Class dsPP
                 End If
 
                 For Each childParentCat As dsPP.ParentCategoriesRow In drCat.GetParentCategoriesRowsByParentCatParentCat_Cat
+                    If childParentCat.CategoryID = drCat.ID Then Continue For
                     drParentCat = childParentCat
                     dsSource.FilldsPPT(drParentCat.CategoriesRowByParentCatCat_Cat, Nothing, False, False, True)
                     Dim drNewParentCat As dsPP.ParentCategoriesRow = Nothing

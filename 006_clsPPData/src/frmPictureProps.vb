@@ -29,8 +29,6 @@ Public Class frmPictureProps
                      ByRef CatOPicsRow As dsPP.CategoriesOfPicturesRow)
         gStatus = "frmPictureProps.Edit Start"
         Visible = False
-        gStatus = "frmPictureProps.Edit Show"
-        Show()
         With PictureRow
             txtComment.Text = .Comment
             txtDescription.Text = .Description
@@ -65,8 +63,8 @@ Public Class frmPictureProps
             nudPosition.Maximum = CType(CatOPicsRow.Table.DataSet, dsPP).getNextPositionOfCat(CatOPicsRow.CategoryID, Nothing) - 1
             PicsRow = PictureRow
             gStatus = "frmPictureProps.Edit Hide"
-            ' ShowDialog throws on a form that is already visible, so the Show above must be
-            ' undone here.
+            ' ShowDialog throws on a form that is already visible. The form is not shown before
+            ' it: under Mono a form shown, hidden and then shown modally stays disabled.
             Me.Hide()
             gStatus = "frmPictureProps.Edit ShowDialog"
             If ShowDialog() = Windows.Forms.DialogResult.OK Then

@@ -325,6 +325,8 @@ Partial Public Class frmMain
                 ' Selects the first search result under the root, or the root itself when there
                 ' are no results.
                 If clsTVData.Nodes(0).Nodes.Count > 0 Then clsTVData.SelectedNode = clsTVData.Nodes(0).Nodes(0) Else If clsTVData.Nodes.Count > 0 Then clsTVData.SelectedNode = clsTVData.Nodes(0)
+                ' Without results the root loads nothing, so the previous result leaves the list and the title.
+                If clsTVData.Nodes(0).Nodes.Count = 0 Then Listview.Items.Clear() : Me.Text = GetLang("Category", "Kategorie ", Me) & " " & clsTVData.Nodes(0).Text
 
             End If
 

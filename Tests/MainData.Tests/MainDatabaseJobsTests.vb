@@ -121,7 +121,26 @@ Partial Public Class MainDataTests
         Click("mnuImportDatabase_Click")
         Assert.Empty(Seen)
         Assert.Equal(1, Count("SELECT COUNT(*) FROM CategoriesOfPictures o JOIN Categories c ON c.ID = o.CategoryID JOIN Pictures p ON p.ID = o.PictureID WHERE c.Name = 'Trip' AND p.Comment = 'sunny'"))
-        Assert.Contains(Tree.Nodes(0).Nodes.Cast(Of TreeNode), Function(n) n.Text = "Trip")
+        Assert.Equal(1, Count("SELECT COUNT(*) FROM Categories WHERE Name = 'ROOT'"))
+        Assert.Equal(0, Count("SELECT COUNT(*) FROM Pictures WHERE ID = 0"))
+        ' The other catalogue has no thumbnails: the list makes them from the files.
+        Tree.SelectedNode = Tree.Nodes(0).Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Trip")
+        Pump(800)
+        Assert.True(Shown.Single.ImageIndex >= 0, "no thumbnail")
+        ' The comment search finds it; a search that finds nothing empties the list and the title.
+        Dim search = Function(comment As String)
+                         _answer = Function(f)
+                                       If f.GetType.Name = "frmQuery" Then CType(Mb(f, "txtComment"), TextBox).Text = comment
+                                       Return False
+                                   End Function
+                         Click("mnuSearchDatabase_Click")
+                         Pump(500)
+                         Return Shown.Select(Function(i) i.Name).ToArray
+                     End Function
+        Assert.Equal({pic}, search("sunny"))
+        Assert.Empty(search("purple"))
+        Assert.DoesNotContain("Trip", frm.Text)
+        Tree.cmnuRefresh_Click(Tree, EventArgs.Empty)
     End Sub
 
     <Fact>

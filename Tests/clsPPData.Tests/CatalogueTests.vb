@@ -182,11 +182,14 @@ Public Class CatalogueTests
             c.List.LoadCategory(c.PCat("Trip"), False, 0)
             Dim item = CType(c.List.Items(0), clsPictureDataListview.DataLVItem)
             item.Selected = True
+            Dim usable As Boolean
             Catalogue.Answer("frmPictureProps", DialogResult.OK, Sub(f)
+                                                                   usable = Catalogue.Ctl(f, "OK_Button").CanSelect
                                                                    Catalogue.Ctl(f, "txtComment").Text = "edited"
                                                                    Catalogue.Ctl(f, "txtName").Text = "Pier.jpg"
                                                                End Sub)
             Catalogue.Invoke(c.List, "cmnuProperties_Click", c.List, EventArgs.Empty)
+            Assert.True(usable, "the form is disabled")
             Assert.Equal("edited", CStr(c.Scalar("SELECT Comment FROM Pictures WHERE ID = " & item.PictureRow.ID)))
             Assert.Equal("Pier.jpg", CStr(c.Scalar("SELECT Name FROM Pictures WHERE ID = " & item.PictureRow.ID)))
         End Using
