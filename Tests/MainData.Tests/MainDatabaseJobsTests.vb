@@ -128,9 +128,10 @@ Partial Public Class MainDataTests
         Pump(800)
         Assert.True(Shown.Single.ImageIndex >= 0, "no thumbnail")
         ' The comment search finds it; a search that finds nothing empties the list and the title.
+        Dim query As Form = Nothing
         Dim search = Function(comment As String)
                          _answer = Function(f)
-                                       If f.GetType.Name = "frmQuery" Then CType(Mb(f, "txtComment"), TextBox).Text = comment
+                                       If f.GetType.Name = "frmQuery" Then query = f : CType(Mb(f, "txtComment"), TextBox).Text = comment
                                        Return False
                                    End Function
                          Click("mnuSearchDatabase_Click")
@@ -139,6 +140,7 @@ Partial Public Class MainDataTests
                      End Function
         Assert.Equal({pic}, search("sunny"))
         Assert.Empty(search("purple"))
+        CType(Mb(query, "txtComment"), TextBox).Text = ""
         Assert.DoesNotContain("Trip", frm.Text)
         Tree.cmnuRefresh_Click(Tree, EventArgs.Empty)
     End Sub
