@@ -150,8 +150,8 @@ Public Class MainPicturesTests
 #End Region
 
 #Region "Print"
-    <Fact>
-    Public Sub Print_FourPicturesTwoPerPage_TwoPagesToPdfQueue()
+    ''' <summary>Shows a folder of four pictures, a.jpg to d.jpg, all checked for printing.</summary>
+    Private Function FourCheckedPictures() As ListView
         For Each n As String In {"a", "b", "c", "d"}
             MakeJpeg(n & ".jpg", 80, 60)
         Next
@@ -159,6 +159,11 @@ Public Class MainPicturesTests
         For Each it As ListViewItem In lv.Items
             it.Checked = True
         Next
+        Return lv
+    End Function
+    <Fact>
+    Public Sub Print_FourPicturesTwoPerPage_TwoPagesToPdfQueue()
+        Dim lv As ListView = FourCheckedPictures()
         Dim frm As BrabeTro.frmMain = Main()
         Answer = Function(f As Form)
                      If TypeOf f Is BrabeTro.frmSettings Then
@@ -187,13 +192,7 @@ Public Class MainPicturesTests
 
     <Fact>
     Public Sub PrintPreview_TwoThenOnePerPage_ShowsPage1WithPictures_NextGoesToPage2()
-        For Each n As String In {"a", "b", "c", "d"}
-            MakeJpeg(n & ".jpg", 80, 60)
-        Next
-        Dim lv As ListView = Folder("a.jpg")
-        For Each it As ListViewItem In lv.Items
-            it.Checked = True
-        Next
+        Dim lv As ListView = FourCheckedPictures()
         Dim seen As New List(Of String)
         Answer = Function(f As Form)
                      If TypeOf f IsNot BrabeTro.frmPrintPreview Then Return False
