@@ -57,7 +57,7 @@ Partial Public Class clsPPDataTreeview
         blnTransByMe = True
       End If
 
-      If prompt AndAlso Not ftpProps.extFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.File Then
+      If prompt AndAlso (ftpProps.extFileInfo Is Nothing OrElse Not ftpProps.extFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.File) Then
         Using frmInsertFolder As New frmInsertFolder
           With frmInsertFolder
             .chkUpdateExif.Checked = _blnUpdateExif
@@ -123,7 +123,7 @@ Partial Public Class clsPPDataTreeview
       Dim lngNextPos As Long
 
       'Bilder einfügen
-      If Not ftpProps.extFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.File Then
+      If ftpProps.extFileInfo Is Nothing OrElse Not ftpProps.extFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.File Then
         colDirectory = clsFTPWebDav.ListDirectoryDetails(ftpProps)
       Else
         ' A single file is handled as a one-entry list, and its existing ExtFileInfo is reused
@@ -140,7 +140,7 @@ Partial Public Class clsPPDataTreeview
       For Each strPic As String In colDirectory
         Dim strFullPath As String = strPic
         Dim FileInfo As clsFTPWebDav.ExtFileInfo
-        If Not ftpProps.extFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.File Then
+        If ftpProps.extFileInfo Is Nothing OrElse Not ftpProps.extFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.File Then
           FileInfo = New clsFTPWebDav.ExtFileInfo(strFullPath)
         Else
           FileInfo = ftpProps.extFileInfo
@@ -150,7 +150,7 @@ Partial Public Class clsPPDataTreeview
           If RegExThumb.IsMatch(FileInfo.Name) Then Continue For
 
           Dim FTPProps2 As clsFTPWebDav.FTPProps
-          If Not ftpProps.extFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.File Then
+          If ftpProps.extFileInfo Is Nothing OrElse Not ftpProps.extFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.File Then
             FTPProps2 = New clsFTPWebDav.FTPProps(ftpProps)
             FTPProps2.extFileInfo = FileInfo
             FTPProps2.File = FileInfo.Name

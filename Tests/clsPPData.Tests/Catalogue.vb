@@ -15,6 +15,7 @@ Public Class Catalogue
     Public Sub New()
         ' As frmMain sets them: no message boxes in a test, and a status bar to report to.
         gNoMsgBox = True
+        If gApplication Is Nothing Then gApplication = New ApplicationServices.WindowsFormsApplicationBase
         gStatusProgressbar = New NonErrorToolStripProgressBar(New ToolStripProgressBar)
         Dir = Path.Combine(Path.GetTempPath(), "ppdata_" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Dir)
