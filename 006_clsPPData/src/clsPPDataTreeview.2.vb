@@ -118,6 +118,8 @@ Partial Public Class clsPPDataTreeview
             End If
 
             rootDataNode = Nothing
+            ' Mono keeps a selected child selected when its root is cleared away.
+            SelectedNode = Nothing
             Nodes.Clear()
         End If
         _initialPath = InitialPath

@@ -172,4 +172,27 @@ Partial Public Class MainDataTests
         Pump(800)
         Assert.Equal(Pics, CStr(LV.path))
     End Sub
+
+    <Fact>
+    Public Sub Database_NewThenImport_WithACategorySelected_ShowsTheImportedCategory()
+        Dim frm = Main()
+        Dim before As String = CStr(Mb(frm, "WorkingDB"))
+        Dim other As String = Path.Combine(Root, "other2.sqlite")
+        File.Copy(Path.Combine(Path.GetDirectoryName(GetType(BrabeTro.frmMain).Assembly.Location), "Database", "PPSqliteEmpty.sqlite"), other, True)
+        Using db As New clsPPData.dsPP(other, Nothing, Nothing)
+            db.ExecuteCommand("INSERT INTO Categories VALUES (1, 'Album'); INSERT INTO ParentCategories VALUES (1, 1, 0, '', 0); " &
+                              "INSERT INTO Pictures VALUES (0, '" & Path.Combine(Pics, "a.jpg") & "', '', '', 'a.jpg', '2026-01-02 03:04:05', '2026-01-02 03:04:05', 80, 60, 100, 0); " &
+                              "INSERT INTO Pictures VALUES (1, '" & Path.Combine(Pics, "b.jpg") & "', '', '', 'b.jpg', '2026-01-02 03:04:05', '2026-01-02 03:04:05', 80, 60, 100, 0); " &
+                              "INSERT INTO CategoriesOfPictures VALUES (0, 0, 1, 0); INSERT INTO CategoriesOfPictures VALUES (1, 1, 1, 0)")
+        End Using
+        Tree.SelectedNode = AddCategory("Selected")
+        AnswerFile(Path.Combine(Root, "new2.sqlite"))
+        Click("mnuNewDB_Click")
+        AnswerFile(other)
+        Click("mnuImportDatabase_Click")
+        Assert.Empty(Seen)
+        Assert.Equal({"Album"}, Tree.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToArray)
+        AnswerFile(before)
+        Click("mnuOpenDatabase_Click")
+    End Sub
 End Class
