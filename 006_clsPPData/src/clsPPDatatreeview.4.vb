@@ -343,7 +343,7 @@ Partial Public Class clsPPDataTreeview
                             Dim blnMove As Boolean = True
                             If gBLNEsc = False Then
                                 Try
-                                    InsertFolder(ftp, SelPCat, blnDoUPdate, blnMove, True, False, "", "", clsGrafics.ThumbsFast, Dtrans)
+                                    InsertFolder(ftp, CType(SelNode.Tag, DataNodeProps).ParentCategoryRow, blnDoUPdate, blnMove, True, False, "", "", clsGrafics.ThumbsFast, Dtrans)
                                     DoEvents(0)
 
                                 Catch ex As Exception
