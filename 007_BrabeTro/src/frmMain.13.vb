@@ -361,10 +361,10 @@ NextPic:
                 PrintDialog1.AllowSomePages = True
                 PrintDocument1.PrinterSettings.PrintRange = System.Drawing.Printing.PrintRange.AllPages
                 Try
-                    frm.ShowDialog()
-                    ' Mono's preview leaves its own print controller on the document, where the next preview and
-                    ' printing would draw into this closed preview.
+                    ' Mono's preview draws its pages only through a controller of its own, which it puts on the document
+                    ' unless a status dialog controller is there already: left by an earlier preview or by the print dialog.
                     PrintDocument1.PrintController = New Printing.StandardPrintController
+                    frm.ShowDialog()
                     frm.PPC.InvalidatePreview()
                 Catch ex As Exception
                     MsgBox(ex.Message)

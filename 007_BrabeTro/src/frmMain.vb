@@ -156,6 +156,9 @@ Partial Public Class frmMain
                 PrintDialog1.AllowSomePages = True
                 If PrintDialog1.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
                     Try
+                        ' Mono's print dialog wraps the document's print controller (the open preview's own, when called from
+                        ' there) in a status dialog controller, which draws into the preview and which Mono's next preview keeps.
+                        PrintDocument1.PrintController = New Printing.StandardPrintController
                         PrintDocument1.Print()
                     Catch ex As Exception
                         MsgBox(ex.Message)
