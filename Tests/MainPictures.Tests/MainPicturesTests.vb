@@ -183,6 +183,10 @@ Public Class MainPicturesTests
         Dim before As Integer = Directory.GetFiles(pdfDir, "*.pdf").Length
         Dim doc As PrintDocument = CType(Mb(frm, "PrintDocument1"), PrintDocument)
         Click(frm, "PrintToolStripMenuItem_Click")
+        ' Checked pictures stay in the list when another folder is shown.
+        For Each it As ListViewItem In lv.Items
+            it.Checked = False
+        Next
         Dim t As Date = Now.AddSeconds(20)
         Do While Directory.GetFiles(pdfDir, "*.pdf").Length = before AndAlso Now < t
             Pump(200)
@@ -191,11 +195,15 @@ Public Class MainPicturesTests
     End Sub
 
     <Fact>
-    Public Sub PrintPreview_TwoThenOnePerPage_ShowsPage1WithPictures_NextGoesToPage2()
+    Public Sub PrintPreview_TwoThenOnePerPage_ShowsPage1WithPictures_NextGoesToPage2_ItsPrintButtonPrintsOneJob()
         Dim lv As ListView = FourCheckedPictures()
+        Dim pdfDir As String = Env("BRABETRO_PRINT_DIR")
+        Dim before As String() = Directory.GetFiles(pdfDir, "*.pdf")
         Dim seen As New List(Of String)
+        Dim printing As Boolean
         Answer = Function(f As Form)
                      If TypeOf f IsNot BrabeTro.frmPrintPreview Then Return False
+                     If printing Then Return True
                      Dim ppc As PrintPreviewControl = CType(Mb(f, "PPC"), PrintPreviewControl)
                      Dim red As Integer
                      Using b As New Bitmap(ppc.Width, ppc.Height)
@@ -207,7 +215,19 @@ Public Class MainPicturesTests
                          Next
                      End Using
                      seen.Add(f.Text.Last & ppc.StartPage & If(red > 0, " pictures", " grey"))
-                     If seen.Count Mod 2 = 1 Then CType(Mb(f, "btnPgRight"), Button).PerformClick() Else f.Close()
+                     Select Case seen.Count
+                         Case 1, 4
+                             CType(Mb(f, "btnPgRight"), Button).PerformClick()
+                         Case 2
+                             ' Clicked from the preview's message loop: the next timer ticks answer its print dialog.
+                             printing = True
+                             f.BeginInvoke(New MethodInvoker(Sub()
+                                                                 CType(Mb(f, "btnPrint"), Button).PerformClick()
+                                                                 printing = False
+                                                             End Sub))
+                         Case Else
+                             f.Close()
+                     End Select
                      Return True
                  End Function
         ' A second preview in the same run, as a user opens it again with another layout.
@@ -219,7 +239,16 @@ Public Class MainPicturesTests
         For Each it As ListViewItem In lv.Items
             it.Checked = False
         Next
-        Assert.Equal({"10 pictures", "21 pictures", "10 pictures", "21 pictures"}, seen)
+        ' The first preview is read again after its print.
+        Assert.Equal({"10 pictures", "21 pictures", "21 pictures", "10 pictures", "21 pictures"}, seen)
+        Dim t As Date = Now.AddSeconds(20)
+        Do While Directory.GetFiles(pdfDir, "*.pdf").Length = before.Length AndAlso Now < t
+            Pump(200)
+        Loop
+        Pump(3000)
+        Dim made As String() = Directory.GetFiles(pdfDir, "*.pdf").Except(before).ToArray
+        Assert.Equal(1, made.Length)
+        Assert.Equal(2, Text.RegularExpressions.Regex.Matches(File.ReadAllText(made(0)), "/Type\s*/Page[^s]").Count)
     End Sub
 
     <Fact>
