@@ -218,7 +218,8 @@ Partial Public Class frmMain
                             blnSelectedPicture = True
                             cLoad.Add(strLastPic)
                         ElseIf DirectoryExists(arg) Then
-                            clsTV.InitialDir = arg
+                            ' The tree and the list know a folder by its full path, without a trailing separator ("." keeps a root's own).
+                            clsTV.InitialDir = Path.GetFullPath(Path.Combine(arg, "."))
                             strLastPic = ""
                         End If
                     ElseIf arg.ToLower = "-i" OrElse arg.ToLower = "-connect" Then
