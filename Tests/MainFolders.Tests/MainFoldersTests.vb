@@ -48,7 +48,11 @@ Public Class MainFoldersTests
         Return CType(Mb(Main(), "Listview"), PictureListView.ucPictureListview)
     End Function
 
-    ''' <summary>Starts the main window once on a folder with two pictures and a subfolder; only its Yes buttons answer.</summary>
+    ''' <summary>What the window showed right after its start: title and the list's folder.</summary>
+    Private Shared Started As String
+
+    ''' <summary>Starts the main window once on a folder with two pictures and a subfolder, given as its command line
+    ''' from the folder above it, with a trailing separator ("mainfolders/"); only its Yes buttons answer.</summary>
     Private Shared Function Main() As BrabeTro.frmMain
         If _main IsNot Nothing Then Return _main
         If Directory.Exists(Dir) Then Directory.Delete(Dir, True)
@@ -59,7 +63,11 @@ Public Class MainFoldersTests
             End Using
         Next
         Buttons = {DialogResult.Yes}
+        Directory.SetCurrentDirectory(Path.GetDirectoryName(Dir))
+        Dim app As Object = Mb(GetType(BrabeTro.frmMain).Assembly.GetType("BrabeTro.My.MyProject"), "Application")
+        GetType(ApplicationServices.ConsoleApplicationBase).GetProperty("InternalCommandLine", Flags).SetValue(app, New ObjectModel.ReadOnlyCollection(Of String)({Path.GetFileName(Dir) & Path.DirectorySeparatorChar}), Nothing)
         StartMain()
+        Started = _main.Text & "|" & Lv.path
         Return _main
     End Function
 
@@ -68,6 +76,12 @@ Public Class MainFoldersTests
         Load(Path.Combine(Dir, "sub"))
         Load(Dir)
         Pump(500)
+    End Sub
+
+    <Fact>
+    Public Sub Start_FolderGivenRelativeWithTrailingSeparator_ShowsTheFolder()
+        Main()
+        Assert.Equal(Dir & "|" & Dir, Started)
     End Sub
 
     <Fact>
