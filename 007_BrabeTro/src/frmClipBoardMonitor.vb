@@ -26,9 +26,12 @@ Public Class frmClipBoardMonitor
             Dim d As IDataObject = Clipboard.GetDataObject()
             If d Is Nothing Then Return ""
             Return String.Join("|", d.GetFormats())
-        Catch ex As Exception
-            ' Another program holds the clipboard, or Mono cannot read what it offers; the next tick looks again.
+        Catch ex As System.Runtime.InteropServices.ExternalException
+            ' Another program holds the clipboard; the next tick looks again.
             Return _LastFormats
+        Catch ex As Exception
+            ' Mono cannot read what another program offers (xclip answers every format with its text): nothing to paste.
+            Return ""
         End Try
     End Function
 

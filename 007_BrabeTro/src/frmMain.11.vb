@@ -243,7 +243,8 @@ Partial Public Class frmMain
                 ' Clipboard access can throw, for example while another process holds the
                 ' clipboard. The error is logged, and Paste keeps its previous state.
                 Try
-                    If Clipboard.ContainsFileDropList OrElse Clipboard.ContainsImage OrElse Clipboard.ContainsData(GetType(clsFTPWebDav.FTPProps).FullName) OrElse Clipboard.ContainsData(GetType(clsPictureFTPListview.clsColFTPLVItems).FullName) Then
+                    Dim ClipData As IDataObject = Clipboard.GetDataObject()
+                    If ClipData IsNot Nothing AndAlso (ClipData.GetDataPresent(DataFormats.FileDrop) OrElse ClipData.GetDataPresent(DataFormats.Bitmap) OrElse ClipData.GetDataPresent(GetType(clsFTPWebDav.FTPProps)) OrElse ClipData.GetDataPresent(GetType(clsPictureFTPListview.clsColFTPLVItems))) Then
                         PasteToolStripMenuItem.Enabled = True
                     Else
                         PasteToolStripMenuItem.Enabled = False
@@ -262,7 +263,8 @@ Partial Public Class frmMain
                         NewToolStripMenuItem.Enabled = True
                         cmnuNewT.Enabled = True
                         ClsGlobal.gStatus = "frmMain.enableMenus Paste File or Image"
-                        If Clipboard.ContainsFileDropList OrElse Clipboard.ContainsImage OrElse Clipboard.ContainsData(GetType(clsFTPWebDav.FTPProps).FullName) OrElse Clipboard.ContainsData(GetType(clsPictureFTPListview.clsColFTPLVItems).FullName) Then
+                        Dim ClipData As IDataObject = Clipboard.GetDataObject()
+                        If ClipData IsNot Nothing AndAlso (ClipData.GetDataPresent(DataFormats.FileDrop) OrElse ClipData.GetDataPresent(DataFormats.Bitmap) OrElse ClipData.GetDataPresent(GetType(clsFTPWebDav.FTPProps)) OrElse ClipData.GetDataPresent(GetType(clsPictureFTPListview.clsColFTPLVItems))) Then
                             PasteToolStripMenuItem.Enabled = True
                         Else
                             PasteToolStripMenuItem.Enabled = False

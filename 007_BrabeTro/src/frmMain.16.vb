@@ -295,9 +295,11 @@ Partial Public Class frmMain
         ClsGlobal.gStatus = "frmMainfrmClip_ClipBoardChanged Start"
         If gShutdown Then Exit Sub
 
-        ' Paste is enabled for file lists, images and the two FTP data types.
+        ' Paste is enabled for file lists, images and the two FTP data types, looked up in the clipboard's data as Paste
+        ' reads it (under Mono, Clipboard.ContainsFileDropList and ContainsImage pass for text that xclip offers).
         Try
-            If Windows.Forms.Clipboard.ContainsFileDropList OrElse Windows.Forms.Clipboard.ContainsImage OrElse Windows.Forms.Clipboard.ContainsData(GetType(clsFTPWebDav.FTPProps).FullName) OrElse Windows.Forms.Clipboard.ContainsData(GetType(clsPictureFTPListview.clsColFTPLVItems).FullName) Then
+            Dim ClipData As IDataObject = Windows.Forms.Clipboard.GetDataObject()
+            If ClipData IsNot Nothing AndAlso (ClipData.GetDataPresent(DataFormats.FileDrop) OrElse ClipData.GetDataPresent(DataFormats.Bitmap) OrElse ClipData.GetDataPresent(GetType(clsFTPWebDav.FTPProps)) OrElse ClipData.GetDataPresent(GetType(clsPictureFTPListview.clsColFTPLVItems))) Then
                 ClsGlobal.gStatus = "frmMainfrmClip_ClipBoardChanged SetPasteTrue"
                 PasteToolStripMenuItem.Enabled = True
             Else
@@ -305,8 +307,9 @@ Partial Public Class frmMain
                 PasteToolStripMenuItem.Enabled = False
             End If
         Catch ex As Exception
-            ' A clipboard that cannot be read (what another program offers, under Mono) leaves Paste as it is.
+            ' A clipboard that cannot be read (what another program offers, under Mono) holds nothing to paste.
             ClsGlobal.gLog.WriteException(ex, Diagnostics.TraceEventType.Error, clsErrorHandling.MakeErrText(ex, "", False))
+            PasteToolStripMenuItem.Enabled = False
         End Try
         ClsGlobal.gStatus = "frmMainfrmClip_ClipBoardChanged Exit"
     End Sub

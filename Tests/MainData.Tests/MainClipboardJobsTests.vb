@@ -74,10 +74,11 @@ Partial Public Class MainDataTests
         Run("LoadListView", Pics)
     End Sub
 
-    ''' <summary>Plain text that another program (xclip) offers after a copy in the program: Mono's clipboard read throws,
-    ''' and the monitor's ticks go on.</summary>
+    ''' <summary>Plain text that another program (xclip) offers after a copy in the program: Mono cannot read it (xclip
+    ''' answers every format with its text), the window runs on and Paste turns off, also when the menus are set again; a
+    ''' file list that another program offers in the clipboard's file list format turns it on again.</summary>
     <Fact>
-    Public Sub PlainTextCopiedInAnotherProgram_LeavesTheWindowRunning()
+    Public Sub TextAndFileListCopiedInAnotherProgram_TurnPasteOffAndOn()
         Dim frm = Main()
         Run("LoadListView", Pics)
         Pump(800)
@@ -87,10 +88,21 @@ Partial Public Class MainDataTests
         GetType(Control).GetMethod("OnEnter", Flags).Invoke(LV, {EventArgs.Empty})
         Click("CopyToolStripMenuItem_Click")
         Pump(1500)
-        Dim xclip As Process = Process.Start(New ProcessStartInfo("xclip", "-selection clipboard") With {.UseShellExecute = False, .RedirectStandardInput = True})
-        xclip.StandardInput.Write("hello" & vbLf)
-        xclip.StandardInput.Close()
-        Pump(3000)
+        Dim paste As ToolStripMenuItem = CType(Mb(frm, "PasteToolStripMenuItem"), ToolStripMenuItem)
+        Dim xclip = Sub(args As String, data As Byte())
+                        Dim p As Process = Process.Start(New ProcessStartInfo("xclip", "-selection clipboard" & args) With {.UseShellExecute = False, .RedirectStandardInput = True})
+                        p.StandardInput.BaseStream.Write(data, 0, data.Length)
+                        p.StandardInput.Close()
+                        Pump(3000)
+                    End Sub
+        xclip("", Text.Encoding.UTF8.GetBytes("hello" & vbLf))
+        Run("enableMenus")
         Assert.True(frm.Visible)
+        Assert.False(paste.Enabled)
+        Dim files As New MemoryStream
+        Dim bf As New Runtime.Serialization.Formatters.Binary.BinaryFormatter
+        bf.Serialize(files, New Specialized.StringCollection From {Path.Combine(Pics, "b.jpg")})
+        xclip(" -t FileDrop", files.ToArray)
+        Assert.True(paste.Enabled)
     End Sub
 End Class
