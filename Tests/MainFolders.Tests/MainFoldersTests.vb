@@ -79,9 +79,13 @@ Public Class MainFoldersTests
     End Sub
 
     <Fact>
-    Public Sub Start_FolderGivenRelativeWithTrailingSeparator_ShowsTheFolder()
+    Public Sub Start_FolderGivenRelativeWithTrailingSeparator_ShowsTheFolder_DoubleClickOpensItsSubfolder()
         Main()
         Assert.Equal(Dir & "|" & Dir, Started)
+        Open(Path.Combine(Dir, "sub"))
+        Dim opened As String = Lv.path
+        Load(Dir)
+        Assert.Equal(Path.Combine(Dir, "sub"), opened)
     End Sub
 
     <Fact>
