@@ -33,6 +33,8 @@ Partial Public Class clsPPDataTreeview
     gStatus = "clsPPDataTreeview.InsertFolderStart"
     gBLNEsc = False
     Dim strUri As String = ftpProps.FullUri.ToString
+    ' A server's node carries no file info: it is a folder.
+    Dim blnIsFolder As Boolean = ftpProps.extFileInfo Is Nothing OrElse Not ftpProps.extFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.File
     ' Folders matching RegExBak are skipped entirely, before any connection or transaction is
     ' opened.
     If RegExBak.IsMatch(strUri) Then Exit Sub
@@ -57,7 +59,7 @@ Partial Public Class clsPPDataTreeview
         blnTransByMe = True
       End If
 
-      If prompt AndAlso (ftpProps.extFileInfo Is Nothing OrElse Not ftpProps.extFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.File) Then
+      If prompt AndAlso blnIsFolder Then
         Using frmInsertFolder As New frmInsertFolder
           With frmInsertFolder
             .chkUpdateExif.Checked = _blnUpdateExif
@@ -123,7 +125,7 @@ Partial Public Class clsPPDataTreeview
       Dim lngNextPos As Long
 
       'Bilder einfügen
-      If ftpProps.extFileInfo Is Nothing OrElse Not ftpProps.extFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.File Then
+      If blnIsFolder Then
         colDirectory = clsFTPWebDav.ListDirectoryDetails(ftpProps)
       Else
         ' A single file is handled as a one-entry list, and its existing ExtFileInfo is reused
@@ -140,7 +142,7 @@ Partial Public Class clsPPDataTreeview
       For Each strPic As String In colDirectory
         Dim strFullPath As String = strPic
         Dim FileInfo As clsFTPWebDav.ExtFileInfo
-        If ftpProps.extFileInfo Is Nothing OrElse Not ftpProps.extFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.File Then
+        If blnIsFolder Then
           FileInfo = New clsFTPWebDav.ExtFileInfo(strFullPath)
         Else
           FileInfo = ftpProps.extFileInfo
@@ -150,7 +152,7 @@ Partial Public Class clsPPDataTreeview
           If RegExThumb.IsMatch(FileInfo.Name) Then Continue For
 
           Dim FTPProps2 As clsFTPWebDav.FTPProps
-          If ftpProps.extFileInfo Is Nothing OrElse Not ftpProps.extFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.File Then
+          If blnIsFolder Then
             FTPProps2 = New clsFTPWebDav.FTPProps(ftpProps)
             FTPProps2.extFileInfo = FileInfo
             FTPProps2.File = FileInfo.Name

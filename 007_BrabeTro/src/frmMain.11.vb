@@ -243,8 +243,7 @@ Partial Public Class frmMain
                 ' Clipboard access can throw, for example while another process holds the
                 ' clipboard. The error is logged, and Paste keeps its previous state.
                 Try
-                    Dim ClipData As IDataObject = Clipboard.GetDataObject()
-                    If ClipData IsNot Nothing AndAlso (ClipData.GetDataPresent(DataFormats.FileDrop) OrElse ClipData.GetDataPresent(DataFormats.Bitmap) OrElse ClipData.GetDataPresent(GetType(clsFTPWebDav.FTPProps)) OrElse ClipData.GetDataPresent(GetType(clsPictureFTPListview.clsColFTPLVItems))) Then
+                    If ClipboardHasPasteData() Then
                         PasteToolStripMenuItem.Enabled = True
                     Else
                         PasteToolStripMenuItem.Enabled = False
@@ -263,8 +262,7 @@ Partial Public Class frmMain
                         NewToolStripMenuItem.Enabled = True
                         cmnuNewT.Enabled = True
                         ClsGlobal.gStatus = "frmMain.enableMenus Paste File or Image"
-                        Dim ClipData As IDataObject = Clipboard.GetDataObject()
-                        If ClipData IsNot Nothing AndAlso (ClipData.GetDataPresent(DataFormats.FileDrop) OrElse ClipData.GetDataPresent(DataFormats.Bitmap) OrElse ClipData.GetDataPresent(GetType(clsFTPWebDav.FTPProps)) OrElse ClipData.GetDataPresent(GetType(clsPictureFTPListview.clsColFTPLVItems))) Then
+                        If ClipboardHasPasteData() Then
                             PasteToolStripMenuItem.Enabled = True
                         Else
                             PasteToolStripMenuItem.Enabled = False
@@ -555,6 +553,13 @@ Partial Public Class frmMain
         LastFolder = ftpProps.FullUri.ToString
         ClsGlobal.gStatus = "frmMain AddPathToFolders Finished"
     End Sub
+
+    ''' <summary>File lists, images and the two FTP data types can be pasted. Looked up in the clipboard's data, as
+    ''' Paste reads it (under Mono, Clipboard.ContainsFileDropList and ContainsImage pass for text that xclip offers).</summary>
+    Private Function ClipboardHasPasteData() As Boolean
+        Dim ClipData As IDataObject = Clipboard.GetDataObject()
+        Return ClipData IsNot Nothing AndAlso (ClipData.GetDataPresent(DataFormats.FileDrop) OrElse ClipData.GetDataPresent(DataFormats.Bitmap) OrElse ClipData.GetDataPresent(GetType(clsFTPWebDav.FTPProps)) OrElse ClipData.GetDataPresent(GetType(clsPictureFTPListview.clsColFTPLVItems)))
+    End Function
 
     Private Function GetPrintsColChecked() As Integer
         Dim Sum As Integer = 0

@@ -295,11 +295,9 @@ Partial Public Class frmMain
         ClsGlobal.gStatus = "frmMainfrmClip_ClipBoardChanged Start"
         If gShutdown Then Exit Sub
 
-        ' Paste is enabled for file lists, images and the two FTP data types, looked up in the clipboard's data as Paste
-        ' reads it (under Mono, Clipboard.ContainsFileDropList and ContainsImage pass for text that xclip offers).
+        ' Paste is enabled for file lists, images and the two FTP data types.
         Try
-            Dim ClipData As IDataObject = Windows.Forms.Clipboard.GetDataObject()
-            If ClipData IsNot Nothing AndAlso (ClipData.GetDataPresent(DataFormats.FileDrop) OrElse ClipData.GetDataPresent(DataFormats.Bitmap) OrElse ClipData.GetDataPresent(GetType(clsFTPWebDav.FTPProps)) OrElse ClipData.GetDataPresent(GetType(clsPictureFTPListview.clsColFTPLVItems))) Then
+            If ClipboardHasPasteData() Then
                 ClsGlobal.gStatus = "frmMainfrmClip_ClipBoardChanged SetPasteTrue"
                 PasteToolStripMenuItem.Enabled = True
             Else
