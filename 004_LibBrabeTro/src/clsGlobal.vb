@@ -885,7 +885,7 @@ Partial Public Class ClsGlobal
                 If tbx.ReadOnly Then
                     If tbx.Enabled Then tbx.Text = GetLang(strKey, c.Text, strFormName)
                 End If
-            ElseIf c.GetType.Name <> "ucPictureListview" AndAlso c.GetType.Name <> "clsPictureDataListview" AndAlso Not TypeOf c Is ComboBox Then
+            ElseIf c.GetType.Name <> "ucPictureListview" AndAlso c.GetType.Name <> "clsPictureDataListview" AndAlso Not TypeOf c Is ComboBox AndAlso Not TypeOf c Is NumericUpDown Then
                 If strFormName <> "frmSendPictures" OrElse strKey <> "btnSend" Then
                     If strFormName <> "frmResizePictures" OrElse strKey <> "btnOK" Then
                         If strKey <> "lblDialog" AndAlso strKey <> "lblVersion" AndAlso strKey <> "lblLogFileName" Then

@@ -35,6 +35,24 @@ Public Class GlobalTests
         End Try
     End Sub
 
+    <Fact> Public Sub InitLang_KeepsTheValueOfANumericUpDown()
+        Dim d As New XmlDocument
+        d.LoadXml("<root><frmSettings2><nudThumbs><English>256</English></nudThumbs></frmSettings2></root>")
+        ClsGlobal.LangSettings = d
+        Dim nud As New NumericUpDown With {.Name = "nudThumbs", .Maximum = 512, .Value = 128}
+        Dim f As Control = New Form With {.Name = "frmSettings2"}
+        f.Controls.Add(nud)
+        ClsGlobal.Language = "English"
+        Try
+            ClsGlobal.InitLang(f)
+            Assert.Equal(128D, nud.Value)
+        Finally
+            ClsGlobal.Language = "Deutsch"
+            GetType(ClsGlobal).GetField("_lastLanguage", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, "Deutsch")
+            f.Dispose()
+        End Try
+    End Sub
+
     <Fact> Public Sub SaveLangSetting_OverwritesOnlyAsAnswered()
         Dim d As New XmlDocument
         d.LoadXml("<root><general><Key><English>old</English></Key></general></root>")
