@@ -397,6 +397,14 @@ SavePrompt:
 
         If e.Button = Windows.Forms.MouseButtons.Left Then
 
+            ' A click that ends a label edit has its release handled before this press (Mono's end of
+            ' the edit pumps messages), so the rubber band Mono opens for it on an empty spot is never
+            ' closed and selects every item the mouse crosses later. Such a press opens none.
+            If _SelLVItem Is Nothing AndAlso (Control.MouseButtons And Windows.Forms.MouseButtons.Left) = 0 AndAlso MultiSelect Then
+                MultiSelect = False
+                BeginInvoke(New MethodInvoker(Sub() MultiSelect = True))
+            End If
+
             _blnDrawRubberband = True
 
             If _blnNumber AndAlso Not _SelLVItem Is Nothing Then

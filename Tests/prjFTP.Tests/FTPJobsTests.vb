@@ -174,6 +174,41 @@ Public Class FTPJobsTests
         End Using
     End Sub
 
+    ''' <summary>A rename ended by a click on an empty spot (press and release at once, as xdotool sends them): the mouse then
+    ''' crossing the list selects nothing, and Delete takes only the picture picked after it.</summary>
+    <Fact>
+    Public Sub LabelEdit_EndedByClickOnEmptySpot_LeavesNoRubberBand_DeleteTakesThePickedPicture()
+        Using h As New FTPHost
+            Dim root As FTPProps = h.Root(False)
+            For Each n As String In {"a.jpg", "b.jpg", "c.jpg"}
+                FTPHost.PutPicture(root, n)
+            Next
+            h.LV.LoadFTPDir(root, True)
+            Dim b As ListViewItem = h.LV.Items(root.Credentials.UserName & "@" & FTPHost.Child(root, "b.jpg").FullUri.ToString)
+            b.BeginEdit()
+            Application.DoEvents()
+            Dim edit As Point = h.LV.PointToScreen(New Point(b.Bounds.X + b.Bounds.Width \ 2, b.Bounds.Bottom - 5))
+            Dim empty As Point = h.LV.PointToScreen(New Point(h.LV.ClientSize.Width - 10, h.LV.ClientSize.Height - 10))
+            Dim corner As Point = h.LV.PointToScreen(New Point(2, 2))
+            For Each args As String In {String.Format("mousemove {0} {1} sleep 0.3 key ctrl+a", edit.X, edit.Y), "type --delay 30 bren.jpg",
+                                        String.Format("mousemove {0} {1} sleep 0.3 click 1 sleep 1 mousemove {2} {3} sleep 0.3 mousemove {4} {5} sleep 0.5", empty.X, empty.Y, (empty.X + corner.X) \ 2, (empty.Y + corner.Y) \ 2, corner.X, corner.Y)}
+                Dim p = Process.Start(New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False})
+                Do Until p.HasExited
+                    Application.DoEvents()
+                    Threading.Thread.Sleep(20)
+                Loop
+            Next
+            Application.DoEvents()
+            Assert.True(FileExists(root, "bren.jpg"), "renamed")
+            Assert.Equal(0, h.LV.SelectedItems.Count)
+            b.Selected = True ' picked, as a right-click on it does
+            h.Reply = DialogResult.Yes
+            Menu(h.LV, "CMnuPPFTPListview", "cMnuDelete")
+            Assert.False(FileExists(root, "bren.jpg"))
+            Assert.True(FileExists(root, "a.jpg") AndAlso FileExists(root, "c.jpg"), "the others stay")
+        End Using
+    End Sub
+
     <Fact>
     Public Sub Delete_MovesPictureToBackup_AndRecordsUndo()
         Using h As New FTPHost
