@@ -54,6 +54,16 @@ Partial Public Class FrmMainTests
             Assert.True(Menu(frm, "mnuLangEnglish").Checked)
             Assert.False(Menu(frm, "mnuLangDeutsch").Checked)
             Assert.Equal("English", GetSetting("PhotoPrinter", "Settings", "Language", "", ""))
+            ' In English the list's status and every window that translates itself (built as the program builds it, translated
+            ' as the switch translates an open window) take their texts from the file, asking for none.
+            ShowFolder(Dir, "a.jpg").Items(Path.Combine(Dir, "b.jpg")).Selected = True
+            Assert.Equal("Altogether 2 pictures selected", CType(Mb(frm, "TSSLbl"), ToolStripStatusLabel).Text)
+            Dim parts As Type() = {GetType(BrabeTro.frmMain), GetType(IFrmLang), GetType(clsPPData.frmBulkUpdate), GetType(clsZoomPictureBox.frmEdit), GetType(prjFTP.frmLogonFTP)}
+            For Each t As Type In parts.SelectMany(Function(p) p.Assembly.GetTypes).Where(Function(x) GetType(Form).IsAssignableFrom(x) AndAlso GetType(IFrmLang).IsAssignableFrom(x) AndAlso x IsNot GetType(BrabeTro.frmMain))
+                Using f As Form = CType(If(t.GetConstructor(Type.EmptyTypes) Is Nothing, Activator.CreateInstance(t, _app), Activator.CreateInstance(t)), Form)
+                    CType(f, IFrmLang).Initlang()
+                End Using
+            Next
             Run(frm, "LanguageToolStripMenuItem_Click", Menu(frm, "mnuLangDeutsch"), EventArgs.Empty)
             Assert.Equal("&Sprache", lang.Text)
             Assert.Equal("Deutsch", GetSetting("PhotoPrinter", "Settings", "Language", "", ""))
@@ -68,6 +78,9 @@ Partial Public Class FrmMainTests
     Public Sub Language_ImportThenEditAndSave_TheEditedTextIsStoredAndUsed()
         Dim frm As BrabeTro.frmMain = CType(Main(), BrabeTro.frmMain)
         Dim file As String = Path.Combine(Dir, "lang.xml")
+        ' The editor saves the whole language file, translations answered in the session too: put back afterwards,
+        ' they would spare a later run's language test its prompts.
+        Dim shipped As Byte() = System.IO.File.ReadAllBytes(LangSettingsPath)
         ' An earlier run's entry, saved into the program's language file, would be asked about before it is overwritten.
         Dim earlier As XmlNode = LangSettings.SelectSingleNode("/root/frmMain/NoCamFound")
         If earlier IsNot Nothing Then earlier.ParentNode.RemoveChild(earlier)
@@ -110,6 +123,7 @@ Partial Public Class FrmMainTests
         Finally
             BackToGerman(frm)
             answer.Dispose()
+            System.IO.File.WriteAllBytes(LangSettingsPath, shipped)
         End Try
     End Sub
 
