@@ -15,7 +15,7 @@ Partial Class dlgYesNoAlways
         End Try
     End Sub
 
-    Friend WithEvents lblMessage As System.Windows.Forms.Label
+    Friend WithEvents lblDialog As System.Windows.Forms.Label
     Friend WithEvents btnYes As System.Windows.Forms.Button
     Friend WithEvents btnNo As System.Windows.Forms.Button
     Friend WithEvents btnAlways As System.Windows.Forms.Button
@@ -24,7 +24,7 @@ Partial Class dlgYesNoAlways
 
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.lblMessage = New System.Windows.Forms.Label
+        Me.lblDialog = New System.Windows.Forms.Label
         Me.btnYes = New System.Windows.Forms.Button
         Me.btnNo = New System.Windows.Forms.Button
         Me.btnAlways = New System.Windows.Forms.Button
@@ -32,12 +32,12 @@ Partial Class dlgYesNoAlways
         Me.btnCancel = New System.Windows.Forms.Button
         Me.SuspendLayout()
         '
-        'lblMessage
+        'lblDialog
         '
-        Me.lblMessage.Location = New System.Drawing.Point(12, 9)
-        Me.lblMessage.Name = "lblMessage"
-        Me.lblMessage.Size = New System.Drawing.Size(399, 55)
-        Me.lblMessage.TabIndex = 0
+        Me.lblDialog.Location = New System.Drawing.Point(12, 9)
+        Me.lblDialog.Name = "lblDialog"
+        Me.lblDialog.Size = New System.Drawing.Size(399, 55)
+        Me.lblDialog.TabIndex = 0
         '
         'btnYes
         '
@@ -85,7 +85,7 @@ Partial Class dlgYesNoAlways
         Me.AcceptButton = Me.btnYes
         Me.CancelButton = Me.btnCancel
         Me.ClientSize = New System.Drawing.Size(423, 107)
-        Me.Controls.Add(Me.lblMessage)
+        Me.Controls.Add(Me.lblDialog)
         Me.Controls.Add(Me.btnYes)
         Me.Controls.Add(Me.btnNo)
         Me.Controls.Add(Me.btnAlways)

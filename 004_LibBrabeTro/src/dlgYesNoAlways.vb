@@ -24,7 +24,7 @@ Public Class dlgYesNoAlways
     ''' </summary>
     Public Function Alert(ByVal message As String) As enumYesNoAlways
         Initlang("")
-        lblMessage.Text = message
+        lblDialog.Text = message
         _Answer = enumYesNoAlways.Cancel
         ShowDialog()
         Return _Answer

@@ -19,7 +19,7 @@ Partial Class dlgSave
 
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.lblMessage = New System.Windows.Forms.Label()
+        Me.lblDialog = New System.Windows.Forms.Label()
         Me.chkPrompt = New System.Windows.Forms.CheckBox()
         Me.chkOverwrite = New System.Windows.Forms.CheckBox()
         Me.chkShowInViewer = New System.Windows.Forms.CheckBox()
@@ -27,12 +27,12 @@ Partial Class dlgSave
         Me.btnDontSave = New System.Windows.Forms.Button()
         Me.SuspendLayout()
         '
-        'lblMessage
+        'lblDialog
         '
-        Me.lblMessage.Location = New System.Drawing.Point(12, 9)
-        Me.lblMessage.Name = "lblMessage"
-        Me.lblMessage.Size = New System.Drawing.Size(330, 32)
-        Me.lblMessage.TabIndex = 0
+        Me.lblDialog.Location = New System.Drawing.Point(12, 9)
+        Me.lblDialog.Name = "lblDialog"
+        Me.lblDialog.Size = New System.Drawing.Size(330, 32)
+        Me.lblDialog.TabIndex = 0
         '
         'chkPrompt
         '
@@ -76,7 +76,7 @@ Partial Class dlgSave
         Me.AcceptButton = Me.btnSave
         Me.CancelButton = Me.btnDontSave
         Me.ClientSize = New System.Drawing.Size(354, 161)
-        Me.Controls.Add(Me.lblMessage)
+        Me.Controls.Add(Me.lblDialog)
         Me.Controls.Add(Me.chkPrompt)
         Me.Controls.Add(Me.chkOverwrite)
         Me.Controls.Add(Me.chkShowInViewer)
@@ -93,7 +93,7 @@ Partial Class dlgSave
         Me.PerformLayout()
 
     End Sub
-    Friend WithEvents lblMessage As System.Windows.Forms.Label
+    Friend WithEvents lblDialog As System.Windows.Forms.Label
     Friend WithEvents chkPrompt As System.Windows.Forms.CheckBox
     Friend WithEvents chkOverwrite As System.Windows.Forms.CheckBox
     Friend WithEvents chkShowInViewer As System.Windows.Forms.CheckBox

@@ -14,7 +14,7 @@ Public Class dlgSave
 
     Public Function Alert(ByVal Message As String, ByRef blnPrompt As Boolean, ByRef blnOverwrite As Boolean, ByRef blnShowItemInViewer As Boolean) As enumSave
         Initlang()
-        lblMessage.Text = Message
+        lblDialog.Text = Message
         chkPrompt.Checked = blnPrompt
         chkOverwrite.Checked = blnOverwrite
         chkShowInViewer.Checked = blnShowItemInViewer

@@ -64,6 +64,10 @@ Partial Public Class FrmMainTests
                     CType(f, IFrmLang).Initlang()
                 End Using
             Next
+            ' A question asked twice by one dialog: its message from the first time is no text to translate.
+            Using d As New dlgYesNoAlways
+                d.Alert("Delete a.jpg?") : d.Alert("Delete b.jpg?")
+            End Using
             Run(frm, "LanguageToolStripMenuItem_Click", Menu(frm, "mnuLangDeutsch"), EventArgs.Empty)
             Assert.Equal("&Sprache", lang.Text)
             Assert.Equal("Deutsch", GetSetting("PhotoPrinter", "Settings", "Language", "", ""))
