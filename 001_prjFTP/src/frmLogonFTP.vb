@@ -22,6 +22,7 @@ Public Class frmLogonFTP
 
         ClsGlobal.gStatus = "frmLogonFTP.Login Start"
         Changed = False
+        Initlang()
 
         Dim oldPwd As String = Nothing
         Dim oldUsername As String = Nothing

@@ -68,6 +68,16 @@ Partial Public Class FrmMainTests
             Using d As New dlgYesNoAlways
                 d.Alert("Delete a.jpg?") : d.Alert("Delete b.jpg?")
             End Using
+            ' The FTP/WebDAV logon, opened as the tree opens it (closed unanswered), shows its English texts.
+            MainHost.Answer = Function(f)
+                                  f.Close()
+                                  Return True
+                              End Function
+            Using l As New prjFTP.frmLogonFTP
+                l.Login(New LibBrabeTro.clsFTPWebDav.FTPProps)
+                MainHost.Answer = Nothing
+                Assert.Equal("&Password", CType(Mb(l, "PasswordLabel"), Label).Text)
+            End Using
             Run(frm, "LanguageToolStripMenuItem_Click", Menu(frm, "mnuLangDeutsch"), EventArgs.Empty)
             Assert.Equal("&Sprache", lang.Text)
             Assert.Equal("Deutsch", GetSetting("PhotoPrinter", "Settings", "Language", "", ""))
