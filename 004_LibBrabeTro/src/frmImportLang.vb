@@ -98,7 +98,6 @@ Public Class frmImportLang
 
     Private Sub frmImportLang_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.Initlang()
-        Me.mnuImport.Enabled = False
         cdlg1.FileName = ClsGlobal.LangSettingsPath
         cdlg2.FileName = ClsGlobal.LangSettingsPath
         ' FormClosed disposes the search form, so it is created again when the dialog is shown

@@ -99,25 +99,27 @@ Partial Public Class FrmMainTests
         Dim earlier As XmlNode = LangSettings.SelectSingleNode("/root/frmMain/NoCamFound")
         If earlier IsNot Nothing Then earlier.ParentNode.RemoveChild(earlier)
         System.IO.File.WriteAllText(file, "<?xml version=""1.0""?><root><frmMain><NoCamFound><Deutsch>Keine Kamera gefunden!</Deutsch><English>No camera</English></NoCamFound></frmMain></root>")
-        ' The class's timer closes this first editor; frmMain keeps the window for the next calls.
-        Run(frm, "mnuEditLang_Click", frm, EventArgs.Empty)
-        Pump(500)
-        Dim editor As Form = CType(Mb(frm, "_frmImportLang"), Form)
+        ' A new editor, as frmMain makes its first one: the import below shows it for the first time.
+        Dim editor As New frmImportLang(CType(Mb(GetType(BrabeTro.frmMain).Assembly.GetType("BrabeTro.My.MyProject"), "Application"), ApplicationServices.WindowsFormsApplicationBase))
+        GetType(BrabeTro.frmMain).GetField("_frmImportLang", Flags).SetValue(frm, editor)
         Dim open As Object = Mb(editor, "cdlg1")
         Dim fileDialog As Form = CType(GetType(CommonDialog).GetField("form", Flags).GetValue(open), Form)
         AnswerOnLoad(fileDialog, Sub()
                                      CType(GetType(FileDialog).GetField("fileNameComboBox", Flags).GetValue(open), ComboBox).Text = file
                                      CType(GetType(FileDialog).GetField("openSaveButton", Flags).GetValue(open), Button).PerformClick()
                                  End Sub)
+        ' Import is clicked as the user does: a greyed-out item merges nothing.
         AnswerOnLoad(editor, Sub()
-                                 Run(editor, "mnuImport_Click", editor, EventArgs.Empty)
+                                 Menu(editor, "mnuImport").PerformClick()
                                  Run(editor, "mnuFileSave_Click", editor, EventArgs.Empty)
                                  Run(editor, "mnuExit_Click", editor, EventArgs.Empty)
                              End Sub)
         Run(frm, "mnuImportLang_Click", frm, EventArgs.Empty)
         Assert.Equal("No camera", LangSettings.SelectSingleNode("/root/frmMain/NoCamFound/English").InnerText)
 
+        Dim importWhileEditing As Boolean = True
         AnswerOnLoad(editor, Sub()
+                                 importWhileEditing = Menu(editor, "mnuImport").Enabled
                                  Dim tv As TreeView = CType(Mb(editor, "tvLang"), TreeView)
                                  Dim node As TreeNode = tv.Nodes.Find("#text", True).First(Function(n) CType(n.Tag, XmlNode).Value = "No camera")
                                  Run(editor, "tvLang_AfterLabelEdit", tv, New NodeLabelEditEventArgs(node, "No camera found"))
@@ -125,6 +127,7 @@ Partial Public Class FrmMainTests
                                  Run(editor, "mnuExit_Click", editor, EventArgs.Empty)
                              End Sub)
         Run(frm, "mnuEditLang_Click", frm, EventArgs.Empty)
+        Assert.False(importWhileEditing)
         Dim saved As New XmlDocument
         saved.Load(LangSettingsPath)
         Assert.Equal("No camera found", saved.SelectSingleNode("/root/frmMain/NoCamFound/English").InnerText)
