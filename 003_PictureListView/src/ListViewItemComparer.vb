@@ -122,6 +122,9 @@ Public Class ListViewItemComparer
             End If
         End If
 
+        ' Two folders are not ordered by this rule: the sort column orders them.
+        If CType(LVitem1.Tag, LVItemProps).isFolder AndAlso CType(LVitem2.Tag, LVItemProps).isFolder Then Return 0
+
         ' Folders and busy items go ahead of pictures still loading and of items with no
         ' image.
         If LVitem1.ImageIndex = 0 OrElse _

@@ -104,6 +104,26 @@ Public Class PictureListviewTests
     End Sub
 
     <Fact>
+    Public Sub ManySubfoldersWithPictures_ShowTheirPreviewsInNameOrder()
+        ' More than 16 items: the sort then needs the comparer to answer alike in both orders.
+        Dim many As String = Path.Combine(Dir, "many")
+        For i As Integer = 20 To 1 Step -1
+            Directory.CreateDirectory(Path.Combine(many, "d" & i.ToString("00")))
+            MakeJpeg(Path.Combine(many, "d" & i.ToString("00"), "y.jpg"), 30, 30, Color.Yellow)
+        Next
+        LV.ShowSubFolders = True
+        ' By name, ascending: the order each load applies again.
+        LV.Sort(0)
+        For Each reload As Integer In {1, 2}
+            Load(many)
+            Assert.Equal(Enumerable.Range(1, 20).Select(Function(i) "d" & i.ToString("00")), LV.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+            For Each lvi As ListViewItem In LV.Items
+                Assert.True(lvi.ImageIndex > 2, lvi.Text & " has no preview")
+            Next
+        Next
+    End Sub
+
+    <Fact>
     Public Sub CheckedAndUnsavedItems_StayAcrossFolders()
         Load()
         Item("a.jpg").Checked = True
