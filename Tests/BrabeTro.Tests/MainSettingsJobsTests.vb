@@ -100,7 +100,7 @@ Partial Public Class FrmMainTests
         If earlier IsNot Nothing Then earlier.ParentNode.RemoveChild(earlier)
         System.IO.File.WriteAllText(file, "<?xml version=""1.0""?><root><frmMain><NoCamFound><Deutsch>Keine Kamera gefunden!</Deutsch><English>No camera</English></NoCamFound></frmMain></root>")
         ' A new editor, as frmMain makes its first one: the import below shows it for the first time.
-        Dim editor As New frmImportLang(CType(Mb(GetType(BrabeTro.frmMain).Assembly.GetType("BrabeTro.My.MyProject"), "Application"), ApplicationServices.WindowsFormsApplicationBase))
+        Dim editor As New frmImportLang(CType(_app, ApplicationServices.WindowsFormsApplicationBase))
         GetType(BrabeTro.frmMain).GetField("_frmImportLang", Flags).SetValue(frm, editor)
         Dim open As Object = Mb(editor, "cdlg1")
         Dim fileDialog As Form = CType(GetType(CommonDialog).GetField("form", Flags).GetValue(open), Form)
