@@ -131,9 +131,9 @@ Public Class clsFTPFolderTreeview
                     Dim newFtpProps As FTPProps = props.Clone
                     newFtpProps.ServerUri = New Uri(props.GetDirectory)
                     newFtpProps.Folder = e.Label
+                    clsFTPWebDav.RenameFile(props, e.Label)
                     e.Node.Tag = newFtpProps
                     e.Node.Name = newFtpProps.FullUri.ToString
-                    clsFTPWebDav.RenameFile(props, e.Label)
                     AddToUndo(props.Clone, newFtpProps, GetLang("Rename", "Umbenennen", Me), clsUndo.EnumActionType.Rename, Nothing, "", Nothing, False, Nothing, "")
                     props.Folder = e.Label
 
@@ -163,7 +163,7 @@ Public Class clsFTPFolderTreeview
         gStatus = ClassName & ".clsTVDragDrop Start"
         Try
             Dim objNodeTarget As TreeNode = HitTest(PointToClient(New Point(e.X, e.Y))).Node
-            Dim oFtpProps As FTPProps = TryCast(objNodeTarget.Tag, FTPProps)
+            Dim oFtpProps As FTPProps = If(objNodeTarget Is Nothing, Nothing, TryCast(objNodeTarget.Tag, FTPProps))
             If Not oFtpProps Is Nothing OrElse e.Data.GetDataPresent(GetType(FTPProps)) Then
                 Dim dtStart As Double = DateAndTime.Timer
                 Dim blnNodeDropped As Boolean = False
@@ -681,7 +681,9 @@ Public Class clsFTPFolderTreeview
                                         Throw ex1
                                     End Try
                                 End If
-                            Catch
+                            Catch ex2 As Exception
+                                MsgBox(ex2.Message)
+                                Continue For
                             End Try
                         End Try
                     Else
@@ -927,6 +929,7 @@ Public Class clsFTPFolderTreeview
                 blnAddAccess = dlg.Login(props) = DialogResult.OK
             End Using
             If blnAddAccess Then
+                strFTPServer = props.FullUri.Scheme & System.Uri.SchemeDelimiter
                 Dim strServerAddressClean As String = props.ServerUri.ToString.Replace(strFTPServer, "").Replace("/", "")
                 strFTPServer = props.FullUri.ToString
                 strServerAddressClean = "Server" & strServerAddressClean
@@ -968,7 +971,7 @@ Public Class clsFTPFolderTreeview
         cStream = New CryptoStream(mstream, enc, CryptoStreamMode.Write)
 
         ' Encrypt source bytes and write to the CryptoStream.
-        Dim bytesToEncrypt() As Byte = ASCIIEncoding.ASCII.GetBytes(s)
+        Dim bytesToEncrypt() As Byte = Encoding.GetEncoding("iso-8859-1").GetBytes(s)
         cStream.Write(bytesToEncrypt, 0, bytesToEncrypt.Length)
         cStream.FlushFinalBlock()
 
@@ -1116,6 +1119,7 @@ Public Class clsFTPFolderTreeview
                     lvFTP.OnScrollFinished(False)
                 Catch ex As Exception
                     blnPasted = False
+                    clsErrorHandling.HandleError(ex, ClassName & ".CMnuPaste_Click")
                 Finally
                 End Try
             End If
