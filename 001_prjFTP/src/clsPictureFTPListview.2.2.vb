@@ -67,13 +67,16 @@ Ask_new_Filename:
                                 If FileNameNew.Scheme <> System.Uri.UriSchemeFtp AndAlso FileNameNew.Scheme <> System.Uri.UriSchemeHttps AndAlso FileNameNew.Scheme <> System.Uri.UriSchemeHttp Then
                                     MsgBox(GetLang("WrongSchema", "Die eingegebenen Daten ergeben keine FTP-Adresse!", "general"))
                                     NewName = ""
+                                    LVItem.BackColor = OldSelLVItemBackColor
                                     GoTo Ask_new_Filename
                                 End If
                                 NewName = FileNameNew.ToString
                                 NewFTPProps = New clsFTPWebDav.FTPProps(PathNew, IO.Path.GetFileName(NewName), "", CType(LVItem, FTPLVItem).FTPProps.Credentials, CType(LVItem, FTPLVItem).FTPProps.Passive, CType(LVItem, FTPLVItem).FTPProps.ReadOnly, Nothing)
+                                Path = PathNew.ToString
                             Catch ex As Exception
                                 MsgBox(ex.Message)
                                 NewName = ""
+                                LVItem.BackColor = OldSelLVItemBackColor
                                 GoTo Ask_new_Filename
                             End Try
                         Else
@@ -401,7 +404,8 @@ exit_function:
             ElseIf String.IsNullOrEmpty(NewFTPProps.Folder) = False Then
                 NewFTPProps.Folder = strLabel
             Else
-                Throw New ApplicationException("Can't change server name!")
+                e.CancelEdit = True
+                Exit Sub
             End If
 
 
