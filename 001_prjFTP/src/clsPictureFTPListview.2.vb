@@ -60,13 +60,13 @@ Partial Public Class clsPictureFTPListview
             If String.IsNullOrEmpty(Path) Then
                 Path = CreateNewURI(LVFtpItem.FTPProps.ServerUri, LVFtpItem.FTPProps.Folder).ToString
             End If
+            Dim backcoloro As Color = LVItem.BackColor
             If blnPrompt Then
 
 retry:
 
                 ' The item is highlighted while the dialog is open, and its colour is restored
                 ' afterwards. Cancelling leaves strFileName empty, so nothing is saved.
-                Dim backcoloro As Color = LVItem.BackColor
                 gStatus = "clsPictureFTPListview.SaveLVItem Init cdlg2"
 
                 LVItem.EnsureVisible()
@@ -426,7 +426,9 @@ FTPUril.Scheme <> Uri.UriSchemeHttps Then
                 NewFTPProps.File = st
             ElseIf Not String.IsNullOrEmpty(NewFTPProps.Folder) Then
                 NewFTPProps.Folder = st
-            Else : Throw New ApplicationException("Can't change server name!")
+            Else
+                e.CancelEdit = True
+                Exit Sub
             End If
 
             Try
