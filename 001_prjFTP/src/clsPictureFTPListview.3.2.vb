@@ -159,7 +159,7 @@ Partial Public Class clsPictureFTPListview
         ' forwarded with Invoke, which blocks until the UI thread returns the item.
         If Me.InvokeRequired Then
             objUpdateFTPLVItemCallBack = New UpdateFTPLVItemCallBack(AddressOf UpdateFTPLVItem)
-            Return CType(Me.Invoke(objUpdateFTPLVItemCallBack, New Object() {F, OldF}), ListViewItem)
+            Return CType(Me.Invoke(New Func(Of ListViewItem)(Function() UpdateLVItem(FTPProps, OldF, isFolder, isFile))), ListViewItem)
         End If
 
         Dim Extension = Path.GetExtension(FileName).ToLower
@@ -287,8 +287,8 @@ Partial Public Class clsPictureFTPListview
 InsertFile:
         If Not FTPProps.extFileInfo Is Nothing Then
             If Me.VirtualMode Then
-                If myCache.Contains(F) Then
-                    Item = myCache(F)
+                If myCache.Contains(OldF) Then
+                    Item = myCache(OldF)
                 Else
                     Item = Nothing
                 End If
@@ -382,7 +382,7 @@ InsertFile:
 
         If Me.InvokeRequired Then
             Dim objUpdateLVItemCallback As InsertFTPLVItemImgCallback = New InsertFTPLVItemImgCallback(AddressOf InsertLVItem)
-            Return CType(Me.Invoke(objUpdateLVItemCallback, New Object() {Img, ftpProps, sort}), ListViewItem)
+            Return CType(Me.Invoke(objUpdateLVItemCallback, New Object() {Img, ftpProps, sort, UpdateVCache, blnLoadIfvisible, LargeImage, SmallImage, F, blnNoMultiTask}), ListViewItem)
         End If
 
         ' Multithreading is switched off while the item is built and drawn, so DrawLVItem runs
