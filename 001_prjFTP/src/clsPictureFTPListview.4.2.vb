@@ -509,6 +509,7 @@ Partial Public Class clsPictureFTPListview
         gStatus = "clsPictureFTPListview LoadUnsaved Start"
         Dim blnSortError As Boolean
         For Each ci As clsCol.CheckedItem In colUnsavedItems
+            blnSortError = False
             If blnESC Then Exit For
             If gBLNEsc Then Exit Sub
             Dim lvItem As ListViewItem = ci.lvItem
@@ -549,6 +550,7 @@ Partial Public Class clsPictureFTPListview
         gStatus = "clsPictureFTPListview LoadChecked Start"
         Dim blnSortError As Boolean
         For Each ci As clsCol.CheckedItem In ColChecked
+            blnSortError = False
             If blnESC Then Exit For
             If gBLNEsc Then Exit Sub
             Dim lvItem As ListViewItem = ci.lvItem
