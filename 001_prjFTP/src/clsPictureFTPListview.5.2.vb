@@ -202,6 +202,8 @@ Partial Public Class clsPictureFTPListview
                                             fp.File = tizC.FTPProps.File
                                             InsertLVItem(CType(tizC.Tag, LVItemProps).Img, fp, False, True)
                                             e.Effect = DragDropEffects.Copy
+                                        Else
+                                            MsgBox(String.Format(GetLang("CantCopyItem", "Kann Datei {0} nicht kopieren!"), tizC.FTPProps.File))
                                         End If
                                     End Try
                                 End If
@@ -268,10 +270,12 @@ Partial Public Class clsPictureFTPListview
                             Try
                                 ' An empty File means the entry is a folder, so the directory
                                 ' variants are used.
-                                If cp.File <> "" Then
-                                    Copy(cp, tocp)
-                                Else
-                                    CopyDir(cp, tocp)
+                                If CopyMove = enumCopyMove.enumMove Then
+                                    If cp.File <> "" Then
+                                        Copy(cp, tocp)
+                                    Else
+                                        CopyDir(cp, tocp)
+                                    End If
                                 End If
                                 If CopyMove = enumCopyMove.enumMove Then
                                     If uiYNA <> dlgYesNoAlways.enumYesNoAlways.eYesAll AndAlso uiYNA <> dlgYesNoAlways.enumYesNoAlways.eNoAll Then
