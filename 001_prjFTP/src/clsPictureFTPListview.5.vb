@@ -64,7 +64,7 @@ Partial Public Class clsPictureFTPListview
                                 bNonFTPItems = True
                             End If
 
-                            If i >= ColSelected.Count - 1 Then
+                            If i >= Me.SelectedItems.Count - 1 Then
                                 Exit For
                             End If
                         Next
@@ -259,6 +259,8 @@ Partial Public Class clsPictureFTPListview
                                             NewFtpProps.File = dragitem.FTPProps.File
                                             InsertLVItem(CType(dragitem.Tag, LVItemProps).Img, NewFtpProps, False, True, False, Nothing, Nothing, Nothing, False)
                                             e.Effect = DragDropEffects.Copy
+                                        Else
+                                            MsgBox(String.Format(GetLang("CantCopyItem", "Kann Datei {0} nicht kopieren!", "general"), dragitem.FTPProps.File))
                                         End If
                                     End Try
                                 Else
