@@ -29,8 +29,12 @@ Partial Public Class clsPictureFTPListview
                 ' If the rename fails, an item that still holds an image in memory is recorded
                 ' with that image for undo instead of failing. The item must be listed under its
                 ' full URI, in myCache in virtual mode and in Items otherwise.
-                Dim t As LVItemProps = If(VirtualMode, myCache.Item(ftpProps.FullUri.ToString), Items.Item(ftpProps.FullUri.ToString)).Tag
-                If Not t.Img Is Nothing Then
+                Dim t As LVItemProps = Nothing
+                Try
+                    t = If(VirtualMode, myCache.Item(ftpProps.FullUri.ToString), Items.Item(ftpProps.FullUri.ToString)).Tag
+                Catch
+                End Try
+                If t IsNot Nothing AndAlso Not t.Img Is Nothing Then
                     AddToUndo(ftpProps, Nothing, GetLang("Delete", "Löschen"), clsUndo.EnumActionType.DeleteImage, SelLVItem, SelImagePath, ParentUndo, False, t.Img)
                 Else
                     Throw New ApplicationException("Could not delete " & ftpProps.FullUri.ToString, ex)
@@ -94,15 +98,16 @@ Partial Public Class clsPictureFTPListview
 
                     ' Only a 200 status counts as success.
                     MoveDir = clsFTPWebDav.WebDavClient.Move(SourceFTPProps.GetFile, NewDestFTPProps.FullUri.ToString, overwrite:=True) = 200
+                    If Not MoveDir Then Return False
                     ' The last argument is the source URI, which lets undo move the folder back.
-                    AddToUndo(NewDestFTPProps, Nothing, GetLang("Move", "Verschieben"), clsUndo.EnumActionType.Move, SelLVItem, SelImagePath, , , , SourceFTPProps.FullUri.ToString)
+                    If Not DontAddToUndo Then AddToUndo(NewDestFTPProps, Nothing, GetLang("Move", "Verschieben"), clsUndo.EnumActionType.Move, SelLVItem, SelImagePath, clsUndoParent, , , SourceFTPProps.FullUri.ToString)
                     bMovedOnServer = True
                 End If
             End If
         End If
 
         If Not bMovedOnServer Then
-            CopyDir(SourceFTPProps, DestFTPProps)
+            MoveDir = CopyDir(SourceFTPProps, DestFTPProps)
             Delete(SourceFTPProps)
         End If
 
@@ -242,6 +247,7 @@ Partial Public Class clsPictureFTPListview
                         clsFTPWebDav.WebDavClient.Pass = SourceFTPProps.Credentials.Password
 
                         Move = clsFTPWebDav.WebDavClient.Move(SourceFTPProps.GetFile, NewDestFTPProps.FullUri.ToString, overwrite:=True) = 200
+                        If Not Move Then Exit Function
 
                         ' The thumbnail is moved along with the picture; failures are ignored so
                         ' the picture move still counts.
@@ -305,6 +311,7 @@ Partial Public Class clsPictureFTPListview
                 InsertLVItem(DestFTPProps, False, True, True, Nothing, Nothing, False, True)
             End If
             If Not DontAddToUndo Then AddToUndo(DestFTPProps, Nothing, GetLang("Copy", "Kopieren"), clsUndo.EnumActionType.Copy, SelLVItem, SelImagePath, ParentUndo)
+            Copy = True
         Else
             Return CopyDir(SourceFTPProps, DestFTPProps, recursive, ParentUndo, DontAddToUndo, InternalRecursive)
         End If
