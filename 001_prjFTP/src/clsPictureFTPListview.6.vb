@@ -81,6 +81,7 @@ Partial Public Class clsPictureFTPListview
                     ' name is passed relative to BasePath, which was set to the source directory
                     ' above.
                     MoveDir = clsFTPWebDav.WebDavClient.Move(SourceFTPProps.GetFile, newFTPProps.FullUri.ToString, Nothing, True) = 200
+                    If MoveDir = False Then Return False
                     ClsGlobal.AddToUndo(newFTPProps, Nothing, ClsGlobal.GetLang("Move", "Verschieben", "general"), clsUndo.EnumActionType.Move, SelLVItem, SelImagePath, Nothing, False, Nothing, SourceFTPProps.FullUri.ToString)
                     GoTo success
                 End If
@@ -89,7 +90,7 @@ Partial Public Class clsPictureFTPListview
         ' Across servers or protocols, the move is a full copy followed by a delete into the
         ' backup location. Both steps record their own undo entries.
         CopyDir(SourceFTPProps, DestFTPProps, True, Nothing, False)
-        Delete(SourceFTPProps, Nothing)
+        MoveDir = Delete(SourceFTPProps, Nothing)
 success:
         ' UI refresh errors are swallowed so the outcome of the move itself is still returned.
         Try
@@ -195,6 +196,7 @@ Endeloop:
                         clsFTPWebDav.WebDavClient.User = SourceFTPProps.Credentials.UserName
                         clsFTPWebDav.WebDavClient.Pass = SourceFTPProps.Credentials.Password
                         Move = clsFTPWebDav.WebDavClient.Move(SourceFTPProps.GetFile, newFTPProps.FullUri.ToString, Nothing, True) = 200
+                        If Move = False Then Return False
                         ' The thumbnail is moved after the picture, and any failure is ignored, so
                         ' a missing thumbnail never fails the move.
                         Dim ThumbFile As String = clsFTPWebDav.GetThumbFileName(SourceFTPProps)
@@ -262,7 +264,7 @@ Endeloop:
         Else
             Return CopyDir(SourceFTPProps, DestFTPProps, recursive, ParentUndo, DontAddToUndo, InternalRecursive)
         End If
-        Return False
+        Return True
     End Function
     Protected Overrides Sub Listview_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
         If _FTPProps Is Nothing = False Then
