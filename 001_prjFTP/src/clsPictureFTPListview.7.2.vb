@@ -106,11 +106,12 @@ Partial Public Class clsPictureFTPListview
             gStatus = CStr(SelectedItems.Count) & " Items copied"
         End If
         If LCol2.Count > 0 Then
-            ' A failure to set the file drop list is ignored; the lists below still record the
+            ' A failure to set the file drop list is reported; the lists below still record the
             ' paths.
             Try
                 System.Windows.Forms.Clipboard.SetFileDropList(LCol2)
-            Catch
+            Catch ex As System.Exception
+                MsgBox(ex.Message)
             End Try
         End If
             If lCol.Count > 0 Then
@@ -227,9 +228,9 @@ Partial Public Class clsPictureFTPListview
 
                     While enumerator.MoveNext()
                         file = enumerator.Current
-                        ' Maximum is reset only when the count differs, and that also restarts
-                        ' Value at 0.
-                        If gStatusProgressbar.Maximum <> fileList.Count Then
+                        ' Maximum is reset when the count differs or Value has reached it, and
+                        ' that also restarts Value at 0.
+                        If gStatusProgressbar.Maximum <> fileList.Count OrElse gStatusProgressbar.Value >= fileList.Count Then
                             gStatusProgressbar.Maximum = fileList.Count
                             gStatusProgressbar.Value = 0
                         End If
@@ -246,6 +247,7 @@ Partial Public Class clsPictureFTPListview
                     OnScrollFinished(False)
                     gStatusProgressbar.Visible = False
                 Catch ex As System.Exception
+                    MsgBox(ex.Message)
                     res = False
                 End Try
             End If
@@ -341,6 +343,7 @@ Partial Public Class clsPictureFTPListview
             ' A name that already exists on the server is replaced by the localized "copy {i} of
             ' name" form. For a folder, the new remote folder gets that name.
             If FileExists(FTPProps1, RemFile) Then RemFile = GetInsertPathFTP(FTPProps1, RemFile, True, True)
+            FTPProps1.File = RemFile
 
             If System.IO.File.Exists(FileName) Then
                 SetStatusLabel(GetLang("Uploading", "Lade hoch", "general") & " " & FileName)
@@ -409,7 +412,7 @@ Partial Public Class clsPictureFTPListview
                 ' Neither a local file nor a folder: FileName is taken as a list item key. That
                 ' item's in-memory image is inserted as a new item under a free numbered name.
                 Dim lvi As ListViewItem = Items(FileName)
-                Dim props As LVItemProps = TryCast(lvi.Tag, LVItemProps)
+                Dim props As LVItemProps = If(lvi Is Nothing, Nothing, TryCast(lvi.Tag, LVItemProps))
                 If Not props Is Nothing Then
                     If Not props.Img Is Nothing Then
                         Dim img As Image = props.Img
