@@ -107,7 +107,8 @@ Partial Public Class clsPictureFTPListview
             Try
                 Clipboard.SetFileDropList(filedroplist)
             Catch ex As Exception
-
+                gStatus = ex.Message
+                filedroplist.Clear()
             End Try
         End If
         If colCopy.Count > 0 Then
@@ -194,6 +195,8 @@ Partial Public Class clsPictureFTPListview
                             If lvitemProp.Img IsNot Nothing Then
                                 InsertLVItem(lvitemProp.Img, New clsFTPWebDav.FTPProps(_FTPProps.ServerUri, LVItemColCopy.FTPProps.File, _FTPProps.Folder, _FTPProps.Credentials, _FTPProps.Passive, _FTPProps.ReadOnly, Nothing), False, True, False, Nothing, Nothing, Nothing, False)
                                 blnInsertFinished = True
+                            Else
+                                MsgBox(wex.Message)
                             End If
 
                         End Try
@@ -221,6 +224,7 @@ Partial Public Class clsPictureFTPListview
             Dim blnIsCutted As Boolean = (blnCut AndAlso StringCollectionEquals(strColText, cutFileList))
             If strColText.Count > 0 Then
                 Try
+                    gStatusProgressbar.Value = 0
                     For Each filePath As String In strColText
                         ' Maximum is set once per paste, so Value counts from 0 up to the
                         ' number of dropped paths.
@@ -241,6 +245,8 @@ Partial Public Class clsPictureFTPListview
                     gStatusProgressbar.Visible = False
 
                 Catch ex As Exception
+                    gStatusProgressbar.Visible = False
+                    MsgBox(ex.Message)
                     blnInsertFinished = False
                 Finally
                 End Try
@@ -435,6 +441,7 @@ Partial Public Class clsPictureFTPListview
             If File.Exists(FileName) Then
                 SetStatusLabel(GetLang("Uploading", "Lade hoch", "general") & " " & FileName)
                 blnUploadFileReturn = clsFTPWebDav.UploadFile(FileName, uploadProps, False, strFileName, False)
+                uploadProps.File = strFileName
                 uploadProps.extFileInfo = FileExistsExt(uploadProps, "")
                 ' Only the top-level call inserts the list item and records undo, so uploading
                 ' a folder tree gives one undo entry.
@@ -492,14 +499,14 @@ Partial Public Class clsPictureFTPListview
 
                 ' Lookup is by key here, so FileName is an item key, not a local path.
                 Dim LVItem As ListViewItem = Me.Items(FileName)
-                Dim props As LVItemProps = TryCast(LVItem.Tag, LVItemProps)
+                Dim props As LVItemProps = If(LVItem Is Nothing, Nothing, TryCast(LVItem.Tag, LVItemProps))
                 If props IsNot Nothing Then
 
                     Dim pic As Image = props.Img
                     If pic IsNot Nothing AndAlso pic.Width > 0 AndAlso pic.Height > 0 Then
                         Dim ftpPropsTarget As clsFTPWebDav.FTPProps = uploadProps.Clone
 
-                        ftpPropsTarget.File = GetInsertPathFTP(uploadProps, FileName, , True)
+                        ftpPropsTarget.File = GetInsertPathFTP(uploadProps, IO.Path.GetFileName(FileName), , True)
 
                         InsertLVItem(pic, ftpPropsTarget, False, True, False, Nothing, Nothing, Nothing, False)
                         OnScrollFinished(False)
