@@ -94,9 +94,9 @@ Partial Public Class clsPictureFTPListview
     End Property
 
     Public Overrides Function Clone() As Object
-      ' This override copies only the base ListViewItem state and does not set FTPProps on the
-      ' clone.
+      ' This override copies the base ListViewItem state and gives the clone the same FTPProps.
       Dim Item As FTPLVItem = CType(MyBase.Clone(), FTPLVItem)
+      Item.FTPProps = _FTPProps
       Return Item
     End Function
 
@@ -245,7 +245,7 @@ Partial Public Class clsPictureFTPListview
         MyBase.ListView.Invoke(d)
       Else
         ' Items without the detail columns are left unchanged.
-        If MyBase.SubItems.Count < 5 Then
+        If MyBase.SubItems.Count < 6 Then
           Exit Sub
         End If
 
