@@ -217,8 +217,8 @@ Public Class frmLogonFTP
                 If Not String.IsNullOrEmpty(UserName) Then
                     txtUserName.Text = UserName
                 End If
-                CheckOK()
             End If
+            CheckOK()
         End If
     End Sub
 
