@@ -637,9 +637,11 @@ Partial Public Class ClsFolderTreeview
 
             If EndChar > 0 Then
                 If WordStart > -1 Then
-                    For i = EndChar To Word.Length - 1
+                    WordEnd = Word.Length
+                    For i = WordStart To Word.Length - 1
                         If " ,.;-".IndexOf(Word.Substring(i, 1)) <> -1 Then
                             WordEnd = i
+                            Exit For
                         End If
                     Next
                 End If
