@@ -277,8 +277,8 @@ isDirOrNothing:
                         If pImg IsNot Nothing Then
                             props.Size = pImg.Size
                             If LVitem.SubItems.Count > 5 Then
-                                LVitem.SubItems(5).Text = Size.Width & "X" & Size.Height
-                                LVitem.SubItems(5).Tag = Size
+                                LVitem.SubItems(5).Text = props.Size.Width & "X" & props.Size.Height
+                                LVitem.SubItems(5).Tag = props.Size
                             End If
                         End If
                     Case Else
@@ -555,6 +555,7 @@ isDirOrNothing:
                     ' full GetThumb scaling is used instead.
                     img1 = img.GetThumbnailImage(TargetWidth, TargetHeight, cb, New IntPtr(0))
                     grTarget.DrawImage(img1, CType((Size - TargetWidth) / 2, Integer), CType((Size - TargetHeight) / 2, Integer), TargetWidth, TargetHeight)
+                    img1.Dispose()
                 Catch ex As Exception
                     img1 = Nothing
                 End Try
