@@ -85,8 +85,10 @@ Partial Public Class ucPictureListview
 			Dim Cntr As Integer
 			If VirtualMode = False Then
 				For Each LVitem As System.Windows.Forms.ListViewItem In Items
-					If CType(LVitem.Tag, LVItemProps).Img Is Nothing = False Then
-						Cntr += 1
+					If LVitem.Tag Is Nothing = False Then
+						If CType(LVitem.Tag, LVItemProps).Img Is Nothing = False Then
+							Cntr += 1
+						End If
 					End If
 				Next
 			Else
