@@ -44,7 +44,7 @@ Partial Public Class ucPictureListview
             UnsavedImages = 0
             If Not Me.VirtualMode Then
                 For Each MyItem As System.Windows.Forms.ListViewItem In Items
-                    If CType(MyItem.Tag, LibBrabeTro.LVItemProps).Img IsNot Nothing Then
+                    If MyItem.Tag IsNot Nothing AndAlso CType(MyItem.Tag, LibBrabeTro.LVItemProps).Img IsNot Nothing Then
                         UnsavedImages += 1
                     End If
                 Next
@@ -697,6 +697,9 @@ Partial Public Class ucPictureListview
                     End If
                 End If
 
+                mDragOverLVItem = LVItem
+            End If
+
                 ' Within 20 pixels of the bottom or top edge, the timer starts scrolling one line
                 ' per tick. Anywhere in between, it stops scrolling and OnScrollFinished runs.
                 If lvPt.Y + 20 > Me.ClientRectangle.Height Then
@@ -714,9 +717,6 @@ Partial Public Class ucPictureListview
                 End If
 
                 ClsGlobal.gStatus = "ucPictureListview.ListView_DragOver GetNodeAt"
-
-                mDragOverLVItem = LVItem
-            End If
 
         End If
 
