@@ -211,7 +211,9 @@ Partial Public Class ucPictureListview
                         ' FileShare.ReadWrite lets the file be opened while another process still
                         ' has it open for writing.
                         Using fs As New System.IO.FileStream(Path, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.ReadWrite)
-                            clsThreadGetPics.img = Image.FromStream(fs, clsGrafics.UseEmbeddedColorProfile)
+                            Using srcImg As Image = Image.FromStream(fs, clsGrafics.UseEmbeddedColorProfile)
+                                clsThreadGetPics.img = New Bitmap(srcImg)
+                            End Using
                             clsThreadGetPics.blnDisposeImg = True
                             clsGrafics.SetLVItemProps(Item, Nothing, clsThreadGetPics.img.Size, fs.Length, Nothing, -1, False, False)
                             fs.Close()
@@ -329,8 +331,8 @@ Partial Public Class ucPictureListview
         If OldF = "" Then OldF = F
 
         If InvokeRequired Then
-            Return DirectCast(Invoke(New UpdateLVItemCallBack(AddressOf UpdateLVItem),
-                                     New Object() {F, OldF}), ListViewItem)
+            Return DirectCast(Invoke(New Func(Of String, String, Boolean, Boolean, ListViewItem)(AddressOf UpdateLVItem),
+                                     New Object() {F, OldF, isFolder, isFile}), ListViewItem)
         Else
 
             shortCutName = ""
@@ -446,8 +448,8 @@ Partial Public Class ucPictureListview
             End If
             If DirectoryExists(F) Then
                 If VirtualMode Then
-                    If myCache.Contains(F) Then
-                        Item = myCache.Item(F)
+                    If myCache.Contains(OldF) Then
+                        Item = myCache.Item(OldF)
                     Else
                         Item = Nothing
                     End If
