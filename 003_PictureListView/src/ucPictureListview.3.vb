@@ -222,7 +222,10 @@ Partial Public Class ucPictureListview
                         ' ReadWrite sharing lets the file open while another process still has
                         ' it open for writing.
                         Using fs As New IO.FileStream(Path, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
-                            clsThreadGetPics.img = Image.FromStream(fs, UseEmbeddedColorProfile)
+                            Dim ms As New IO.MemoryStream()
+                            fs.CopyTo(ms)
+                            ms.Position = 0
+                            clsThreadGetPics.img = Image.FromStream(ms, UseEmbeddedColorProfile)
                             clsThreadGetPics.blnDisposeImg = True
                             ' Called inside the Using because the length is read from the open
                             ' stream.
@@ -467,8 +470,8 @@ Partial Public Class ucPictureListview
 LVItemExists:
             If DirectoryExists(F) Then
                 If VirtualMode Then
-                    If myCache.Contains(F) Then
-                        LVItem = myCache(F)
+                    If myCache.Contains(OldF) Then
+                        LVItem = myCache(OldF)
                     Else
                         LVItem = Nothing
                     End If
@@ -498,10 +501,11 @@ LVItemExists:
                 End If
             Else
                 ' And binds before Or here, so the test is (VirtualMode and cached) or (not
-                ' VirtualMode and present in Items). For a path that is no folder, an item
-                ' still keyed by OldF is removed here. Its unsaved, checked and selected
-                ' entries go with it, unless OldF is listed in colstrLVItemNotUpdate.
-                If VirtualMode AndAlso myCache.Contains(OldF) OrElse Not VirtualMode AndAlso Items.Item(OldF) IsNot Nothing Then
+                ' VirtualMode and present in Items). For a path that is no folder and no item
+                ' returned by the file branch above, an item still keyed by OldF is removed
+                ' here. Its unsaved, checked and selected entries go with it, unless OldF is
+                ' listed in colstrLVItemNotUpdate.
+                If LVItem Is Nothing AndAlso (VirtualMode AndAlso myCache.Contains(OldF) OrElse Not VirtualMode AndAlso Items.Item(OldF) IsNot Nothing) Then
                     If Not colstrLVItemNotUpdate.Contains(OldF) Then
                         RemoveByKey(OldF)
                         If _colUnsavedItems.Contains(OldF) Then _colUnsavedItems.Remove(OldF)
