@@ -99,8 +99,8 @@ Partial Public Class ucPictureListview
         ' "New_ScannedImage001.jpg" and so on.
         If F Is Nothing Then F = GetInsertPath(path, "New_ScannedImage.jpg", False, True)
         If Me.InvokeRequired Then
-            Dim d As New InsertLVItemImgCallback(AddressOf InsertLVItem)
-            Return CType(Invoke(d, New Object() {Img, sort}), ListViewItem)
+            Dim tImg As Image = Img, tLarge As Image = LargeImage, tSmall As Image = SmallImage, tF As String = F
+            Return CType(Invoke(New Func(Of ListViewItem)(Function() InsertLVItem(tImg, sort, UpdateVCache, blnLoadIfvisible, tLarge, tSmall, tF, blnNoMultiTask))), ListViewItem)
         Else
             ' Multithreaded loading stays off for the whole insert. Every path that does not
             ' throw passes through RestoreMultiThread, which restores the saved value.
@@ -154,6 +154,9 @@ InsertLVItem:
             If sort = False Then
                 If Me.VirtualMode = True Then
                     _myCache.Add(LVItem)
+                    If UpdateVCache = True Then
+                        Me.VirtualListSize = _myCache.Count
+                    End If
                 Else
                     Items.Add(LVItem)
                 End If
@@ -304,8 +307,8 @@ RestoreMultiThread:
         Dim strLnk As String = ""
 
         If Me.InvokeRequired Then
-            Dim d As New InsertLVItemCallback(AddressOf InsertLVItem)
-            Return CType(Invoke(d, New Object() {F, sort}), ListViewItem)
+            Dim tLarge As Image = LargeImage, tSmall As Image = SmallImage
+            Return CType(Invoke(New Func(Of ListViewItem)(Function() InsertLVItem(F, sort, UpdateVCache, blnLoadIfvisible, tLarge, tSmall, blnIsDirectory, blnIsFile))), ListViewItem)
         Else
             Try
                 gStatus = "ucPictureListview.InsertLVItem CheckLink"
@@ -375,6 +378,9 @@ InsertLVItem:
                     If sort = False Then
                         If Me.VirtualMode = True Then
                             _myCache.Add(LVItem)
+                            If UpdateVCache = True Then
+                                Me.VirtualListSize = _myCache.Count
+                            End If
                         Else
                             Items.Add(LVItem)
                         End If
