@@ -37,7 +37,7 @@ Partial Public Class ucPictureListview
 
         ' The selection moves to the previous item, or to the next one when the first item is
         ' deleted. When it is the only item, the selection is left as it is.
-        If SelImagePath = path Then
+        If SelImagePath = LVItem.Name Then
             If LVItem.Index > 0 Then
                 SelImagePath = Items(LVItem.Index - 1).Name
             ElseIf LVItem.Index < Items.Count - 1 Then
@@ -397,7 +397,7 @@ Partial Public Class ucPictureListview
         ' add folder picture
         img = My.Resources.Edit
         img = clsGrafics.GetIcon(_ThumbSize, img, 4)
-        Me.SmallImageList.Images.Add(My.Resources.folder_link)
+        Me.SmallImageList.Images.Add(My.Resources.Edit)
         Me.LargeImageList.Images.Add(img)
 
     End Sub
@@ -454,6 +454,7 @@ Partial Public Class ucPictureListview
             If _blnESC Then Exit For
             If ClsGlobal.gBLNEsc Then Exit Sub
 
+            blnNotExists = False
             Dim lvItem As ListViewItem = av.lvItem
             'initialitem validate: this occurs if the item was not loaded as temporary, but permanently
             If String.IsNullOrEmpty(lvItem.Name) OrElse String.IsNullOrEmpty(lvItem.Text) Then
@@ -492,9 +493,13 @@ Partial Public Class ucPictureListview
     Public Function RestoreLVItemFromChecked(ByVal item As clsCol.CheckedItem, Optional ByVal blnAddSubItems As Boolean = False) As ListViewItem
         'initialitem validate: this occurs if the item was not loaded as temporary, but permanently
         Dim NewLVItem As ListViewItem
-        ' The restored item is added to Items here, so callers skip their own Items.Add when the
-        ' item was restored.
-        NewLVItem = Items.Add(System.IO.Path.GetFileName(item.FileName))
+        ' In non-virtual mode the restored item is added to Items here, so callers skip their own
+        ' Items.Add when the item was restored.
+        If VirtualMode Then
+            NewLVItem = New ListViewItem(System.IO.Path.GetFileName(item.FileName))
+        Else
+            NewLVItem = Items.Add(System.IO.Path.GetFileName(item.FileName))
+        End If
         NewLVItem.Tag = item.lvItemProps
         NewLVItem.Name = item.FileName
         If blnAddSubItems Then AddLVSubItems(NewLVItem)
@@ -516,6 +521,7 @@ Partial Public Class ucPictureListview
                 ' Items that are also unsaved are handled by LoadUnsaved and are not counted here
                 ' again.
                 If Not _colUnsavedItems.Contains(av.lvItem.Name) Then
+                    blnNotExists = False
                     Dim lvItem As ListViewItem = av.lvItem
                     'initialitem validate: this occurs if the item was not loaded as temporary, but permanently
                     If String.IsNullOrEmpty(lvItem.Name) OrElse String.IsNullOrEmpty(lvItem.Text) Then
