@@ -264,11 +264,9 @@ Restart:
                 Try
 
                     ' Puts the backup back under its old name if the failure came before the new
-                    ' file was written. This is skipped when the latest undo entry already refers
-                    ' to the dialog's file name.
+                    ' file was written. This is skipped when no backup file exists.
                     If Not blnSave AndAlso Not String.IsNullOrEmpty(RedoFile) AndAlso
-                        (ClsGlobal.Undo.Count > 0 AndAlso ClsGlobal.Undo(ClsGlobal.Undo.Count - 1).OrigPath <> cdlg2.FileName OrElse
-                         ClsGlobal.Undo.Count = 0) Then My.Computer.FileSystem.RenameFile(RedoFile, IO.Path.GetFileName(FileName))
+                        File.Exists(RedoFile) Then My.Computer.FileSystem.RenameFile(RedoFile, IO.Path.GetFileName(FileName))
 
                 Catch ex2 As Exception
 
@@ -506,9 +504,9 @@ Restart:
 
                                     ' The undo entry is recorded while the item still has its old
                                     ' name.
-                                    AddToUndo(_SelLVItem.Name, IO.Path.Combine(IO.Path.GetDirectoryName(_SelLVItem.Name), NewName), GetLang("Rename", "Umbenennen", Me), clsUndo.EnumActionType.Rename, _SelLVItem, _SelImagePath, Nothing, False, Nothing, "")
                                     RemoveFromRedo(_SelLVItem)
                                     My.Computer.FileSystem.RenameFile(_SelLVItem.Name, NewName)
+                                    AddToUndo(_SelLVItem.Name, IO.Path.Combine(IO.Path.GetDirectoryName(_SelLVItem.Name), NewName), GetLang("Rename", "Umbenennen", Me), clsUndo.EnumActionType.Rename, _SelLVItem, _SelImagePath, Nothing, False, Nothing, "")
 
                                 Catch ex As Exception
 
@@ -564,9 +562,9 @@ Restart:
                             ' Watchers on the folder are disabled before the rename. On failure
                             ' UpdateWatchers is called with the unchanged path.
                             DisableWatchers(_SelLVItem.Name, True)
-                            AddToUndo(_SelLVItem.Name, IO.Path.Combine(IO.Path.GetDirectoryName(_SelLVItem.Name), NewName), GetLang("Rename", "Umbenennen", Me), clsUndo.EnumActionType.Rename, _SelLVItem, _SelImagePath, Nothing, False, Nothing, "")
                             RemoveFromRedo(_SelLVItem.Name) ''remove from redo before rename so you can't redo past items and create a mess
                             My.Computer.FileSystem.RenameDirectory(_SelLVItem.Name, NewName)
+                            AddToUndo(_SelLVItem.Name, IO.Path.Combine(IO.Path.GetDirectoryName(_SelLVItem.Name), NewName), GetLang("Rename", "Umbenennen", Me), clsUndo.EnumActionType.Rename, _SelLVItem, _SelImagePath, Nothing, False, Nothing, "")
                         Catch ex As Exception
                             UpdateWatchers(_SelLVItem.Name, _SelLVItem.Name)
                             e.CancelEdit = True
