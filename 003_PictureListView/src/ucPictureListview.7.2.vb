@@ -128,7 +128,7 @@ Partial Public Class ucPictureListview
                 ' when its extension is not in the list. A file with the raw extension is allowed
                 ' only while raw checking is on. The list is delimited by dots, so ".jp" becomes
                 ' ".jp." and is not found, while ".jpg" becomes ".jpg." and matches.
-                If .ImageIndex = 0 OrElse ((Not LVItemProps.isFile) AndAlso (LVItemProps.isFolder OrElse DirectoryExists(LVItemProps.Path))) OrElse (Not ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm.".IndexOf(IO.Path.GetExtension(LVItemProps.Path).ToLower & ".") <> -1 AndAlso Not (_blnCheckRawItems AndAlso IO.Path.GetExtension(LVItemProps.Path).ToLower = _RawExtension)) Then
+                If .ImageIndex = 0 OrElse ((Not LVItemProps.isFile) AndAlso (LVItemProps.isFolder OrElse DirectoryExists(LVItemProps.Path))) OrElse (Not (IO.Path.GetExtension(LVItemProps.Path) <> "" AndAlso ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm.".IndexOf(IO.Path.GetExtension(LVItemProps.Path).ToLower & ".") <> -1) AndAlso Not (_blnCheckRawItems AndAlso IO.Path.GetExtension(LVItemProps.Path).ToLower = _RawExtension)) Then
                     gStatus = "ucPictureListview.ucPictureListview_ItemCheck SetValue to Current"
                     e.NewValue = e.CurrentValue
                     Exit Sub
@@ -140,8 +140,8 @@ Partial Public Class ucPictureListview
             With LVItem
                 ' Same rule as the virtual branch, with the item taken from Items instead of the
                 ' cache. Keep both conditions identical.
-                If .ImageIndex = 0 OrElse ((Not LVItemProps.isFile) AndAlso (LVItemProps.isFolder OrElse DirectoryExists(LVItemProps.Path))) OrElse Not _
-                     ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm.".IndexOf(IO.Path.GetExtension(LVItemProps.Path).ToLower & ".") <> -1 AndAlso Not (_blnCheckRawItems AndAlso IO.Path.GetExtension(LVItemProps.Path).ToLower = _RawExtension) Then
+                If .ImageIndex = 0 OrElse ((Not LVItemProps.isFile) AndAlso (LVItemProps.isFolder OrElse DirectoryExists(LVItemProps.Path))) OrElse Not (IO.Path.GetExtension(LVItemProps.Path) <> "" AndAlso _
+                     ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm.".IndexOf(IO.Path.GetExtension(LVItemProps.Path).ToLower & ".") <> -1) AndAlso Not (_blnCheckRawItems AndAlso IO.Path.GetExtension(LVItemProps.Path).ToLower = _RawExtension) Then
                     gStatus = "ucPictureListview.ucPictureListview_ItemCheck SetValue to Current"
                     e.NewValue = e.CurrentValue
                     Exit Sub
