@@ -59,7 +59,7 @@ Partial Public Class ucPictureListview
             ' not a folder, and has a listed image extension or, when raw checking is on, the
             ' raw extension. The extension gets a trailing "." before the search, so ".jp"
             ' becomes ".jp." and does not match inside ".jpg.".
-            If .ImageIndex = 0 OrElse ((Not _LVItemProps.isFile) AndAlso ((_LVItemProps.isFolder = True) OrElse (LibBrabeTro.ClsGlobal.DirectoryExists((_LVItemProps.Path)) = True))) OrElse Not ((".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm.".IndexOf(IO.Path.GetExtension(_LVItemProps.Path).ToLower & ".") <> -1) OrElse ((Me._blnCheckRawItems = True) AndAlso (IO.Path.GetExtension(_LVItemProps.Path).ToLower = Me._RawExtension))) Then
+            If .ImageIndex = 0 OrElse ((Not _LVItemProps.isFile) AndAlso ((_LVItemProps.isFolder = True) OrElse (LibBrabeTro.ClsGlobal.DirectoryExists((_LVItemProps.Path)) = True))) OrElse Not ((IO.Path.GetExtension(_LVItemProps.Path) <> "" AndAlso ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm.".IndexOf(IO.Path.GetExtension(_LVItemProps.Path).ToLower & ".") <> -1) OrElse ((Me._blnCheckRawItems = True) AndAlso (IO.Path.GetExtension(_LVItemProps.Path).ToLower = Me._RawExtension))) Then
                 LibBrabeTro.ClsGlobal.gstatus = "ucPictureListview.ucPictureListview_ItemCheck SetValue to Current"
                 ' Setting the new value back to the current value cancels the check change, so
                 ' refused items never enter the checked collection.
