@@ -228,7 +228,7 @@ Partial Public Class ucPictureListview
 			Select Case m.Msg
 				Case 15 'WM_PAINT
 				Case 522 'WM_MOUSEWHEEL
-				Case 277, 233
+				Case 276, 277, 233
 					'=====================================
 					' check for scroll
 					'=====================================
