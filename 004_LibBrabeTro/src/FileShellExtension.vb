@@ -30,14 +30,14 @@ Public NotInheritable Class FileShellExtension
         ' exception is shown in a message box.
         Try
             ' Create the shell key and set the display text.
-            Using key As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Classes", RegistryKeyPermissionCheck.ReadWriteSubTree, _
-                        System.Security.AccessControl.RegistryRights.CreateSubKey).CreateSubKey(regkeyShell)
+            Using classes As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Classes", RegistryKeyPermissionCheck.ReadWriteSubTree, _
+                        System.Security.AccessControl.RegistryRights.CreateSubKey), key As RegistryKey = classes.CreateSubKey(regkeyShell)
                 key.SetValue(Nothing, menuText)
             End Using
 
             ' Create the command key and set the command line to run.
-            Using key As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Classes", RegistryKeyPermissionCheck.ReadWriteSubTree, _
-                        System.Security.AccessControl.RegistryRights.CreateSubKey).CreateSubKey(String.Format("{0}\command", regkeyShell))
+            Using classes As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Classes", RegistryKeyPermissionCheck.ReadWriteSubTree, _
+                        System.Security.AccessControl.RegistryRights.CreateSubKey), key As RegistryKey = classes.CreateSubKey(String.Format("{0}\command", regkeyShell))
                 ' Explorer runs this default value. The quotes keep the program path and the %L
                 ' path each one argument when they contain spaces.
                 key.SetValue(Nothing, commandText)
@@ -63,7 +63,9 @@ Public NotInheritable Class FileShellExtension
         Try
             ' Deletes the shell key together with its command subkey. A missing key throws and is
             ' ignored, so unregistering twice is silent.
-            Registry.CurrentUser.OpenSubKey("Software\Classes", RegistryKeyPermissionCheck.ReadWriteSubTree, System.Security.AccessControl.RegistryRights.Delete).DeleteSubKeyTree(keyName)
+            Using classes As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Classes", RegistryKeyPermissionCheck.ReadWriteSubTree, System.Security.AccessControl.RegistryRights.Delete)
+                classes.DeleteSubKeyTree(keyName)
+            End Using
         Catch ex As Exception
         End Try
         
