@@ -4,7 +4,7 @@ Imports System.Drawing.Imaging
 ''' Per-level pixel counts for each channel. Pixel is the total count used for normalising. The
 ''' arrays are Nothing until the caller assigns them.
 ''' </summary>
-Public Structure Histogram
+Partial Public Structure Histogram
     Public HistRed() As Long
     Public HistGreen() As Long
     Public HistBlue() As Long
