@@ -210,6 +210,7 @@ Public Class clsThreadEditHist
             ' through it.
             b.UnlockBits(bmd)
         End If
+        manual.Close()
     End Sub
     Public ReadOnly Property colEditHist() As ObjectModel.Collection(Of clsEditHist)
         Get
