@@ -439,8 +439,8 @@ Public Class clsExif
 
     Public Shared Function GetShort(bits() As Byte) As Integer
         Try
-            ' Reads the first two bytes as signed 16-bit. Fewer than two bytes give 0.
-            Return Convert.ToInt32(BitConverter.ToInt16(bits, 0))
+            ' Reads the first two bytes as unsigned 16-bit. Fewer than two bytes give 0.
+            Return Convert.ToInt32(BitConverter.ToUInt16(bits, 0))
         Catch ex As Exception
             Return 0
         End Try
