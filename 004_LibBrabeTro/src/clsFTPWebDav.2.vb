@@ -270,8 +270,8 @@ Public Class clsFTPWebDav
                         If Not String.IsNullOrEmpty(Ext) Then
                             If Not Ext = "." Then
                                 ' The extension is found by IndexOf in the joined string, an
-                                ' ordinal, case-sensitive search.
-                                If AllowedExtensions.IndexOf(Ext) <> -1 Then
+                                ' ordinal search that ignores case.
+                                If AllowedExtensions.IndexOf(Ext, StringComparison.OrdinalIgnoreCase) <> -1 Then
                                     Return True
                                 End If
                             End If
@@ -342,11 +342,19 @@ Public Class clsFTPWebDav
                 newInfo = ExtFileInfo.Substring(idxSpace + 1)
                 Dim MT As Match = RegexScheme1.Match(newInfo)
                 If MT.Success Then
-                    ' The first standalone number after the permissions is cast straight to
-                    ' ExtFileType. A value of 5 is folded into Directory, and values outside
-                    ' the enum are kept as plain numbers.
-                    Me.FileType = CInt(MT.Value)
-                    If Me.FileType = ExtFileType.Directory2 Then Me.FileType = ExtFileType.Directory
+                    ' The first standalone number after the permissions is the link count. A
+                    ' permission starting with "d" gives Directory and one starting with "-"
+                    ' gives Normal. Otherwise the number is cast to ExtFileType, a value of 5
+                    ' is folded into Directory, and values outside the enum are kept as plain
+                    ' numbers.
+                    If Me.Permission.StartsWith("d", StringComparison.Ordinal) Then
+                        Me.FileType = ExtFileType.Directory
+                    ElseIf Me.Permission.StartsWith("-", StringComparison.Ordinal) Then
+                        Me.FileType = ExtFileType.Normal
+                    Else
+                        Me.FileType = CInt(MT.Value)
+                        If Me.FileType = ExtFileType.Directory2 Then Me.FileType = ExtFileType.Directory
+                    End If
 
                     newInfo = newInfo.Substring(MT.Index + MT.Length + 1)
                 Else
@@ -700,9 +708,8 @@ Public Class clsFTPWebDav
                 WebDavClient.User = Credentials.UserName
                 WebDavClient.UploadImage(img, FileName)
 
-                ' Only 200 OK counts as success here, unlike UploadFile, which also accepts
-                ' 201.
-                Return WebDavClient.statusCode = HttpStatusCode.OK
+                ' Both 200 OK and 201 Created count as success, as in UploadFile.
+                Return WebDavClient.statusCode = HttpStatusCode.OK OrElse WebDavClient.statusCode = HttpStatusCode.Created
             Else
                 Throw New ApplicationException("Wrong Scheme!")
             End If
@@ -851,10 +858,12 @@ Public Class clsFTPWebDav
             Dim arr() As String = ListDirectoryDetails(ftpProps)
 
             If Not arr Is Nothing Then
-                ' A single line is returned without a name check; listing a folder with
-                ' exactly one entry yields that entry.
+                ' A single line is returned only when its name matches, so the lone entry of
+                ' a listed folder is not taken for the folder itself.
                 If arr.Length = 1 Then
-                    Return New ExtFileInfo(arr(0))
+                    Dim oneInfo As ExtFileInfo = New ExtFileInfo(arr(0))
+                    If oneInfo.Name = file Then Return oneInfo
+                    Return Nothing
                 ElseIf arr.Length = 0 Then
                     Return Nothing
                 Else
@@ -1096,10 +1105,11 @@ Public Class clsFTPWebDav
             WebDavClient.BasePath = ftporiguri.LocalPath
             WebDavClient.User = Credentials.UserName
             WebDavClient.Pass = Credentials.Password
-            ' The WebDAV destination is the full parent URI plus the new name; only 200 OK
-            ' counts as success.
+            ' The WebDAV destination is the full parent URI plus the new name; 200 OK,
+            ' 201 Created and 204 No Content count as success.
             NewName = fileProps.GetDirectory & "/" & NewName
-            Return WebDavClient.Move(fileProps.GetFile, NewName, Nothing, True) = HttpStatusCode.OK
+            Dim moveStatus As HttpStatusCode = CType(WebDavClient.Move(fileProps.GetFile, NewName, Nothing, True), HttpStatusCode)
+            Return moveStatus = HttpStatusCode.OK OrElse moveStatus = HttpStatusCode.Created OrElse moveStatus = HttpStatusCode.NoContent
 
         End If
 
@@ -1189,8 +1199,8 @@ Public Class clsFTPWebDav
             WebDavClient.User = Credentials.UserName
             WebDavClient.Pass = Credentials.Password
             WebDavClient.Delete(dirProps.GetFile)
-            ' Only 200 OK counts as success here.
-            Return WebDavClient.statusCode = HttpStatusCode.OK
+            ' 200 OK and 204 No Content both count as success.
+            Return WebDavClient.statusCode = HttpStatusCode.OK OrElse WebDavClient.statusCode = HttpStatusCode.NoContent
         End If
 
         Dim request As FtpWebRequest = CType(FtpWebRequest.Create(ServerURI), FtpWebRequest)
@@ -1620,9 +1630,11 @@ Public Class clsFTPWebDav
                     responseStream.Close()
                     responseStream.Dispose()
                     responseStream = Nothing
-                    Fs.Close()
-                    Fs.Dispose()
-                    Fs = Nothing
+                    If Not Fs Is Nothing Then
+                        Fs.Close()
+                        Fs.Dispose()
+                        Fs = Nothing
+                    End If
                 End Try
                 Return True
             Else
@@ -1860,6 +1872,7 @@ Public Class clsFTPWebDav
             ' which propagates.
             MakeDir(NewFTPProps)
             Dim tmparr() As String = ListDirectoryDetails(SourceFTPProps)
+            If tmparr Is Nothing Then Return True
             Dim s As String
             Dim exInfo As ExtFileInfo
             Dim subFTPProps As FTPProps
@@ -2032,6 +2045,7 @@ Public Class clsFTPWebDav
                                 Dim arr() As String = ListDirectory(FTPProps.ServerUri _
                                                                     , FTPProps.Folder, fi.Substring(0, _
                                           fi.IndexOf("_Thumb") + 6) & "*.jpg", FTPProps.Credentials, FTPProps.Passive)
+                                If arr Is Nothing Then arr = New String() {}
                                 For Each itm As String In arr
                                     ' Re-checked with Like, so names the server returned that
                                     ' do not fit the pattern are ignored.
@@ -2144,7 +2158,7 @@ Public Class clsFTPWebDav
                                 End If
                             End If
                             ' A non-square thumbnail is rescaled to ThumbSize.
-                            If Not ThumbLarge.Width = ThumbLarge.Height Then
+                            If Not ThumbLarge Is Nothing AndAlso Not ThumbLarge.Width = ThumbLarge.Height Then
 
                                 If clsGrafics.ThumbsFast AndAlso clsExif.ContainsProperties(ThumbLarge) Then
                                     ThumbLarge = clsGrafics.GetThumbFastFromImg(clsGrafics.ThumbSize, ThumbLarge, False)
@@ -2266,9 +2280,9 @@ Public Class clsFTPWebDav
             ' (30 \ 9) = 97.
             Dim divider As Integer = Size \ len - ((2 * len * Border) \ Number)
             gStatus = className & ".GetPictureFolderImage Found PicFiles: " & Cols.Count
-            ' Number is at least Cols.Count here, so the loop ends once every picture is
-            ' picked or the attempt limit hits.
-            While Index < Number AndAlso Index < Cols.Count
+            ' The loop ends once every picture is picked, every slot of thumbImg is filled
+            ' or the attempt limit hits.
+            While Index < Number AndAlso Index < Cols.Count AndAlso Index < thumbImg.Length
                 j += 1
                 ' Caps random picks at ten times the count so repeated hits cannot loop
                 ' forever; some cells may stay empty.
@@ -2305,7 +2319,7 @@ Public Class clsFTPWebDav
             Dim yNbPictures As Integer = len - 1
             Dim j2 As Integer
             gStatus = className & ".GetPictureFolderImage Draw Images"
-            Using g As Graphics = Graphics.FromImage(BackImage)
+            Using g As Graphics = Graphics.FromImage(returnImg)
                 For j = 0 To xNbPictures
                     For j2 = 0 To yNbPictures
                         ' j is the column and j2 the row, so cells fill column by column;
@@ -2322,8 +2336,8 @@ Public Class clsFTPWebDav
                     Next
                 Next
             End Using
-            ' BackImage itself is drawn on and returned.
-            Return BackImage
+            ' The scaled copy of BackImage is drawn on and returned.
+            Return returnImg
         End If
 
         ' Nothing when the folder has no picture files.
