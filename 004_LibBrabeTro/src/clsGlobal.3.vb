@@ -40,17 +40,18 @@ Partial Public Class ClsGlobal
 
     ''' <summary>
     ''' Lets Windows process pending messages, with the Static counter keeping callers from
-    ''' pumping at the same time. A caller waits while Called is above zero. After 200 * 10 ^ 5
+    ''' pumping at the same time. A caller on another thread waits while Called is above zero. After 200 * 10 ^ 5
     ''' ticks (2 seconds at 100 ns per tick) the counter is forced back to zero so a stuck flag
     ''' cannot block forever.
     ''' </summary>
     Public Shared Sub DoEvents(Optional ByVal Ticks As Long = 0)
         Static Called As Integer
+        Static OwnerThread As Integer
 
         Dim StartTicks As Long = Now.Ticks
 
         Try
-            While Called > 0
+            While Called > 0 AndAlso OwnerThread <> Thread.CurrentThread.ManagedThreadId
                 Thread.Sleep(0)
                 If Now.Ticks - StartTicks >= 200 * 10 ^ 5 Then
                     Called = 0
@@ -58,6 +59,7 @@ Partial Public Class ClsGlobal
             End While
 
             Called += 1
+            OwnerThread = Thread.CurrentThread.ManagedThreadId
 
             StartTicks = Now.Ticks
 
@@ -1314,10 +1316,10 @@ Partial Public Class ClsGlobal
     Public Shared Function AutoPlayHandler(ByVal Name As String, ByVal path As String, ByVal blnRemove As Boolean, Optional ByVal blnExternal As Boolean = False) As Boolean
         gStatus = "ClsGlobal.AutoPlayHandler Start"
 
-        ' This compares strings under Option Compare Text, so the order is textual. This
+        ' This compares the major version number. This
         ' branch writes machine-wide keys and needs administrator rights; the other branch
         ' writes under HKEY_CURRENT_USER.
-        If My.Computer.Info.OSVersion < "6" Then
+        If Environment.OSVersion.Version.Major < 6 Then
             If My.User.IsInRole(ApplicationServices.BuiltInRole.Administrator) Then
 
                 Try
@@ -1381,6 +1383,7 @@ Partial Public Class ClsGlobal
                         End Using
                         SaveSetting("PhotoPrinter", "Settings", "RegAutoPlay", False)
                     End If
+                    AutoPlayHandler = True
 
 
                 Catch ex As UnauthorizedAccessException
@@ -1414,13 +1417,15 @@ Partial Public Class ClsGlobal
 
                             End With
                             Try
-                                Dim p As System.Diagnostics.Process = Process.Start(ps)
+                                Using p As System.Diagnostics.Process = Process.Start(ps)
                                 If p.WaitForExit(30000) Then
+                                    AutoPlayHandler = True
                                     Exit While
                                 Else
 
                                     Throw New ApplicationException("RegisterApp failed!")
                                 End If
+                                End Using
 
 
                             Catch ex As Exception
@@ -1438,7 +1443,8 @@ Partial Public Class ClsGlobal
                 If Not blnRemove Then
                     ' Per-user registration under HKEY_CURRENT_USER\Software\Classes needs no
                     ' administrator rights.
-                    Using key As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Classes", RegistryKeyPermissionCheck.ReadWriteSubTree, RegistryRights.CreateSubKey).CreateSubKey(Name, RegistryKeyPermissionCheck.ReadWriteSubTree)
+                    Using classesKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Classes", RegistryKeyPermissionCheck.ReadWriteSubTree, RegistryRights.CreateSubKey)
+                    Using key As RegistryKey = classesKey.CreateSubKey(Name, RegistryKeyPermissionCheck.ReadWriteSubTree)
                         Using subKey = key.CreateSubKey("shell\import\command")
                             subKey.SetValue(Nothing, """" & path & """" & " """ & "-i" & """" & " """ & "%1" & """")
                         End Using
@@ -1446,15 +1452,19 @@ Partial Public Class ClsGlobal
                             subKey.SetValue(Nothing, """" & path & """" & " """ & "%1" & """")
                         End Using
                     End Using
+                    End Using
 
                 Else
-                    Registry.CurrentUser.OpenSubKey("Software\Classes", RegistryKeyPermissionCheck.ReadWriteSubTree, RegistryRights.Delete).DeleteSubKeyTree(Name)
+                    Using classesKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Classes", RegistryKeyPermissionCheck.ReadWriteSubTree, RegistryRights.Delete)
+                        classesKey.DeleteSubKeyTree(Name)
+                    End Using
                 End If
 
 
 
                 If Not blnRemove Then
-                    Using key As RegistryKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\AutoPlayHandlers", RegistryKeyPermissionCheck.ReadWriteSubTree, RegistryRights.CreateSubKey).CreateSubKey("Handlers\" & Name & "AutoPlay", RegistryKeyPermissionCheck.ReadWriteSubTree)
+                    Using handlersKey As RegistryKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\AutoPlayHandlers", RegistryKeyPermissionCheck.ReadWriteSubTree, RegistryRights.CreateSubKey)
+                    Using key As RegistryKey = handlersKey.CreateSubKey("Handlers\" & Name & "AutoPlay", RegistryKeyPermissionCheck.ReadWriteSubTree)
 
                         key.SetValue("Action", "BrabeTro")
                         key.SetValue("DefaultIcon", path)
@@ -1463,18 +1473,23 @@ Partial Public Class ClsGlobal
                         key.SetValue("Provider", "BrabeTro")
 
                     End Using
+                    End Using
 
                 Else
-                    Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\AutoPlayHandlers\Handlers", RegistryKeyPermissionCheck.ReadWriteSubTree, RegistryRights.Delete).DeleteSubKey(Name & "AutoPlay")
+                    Using handlersKey As RegistryKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\AutoPlayHandlers\Handlers", RegistryKeyPermissionCheck.ReadWriteSubTree, RegistryRights.Delete)
+                        handlersKey.DeleteSubKey(Name & "AutoPlay")
+                    End Using
 
 
                 End If
 
 
                 If Not blnRemove Then
-                    Using subKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\AutoPlayHandlers", RegistryKeyPermissionCheck.ReadWriteSubTree, RegistryRights.CreateSubKey).CreateSubKey("EventHandlers\ShowPicturesOnArrival", RegistryKeyPermissionCheck.ReadWriteSubTree)
+                    Using handlersKey As RegistryKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\AutoPlayHandlers", RegistryKeyPermissionCheck.ReadWriteSubTree, RegistryRights.CreateSubKey)
+                    Using subKey = handlersKey.CreateSubKey("EventHandlers\ShowPicturesOnArrival", RegistryKeyPermissionCheck.ReadWriteSubTree)
                         subKey.SetValue(Name & "AutoPlay", String.Empty)
 
+                    End Using
                     End Using
                     SaveSetting("PhotoPrinter", "Settings", "RegAutoPlay", True)
 
@@ -1485,6 +1500,7 @@ Partial Public Class ClsGlobal
                     SaveSetting("PhotoPrinter", "Settings", "RegAutoPlay", False)
 
                 End If
+                AutoPlayHandler = True
 
 
             Catch ex As UnauthorizedAccessException
@@ -1541,7 +1557,7 @@ Partial Public Class ClsGlobal
     End Function
 
     ''' <summary>
-    ''' Only CR and LF in Body are percent-encoded; no other characters are escaped. Attachments
+    ''' Subject and Body are percent-encoded, so line breaks become %0D and %0A. Attachments
     ''' are quoted and joined with spaces into one "attachment" parameter.
     ''' </summary>
     Public Shared Sub Mailto(ByVal address As String, ByVal Subject As String, ByVal Body As String, Optional ByVal attachments As String() = Nothing, Optional ByVal c As Control = Nothing, Optional ByVal blnWait As Boolean = False)
@@ -1555,9 +1571,10 @@ Partial Public Class ClsGlobal
                 End If
             Next
         End If
+        Body = Uri.EscapeDataString(Body)
         Body = Body.Replace(vbCr, "%0D")
         Body = Body.Replace(vbLf, "%0A")
-        Dim mailToLink As String = "mailto:" & address & "?subject=" & Subject & "&body=" & Body & "" & If(Not String.IsNullOrEmpty(sAttachments), "&attachment=" & sAttachments & "", "")
+        Dim mailToLink As String = "mailto:" & address & "?subject=" & Uri.EscapeDataString(Subject) & "&body=" & Body & "" & If(Not String.IsNullOrEmpty(sAttachments), "&attachment=" & sAttachments & "", "")
         If c IsNot Nothing Then c.Cursor = Cursors.WaitCursor
         gStatus = "Mailto: " & mailToLink
         Try
@@ -1649,11 +1666,11 @@ Partial Public Class ClsGlobal
 
         Dim sAttachments As String = ""
 
-        Body = Body.Replace(vbCr, "%0D")
-        Body = Body.Replace(vbLf, "%0A")
+        Body = Body.Replace(vbCrLf, vbLf)
+        Body = Body.Replace(vbLf, vbCrLf)
 
         ' The sender is fixed, and an empty address is replaced by a fixed recipient.
-        Dim _Mail As New System.Net.Mail.MailMessage("noreply@test.org", If(String.IsNullOrEmpty(address), "test@test.org", address), Subject, Body)
+        Using _Mail As New System.Net.Mail.MailMessage("noreply@test.org", If(String.IsNullOrEmpty(address), "test@test.org", address), Subject, Body)
 
         If attachments IsNot Nothing Then
             For Each sAttachment As String In attachments
@@ -1665,13 +1682,15 @@ Partial Public Class ClsGlobal
         End If
         ' No host is set here, so SmtpClient takes its server from the application's
         ' configuration.
-        Dim smtpServer As New System.Net.Mail.SmtpClient
+        Using smtpServer As New System.Net.Mail.SmtpClient
 
         Try
             smtpServer.Send(_Mail)
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
+        End Using
+        End Using
     End Sub
     ''' <summary>
     ''' Turns the first space at or after each multiple of Margin into a CR, keeping the length.
@@ -1695,7 +1714,7 @@ Partial Public Class ClsGlobal
     ''' </summary>
     Public Shared Function Number(ByVal Count As Long, ByVal Text As String, Optional ByVal blnRemove As Boolean = False) As String
         Dim rslt As String
-        Dim reg As New System.Text.RegularExpressions.Regex("_\d{5}.*_")
+        Dim reg As New System.Text.RegularExpressions.Regex("^_\d{5}_")
         Dim m As System.Text.RegularExpressions.Match = reg.Match(Text)
         If m.Success Then
             If Not blnRemove Then
