@@ -215,7 +215,7 @@ Public Class clsGrafics
         Static iAspectRation As Double
         Static ratio_image As Double
 
-        Dim g As Graphics = Graphics.FromImage(Canvas)
+        Using g As Graphics = Graphics.FromImage(Canvas)
         Dim h, w As Integer  'Height of Thumb,Width of Thumb
         Dim Columns, Rows As Integer
         Dim actImg As Integer
@@ -391,6 +391,7 @@ Public Class clsGrafics
                 ClsGlobal.DoEvents(0)
             Next
         Next
+        End Using
     End Sub
 
     Public Shared Function hasPictureFiles(ByVal path As String) As Boolean
@@ -767,6 +768,7 @@ Public Class clsGrafics
 
             System.Diagnostics.Debug.Print("Time ForEdit Color Single " & CStr(Microsoft.VisualBasic.DateAndTime.Timer - dStart))
         End If
+        Return True
 
     End Function
     ''' <summary>
@@ -1067,21 +1069,21 @@ Public Class clsGrafics
             GreenCnt = 0
             Dim K As Integer
             For K = 255 To 1 Step -1
-                HistCorr.HighValueRed = 255
+                If RedCnt <= 3 Then HistCorr.HighValueRed = 255
                 If RedCnt <= 3 AndAlso Hist(CType(K, Byte)) > Threshhold Then
                     RedCnt += 1
                     If RedCnt > 3 Then HistCorr.HighValueRed = CType((K + 3), Byte)
                 Else
                     If RedCnt <= 3 Then RedCnt = 0
                 End If
-                HistCorr.HighValueGreen = 255
+                If GreenCnt <= 3 Then HistCorr.HighValueGreen = 255
                 If GreenCnt <= 3 AndAlso Hist.HistGreenNorm(CType(K, Byte)) > Threshhold Then
                     GreenCnt += 1
                     If GreenCnt > 3 Then HistCorr.HighValueGreen = CType((K + 3), Byte)
                 Else
                     If GreenCnt <= 3 Then GreenCnt = 0
                 End If
-                HistCorr.HighValueBlue = 255
+                If BlueCnt <= 3 Then HistCorr.HighValueBlue = 255
                 If BlueCnt <= 3 AndAlso Hist.HistBlueNorm(CType(K, Byte)) > Threshhold Then
                     BlueCnt += 1
                     If BlueCnt > 3 Then HistCorr.HighValueBlue = CType((K + 3), Byte)
@@ -1236,6 +1238,12 @@ Public Class clsGrafics
 
                             blnExitedwithError = True
                         End Try
+                        ' The image handed back must not depend on the temp file stream closed below.
+                        Dim loadedPic As Image = pic
+                        Dim picCopy As New Bitmap(loadedPic)
+                        clsExif.Copy(loadedPic, picCopy)
+                        pic = picCopy
+                        loadedPic.Dispose()
                         If blnExitedwithError = False Then
 
                             ClsGlobal.AddToUndo(Filename, backPath, ClsGlobal.GetLang("Change", "Ändern", "general"), clsUndo.EnumActionType.ImageSaved, Nothing, Nothing, Nothing, False, Nothing, "")
@@ -1380,6 +1388,7 @@ Public Class clsGrafics
         Dim graph As Graphics = Graphics.FromImage(clone)
 
         graph.DrawImage(img, 0, 0, NewWidth, NewHeight)
+        graph.Dispose()
 
         'copy properties...
         clsExif.Copy(img, clone)
@@ -1529,7 +1538,7 @@ Public Class clsGrafics
             ClsGlobal.gStatus = ClassName & ".GetImageRawThumb Start"
             Dim cmd As String
 
-            Dim myProcess As Process
+            Dim myProcess As Process = Nothing
             Dim RetryCount As Integer
 
             Dim ThumbIsValid As Boolean
@@ -1554,9 +1563,9 @@ Public Class clsGrafics
 
                         sTmpPath = ClsGlobal.getTmpFile(F, ".jpg", "", False)
                     Else
-                        ' Saved thumbs sit next to the RAW file and carry the shared ThumbSize in
-                        ' their name. A read-only folder falls back to a temp file.
-                        sTmpPath = IO.Path.Combine(IO.Path.GetDirectoryName(F), IO.Path.GetFileNameWithoutExtension(F) & "_Thumb" & ThumbSize & ".jpg")
+                        ' Saved thumbs sit next to the RAW file and carry the requested thumb size
+                        ' in their name. A read-only folder falls back to a temp file.
+                        sTmpPath = IO.Path.Combine(IO.Path.GetDirectoryName(F), IO.Path.GetFileNameWithoutExtension(F) & "_Thumb" & pThumbSize & ".jpg")
                         Dim di As New IO.DirectoryInfo(IO.Path.GetDirectoryName(sTmpPath))
                         If (di.Attributes And FileAttributes.ReadOnly) = FileAttributes.ReadOnly Then
                             sTmpPath = ClsGlobal.getTmpFile(F, ".jpg", "", False)
@@ -1588,6 +1597,7 @@ Public Class clsGrafics
                 cmd = cmd.Replace("$Thumb", """" & sTmpPath & """")
 
                 ClsGlobal.gStatus = ClassName & ".GetImageRawThumb Start " & clsGrafics.RawProgram & " cmd: " & cmd
+                If myProcess IsNot Nothing Then myProcess.Dispose()
                 myProcess = New Process
                 With myProcess.StartInfo
                     .FileName = clsGrafics.RawProgram
@@ -1605,8 +1615,11 @@ Public Class clsGrafics
                 Dim Outs As StreamReader = myProcess.StandardOutput
                 ' Both streams are read to the end before the wait, so the 15-second timeout
                 ' starts only after the converter has closed them.
-                Dim err As String = Errors.ReadToEnd()
+                ' Standard error is read on a pool thread while standard output is read here.
+                Dim readErr As Func(Of String) = AddressOf Errors.ReadToEnd
+                Dim errResult As IAsyncResult = readErr.BeginInvoke(Nothing, Nothing)
                 Dim output As String = Outs.ReadToEnd()
+                Dim err As String = readErr.EndInvoke(errResult)
                 If myProcess.WaitForExit(15000) Then
                     err &= Errors.ReadToEnd()
                     output &= Outs.ReadToEnd()
@@ -1651,6 +1664,7 @@ Public Class clsGrafics
                     Exit Do
                 End If
             Loop
+            If myProcess IsNot Nothing Then myProcess.Dispose()
             ClsGlobal.gStatus = ClassName & ".GetImageRawThumb Finished"
             Return tmp
         End Function
@@ -1718,6 +1732,7 @@ Public Class clsGrafics
         End If
         g.DrawImage(img, CInt((size - newwidth) / 2), CInt((size - newheight) / 2) _
             , newwidth, newheight)
+        g.Dispose()
         Return newimg
     End Function
 
@@ -1779,6 +1794,7 @@ Public Class clsGrafics
                     newimage = img.GetThumbnailImage(NewWidth, NewHeight, Nothing, Nothing)
                     g.DrawImage(newimage, CInt((Size - NewWidth) / 2), CInt((Size - NewHeight) / 2) _
                         , NewWidth, NewHeight)
+                    newimage.Dispose()
                     ret = outimg
                 Catch ex As Exception
                     ret = Nothing
@@ -1925,7 +1941,12 @@ Public Class clsGrafics
 
         Using stream As New IO.MemoryStream(byteArray.Length)
             stream.Write(byteArray, 0, byteArray.Length)
-            Return Image.FromStream(CType(stream, IO.Stream), UseEmbeddedColorProfile)
+            stream.Position = 0
+            Using loadedImg As Image = Image.FromStream(CType(stream, IO.Stream), UseEmbeddedColorProfile)
+                Dim imgCopy As New Bitmap(loadedImg)
+                clsExif.Copy(loadedImg, imgCopy)
+                Return imgCopy
+            End Using
         End Using
     End Function
 
@@ -1964,6 +1985,7 @@ Public Class clsGrafics
         NumberSqrt = CInt(Int(Math.Sqrt(Number) + 0.99))
 
         Number = CInt(NumberSqrt ^ 2)
+        ReDim PicThumbs(Number - 1)
         Dim pRND() As Integer = New Integer(Number) {}
         Dim RND As Integer
         ' Example: Size 96, 4 pictures and Border 4 give 96\2 - (2*8)\4 = 44 pixels per thumb.
@@ -2017,7 +2039,7 @@ Public Class clsGrafics
         Try
             For x2 As Integer = 0 To x
                 For y2 As Integer = 0 To X3
-                    actPic = (x2 * (Number \ 2)) + y2
+                    actPic = (x2 * NumberSqrt) + y2
 
                     If PicThumbs(actPic) IsNot Nothing AndAlso actPic < Number Then
                         g.DrawImage(PicThumbs(actPic), (x2 * PicThumbSize) + Border, (y2 * PicThumbSize) + Border, PicThumbSize, PicThumbSize)
