@@ -33,6 +33,7 @@ Public Class clsGrafics
     Private Shared sIsDrawing As New Semaphore(1, ClsGlobal.gmaxThreadCount + 2)
 
     Public Delegate Sub SetLVItemPropsCallBack(ByRef LVitem As ListViewItem, ByRef pImg As Image, ByRef Size As Size, ByVal length As Long, ByVal FileName As String, ByVal Number As Integer)
+    Private Delegate Sub SetLVItemPropsFullCallBack(ByRef LVitem As ListViewItem, ByRef pImg As Image, ByRef Size As Size, ByVal length As Long, ByVal FileName As String, ByVal Number As Integer, ByVal isFolder As Boolean, ByVal isFile As Boolean)
 
     ''' <summary>
     ''' Created on the first access and reused after that.
@@ -234,7 +235,10 @@ Public Class clsGrafics
             ImageList(ImageList.Length - 1) = images(x)
         Next
         ' If every entry is Nothing, nothing is drawn.
-        If ImageList Is Nothing Then Exit Sub
+        If ImageList Is Nothing Then
+            g.Dispose()
+            Exit Sub
+        End If
         ' Mod binds tighter than +, so the count is rounded up to an even number: 3 becomes 4,
         ' 5 becomes 6.
         Dim numimages As Integer = ImageList.Length + ImageList.Length Mod 2
@@ -426,6 +430,7 @@ Public Class clsGrafics
                 ClsGlobal.DoEvents(0)
             Next
         Next
+        g.Dispose()
     End Sub
     ''' <summary>
     ''' True as soon as one file directly in path has a listed picture extension. Subfolders are
@@ -529,8 +534,8 @@ Public Class clsGrafics
             Exit Sub
         End If
         If LVitem.ListView IsNot Nothing AndAlso LVitem.ListView.InvokeRequired Then
-            Dim MI As New SetLVItemPropsCallBack(AddressOf SetLVItemProps)
-            LVitem.ListView.Invoke(MI, New Object() {LVitem, pImg, Size, length, FileName, Number})
+            Dim MI As New SetLVItemPropsFullCallBack(AddressOf SetLVItemProps)
+            LVitem.ListView.Invoke(MI, New Object() {LVitem, pImg, Size, length, FileName, Number, isFolder, isFile})
             Exit Sub
         End If
 
@@ -588,8 +593,8 @@ Public Class clsGrafics
                     props.Size = pImg.Size
 
                     If LVitem.SubItems.Count > 5 Then
-                        LVitem.SubItems(5).Text = Size.Width & "X" & Size.Height
-                        LVitem.SubItems(5).Tag = Size
+                        LVitem.SubItems(5).Text = props.Size.Width & "X" & props.Size.Height
+                        LVitem.SubItems(5).Tag = props.Size
                     End If
                 End If
             Case Else
@@ -819,6 +824,7 @@ Public Class clsGrafics
             Next
             b.UnlockBits(bmd)
         End If
+        Return True
     End Function
     ''' <summary>
     ''' Applies out = 255 * (in / 255) ^ (1 / Value) to each channel. Values above 1 brighten
@@ -914,7 +920,7 @@ Public Class clsGrafics
                 If HCorr.LowValueRed <> 255 Then
                     FakRedLow = (-255) / ((HCorr.LowValueRed) - 255)
                 Else
-                    FakLow = 1
+                    FakRedLow = 1
                 End If
                 If HCorr.HighValueRed <> 0 Then
                     FakRedHigh = 255 / (HCorr.HighValueRed)
@@ -1242,12 +1248,12 @@ Public Class clsGrafics
                         ' folder under uFILE's file name. The restore below relies on uFILE
                         ' pointing to that folder.
                         My.Computer.FileSystem.RenameFile(Filename, IO.Path.GetFileName(uFILE))
+                        Dim picBytes() As Byte = IO.File.ReadAllBytes(SaveFile)
                         f = New FileStream(SaveFile, FileMode.Open)
 
-                        ' pic now comes from the temp file. Image.FromStream needs its stream
-                        ' open while the image is used, so f is closed only in the Finally,
-                        ' after the second Save.
-                        pic = Drawing.Image.FromStream(f)
+                        ' pic now comes from an in-memory copy of the temp file, so it stays
+                        ' usable after f is closed in the Finally and the temp file is deleted.
+                        pic = Drawing.Image.FromStream(New MemoryStream(picBytes))
 
                         myEncoderParameter = New EncoderParameter(myColorDepth, 15L)
                         myEncoderParameters.Param(0) = myEncoderParameter
@@ -1415,6 +1421,7 @@ Public Class clsGrafics
 
 
             g.DrawImage(img, 0, 0, width, height)
+            g.Dispose()
             clsExif.Copy(img, CType(b, Image))
             Return b
         End If
@@ -1473,7 +1480,9 @@ Public Class clsGrafics
             ' The source image is disposed when this method returns. Any load failure returns
             ' the DELETE resource image.
             Using i As Image = Image.FromFile(F)
-                Return GetThumb(size, i, blnTransParent)
+                Dim t As Image = GetThumb(size, i, blnTransParent)
+                If t Is i Then t = New Bitmap(i)
+                Return t
 
             End Using
         Catch ex As Exception
@@ -1545,6 +1554,7 @@ Public Class clsGrafics
 
         Private Const ClassName As String = "clsGetImgThumbRaw"
         Private disposedValue As Boolean = False        ' To detect redundant calls
+        Private Delegate Function ReadToEndCallBack() As String
 
         ''' <summary>
         ''' Returns the DELETE image if RawProgram is missing or the output is still absent
@@ -1577,7 +1587,7 @@ Public Class clsGrafics
                         tmpPath = ClsGlobal.getTmpFile(F, ".jpg", "", False)
                     Else
                         'GET JPGNAme
-                        tmpPath = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(F), System.IO.Path.GetFileNameWithoutExtension(F) & "_Thumb" & ThumbSize & ".jpg")
+                        tmpPath = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(F), System.IO.Path.GetFileNameWithoutExtension(F) & "_Thumb" & pThumbSize & ".jpg")
                         ' A read-only folder next to the RAW file falls back to a temp path.
                         Dim d As New System.IO.DirectoryInfo(System.IO.Path.GetDirectoryName(tmpPath))
                         If (d.Attributes And System.IO.FileAttributes.ReadOnly) = System.IO.FileAttributes.ReadOnly Then
@@ -1640,13 +1650,17 @@ Public Class clsGrafics
 
                 Dim se As System.IO.StreamReader = p.StandardError
                 Dim so As System.IO.StreamReader = p.StandardOutput
-                Dim Errors As String = se.ReadToEnd
-                Dim Out As String = so.ReadToEnd
+                Dim readErr As New ReadToEndCallBack(AddressOf se.ReadToEnd)
+                Dim readOut As New ReadToEndCallBack(AddressOf so.ReadToEnd)
+                Dim arErr As IAsyncResult = readErr.BeginInvoke(Nothing, Nothing)
+                Dim arOut As IAsyncResult = readOut.BeginInvoke(Nothing, Nothing)
+                Dim Errors As String = ""
+                Dim Out As String = ""
                 ' The converter gets 15 seconds before it is killed.
                 If p.WaitForExit(15000) Then
 
-                    Errors += se.ReadToEnd
-                    Out += so.ReadToEnd
+                    Errors += readErr.EndInvoke(arErr)
+                    Out += readOut.EndInvoke(arOut)
                     ClsGlobal.gStatus = "clsGetImgThumbRaw.GetImageRawThumb" & RawProgram _
                     & " completed: " & vbCrLf & Errors & vbCrLf & Out
                     Dim time As Long = Now.Ticks
@@ -1754,6 +1768,7 @@ Public Class clsGrafics
             height = img.Height * fakt
         End If
         g.DrawImage(img, CInt((size - width) / 2), CInt((size - height) / 2), width, height)
+        g.Dispose()
 
         Return b
 
@@ -1818,6 +1833,7 @@ Public Class clsGrafics
                 Try
                     Thumb = img.GetThumbnailImage(width, height, Nothing, IntPtr.Zero)
                     g.DrawImage(Thumb, CInt((Size - width) / 2), CInt((Size - height) / 2), width, height)
+                    Thumb.Dispose()
                     Return b
                 Catch ex As Exception
                     Thumb = Nothing
@@ -1977,10 +1993,11 @@ Public Class clsGrafics
     End Function
     Public Shared Function ImageFROMByte(ByVal byteArray As Byte()) As Drawing.Image
         Dim image__1 As Drawing.Image
-        Using ms As New MemoryStream(byteArray.Length)
-            ms.Write(byteArray, 0, byteArray.Length)
-            image__1 = Drawing.Image.FromStream(ms, UseEmbeddedColorProfile)
-        End Using
+        ' The stream stays open, because the image reads from it while it is used.
+        Dim ms As New MemoryStream(byteArray.Length)
+        ms.Write(byteArray, 0, byteArray.Length)
+        ms.Position = 0
+        image__1 = Drawing.Image.FromStream(ms, UseEmbeddedColorProfile)
         Return image__1
     End Function
 
@@ -2025,6 +2042,7 @@ Public Class clsGrafics
 
         ' Number is raised to fill the square: 5 becomes 9.
         Number = CInt(colRows ^ 2)
+        ReDim PicBackPic(Number - 1)
 
         Dim iFound(Number) As Integer
         ' Example: Size 256, colRows 3, Border 2 and Number 9 give 85 - 12 \ 9 = 84 pixels per
@@ -2074,7 +2092,7 @@ Public Class clsGrafics
         Using g As Graphics = Graphics.FromImage(BackImage)
             For x = 0 To col
                 For y As Integer = 0 To row
-                    Dim z As Integer = x * (Number \ 2) + y
+                    Dim z As Integer = x * colRows + y
                     If Not PicBackPic(z) Is Nothing AndAlso z < Number Then
                         g.DrawImage(PicBackPic(z), x * PicWidth + Border, y * PicWidth + Border, PicWidth, PicWidth)
                         ' Each thumbnail is disposed as soon as it is drawn.
