@@ -72,10 +72,13 @@ Public Class clsResize
             intHeight = size
         End If
 
-        ' Keeps the source pixel format. Graphics.FromImage throws for indexed formats.
-        bm = New Drawing.Bitmap(intWidth, intHeight, img.PixelFormat)
+        ' Keeps the source pixel format, except indexed formats, which Graphics.FromImage cannot draw on.
+        Dim fmt As Drawing.Imaging.PixelFormat = img.PixelFormat
+        If (fmt And Drawing.Imaging.PixelFormat.Indexed) <> 0 Then fmt = Drawing.Imaging.PixelFormat.Format32bppArgb
+        bm = New Drawing.Bitmap(intWidth, intHeight, fmt)
         gr = Drawing.Graphics.FromImage(bm)
         gr.DrawImage(img, 0, 0, intWidth, intHeight)
+        gr.Dispose()
 
         ' Carries the source metadata over to the scaled bitmap.
         clsExif.Copy(img, CType(bm, Drawing.Image))
