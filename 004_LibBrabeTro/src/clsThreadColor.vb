@@ -171,6 +171,8 @@ Public Class clsThreadColor
             Thread.Sleep(0)
         Loop
         b.UnlockBits(bmpData)
+        arEvts.Dispose()
+        Return True
     End Function
     Public ReadOnly Property colEditColor As Collection(Of clsEditColor)
         Get
