@@ -261,6 +261,7 @@ Public Class clsThreadEditHist
             Loop
             b.UnlockBits(bmpData)
         End If
+        arEvts.Dispose()
     End Sub
     Public ReadOnly Property colEditHist As Collection(Of clsEditHist)
         Get
