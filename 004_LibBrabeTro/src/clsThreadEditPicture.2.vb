@@ -128,6 +128,7 @@ Public Class clsThreadEditPicture
         Loop
 
         b.UnlockBits(SrcData)
+        Return True
     End Function
 
     Public ReadOnly Property colEdit() As Collections.ObjectModel.Collection(Of clsEditPictureBase)
