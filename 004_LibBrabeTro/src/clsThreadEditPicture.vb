@@ -143,6 +143,7 @@ Public Class clsThreadEditPicture
             System.Threading.Thread.Sleep(0)
         End While
         b.UnlockBits(LockPic)
+        Return True
 
     End Function
 End Class
