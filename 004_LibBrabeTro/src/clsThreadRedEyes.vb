@@ -177,7 +177,9 @@ Public Class clsThreadRedEyes
             If Me.Finished Then Exit Do
             Thread.Sleep(0)
         Loop
+        arEvts.Dispose()
         b.UnlockBits(bmpData)
+        Return True
     End Function
     Public ReadOnly Property colRedEyes As Collection(Of clsRemoveRedEyes)
         Get
