@@ -1,5 +1,6 @@
 Imports System.Threading
 Imports System.Drawing
+Imports System.Drawing.Imaging
 
 ''' <summary>
 ''' Holds one clsResize. Finished reads and writes that instance's flag.
@@ -75,10 +76,13 @@ Public Class clsResize
             IntHeight = size
             IntWidth = size * DblRelation
         End If
-        ' The new bitmap keeps the source pixel format.
-        NewBmp = New Bitmap(IntWidth, IntHeight, img.PixelFormat)
+        ' The new bitmap keeps the source pixel format, except that indexed formats become 32bpp ARGB.
+        Dim NewFormat As PixelFormat = img.PixelFormat
+        If (NewFormat And PixelFormat.Indexed) <> 0 Then NewFormat = PixelFormat.Format32bppArgb
+        NewBmp = New Bitmap(IntWidth, IntHeight, NewFormat)
         SmallerGr = Graphics.FromImage(NewBmp)
         SmallerGr.DrawImage(img, 0, 0, IntWidth, IntHeight)
+        SmallerGr.Dispose()
         Copy(img, NewBmp)
         Return NewBmp
 
