@@ -176,7 +176,9 @@ Public Class frmImportLang
             Dim x As XmlNode
             x = e.Node.Tag
             If x.NodeType = XmlNodeType.Text Then
-                If String.IsNullOrEmpty(e.Label) Then
+                If e.Label Is Nothing Then
+                    e.CancelEdit = True
+                ElseIf String.IsNullOrEmpty(e.Label) Then
                     If MsgBox(ClsGlobal.GetLang("NotEmptyReally", "Möchten Sie wirklich den Wert löschen?", Me), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                         Me._Changed = True
                         x.Value = e.Label
@@ -302,7 +304,11 @@ Public Class frmImportLang
                 End If
             Next xn1
             Me._Changed = True
-            Me.tslbl1.Text = ClsGlobal.GetLang("ImportSucceeded", "Import erfolgreich!", Me)
+            If ClsGlobal.LangYesNoAlw = dlgYesNoAlways.enumYesNoAlways.Cancel Then
+                Me.tslbl1.Text = ClsGlobal.GetLang("ImportCancelled", "Import abgebrochen!", Me)
+            Else
+                Me.tslbl1.Text = ClsGlobal.GetLang("ImportSucceeded", "Import erfolgreich!", Me)
+            End If
         End If
     End Sub
 
