@@ -35,11 +35,12 @@ Public Class frmImportWIA
         End If
         fbDlg.SelectedPath = IO.Path.Combine(txtPath.Text, txtFolder.Text)
         If fbDlg.ShowDialog = Windows.Forms.DialogResult.OK Then
-            ' When the pick contains the base path, the folder keeps the rest: "C:\Pics" and
-            ' "C:\Pics\Trip" give "\Trip". Otherwise the pick is split, "D:\Other\Trip" giving
+            ' When the pick lies in the base path, the folder keeps the rest: "C:\Pics" and
+            ' "C:\Pics\Trip" give "Trip". Otherwise the pick is split, "D:\Other\Trip" giving
             ' path "D:\Other" and folder "Trip".
-            If fbDlg.SelectedPath.IndexOf(Me.txtPath.Text) <> -1 Then
-                Me.txtFolder.Text = fbDlg.SelectedPath.Substring(Me.txtPath.Text.Length)
+            Dim basePath As String = Me.txtPath.Text.TrimEnd(IO.Path.DirectorySeparatorChar)
+            If String.Equals(fbDlg.SelectedPath, basePath, StringComparison.OrdinalIgnoreCase) OrElse fbDlg.SelectedPath.StartsWith(basePath & IO.Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase) Then
+                Me.txtFolder.Text = fbDlg.SelectedPath.Substring(basePath.Length).TrimStart(IO.Path.DirectorySeparatorChar)
             Else
                 Me.txtPath.Text = IO.Path.GetDirectoryName(fbDlg.SelectedPath)
                 Me.txtFolder.Text = IO.Path.GetFileName(fbDlg.SelectedPath)
