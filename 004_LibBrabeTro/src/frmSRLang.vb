@@ -158,7 +158,9 @@ Friend Class frmSRLang
 		End If
 
 		'suchergebnis löschen
-		tslbl1.Text = ""
+		If Not (chkRegEx.Checked AndAlso txtSearch.Text.Length > 0 AndAlso _RegEx Is Nothing) Then
+			tslbl1.Text = ""
+		End If
 		tspb1.Value = 0
 
 	End Sub
@@ -298,6 +300,26 @@ Friend Class frmSRLang
 			_inFind += 1
 		End If
 	End Sub
+
+	Private Function ReplaceWholeWords(ByVal text As String, ByVal search As String, ByVal repl As String, ByVal cmp As StringComparison) As String
+		If search.Length = 0 Then Return text
+		Dim sb As New System.Text.StringBuilder
+		Dim start As Integer = 0
+		Dim pos As Integer = text.IndexOf(search, cmp)
+		While pos > -1
+			Dim before As Boolean = pos = 0 OrElse " ,.;".IndexOf(text(pos - 1)) > -1
+			Dim after As Boolean = pos + search.Length = text.Length OrElse " ,.;".IndexOf(text(pos + search.Length)) > -1
+			If before AndAlso after Then
+				sb.Append(text, start, pos - start).Append(repl)
+				start = pos + search.Length
+				pos = text.IndexOf(search, start, cmp)
+			Else
+				pos = text.IndexOf(search, pos + 1, cmp)
+			End If
+		End While
+		sb.Append(text, start, text.Length - start)
+		Return sb.ToString
+	End Function
 
 	''' <summary>
 	''' A step of 1 moves forward, 0 re-shows the current hit and -1 moves back. Passing either end
@@ -448,9 +470,13 @@ Friend Class frmSRLang
 
 					tslbl1.Text = GetLang("Replacing", "Ersetzt ", Me) & " " & n.Text
 					If chkRegEx.Checked = False Then
-						' Replaces every occurrence in the node text, using Binary comparison for
-						' case-sensitive and Text otherwise.
-						n.Text = Replace(n.Text, txtSearch.Text, txtreplace.Text, Compare:=If(chkOptionCompare.Checked = True, CompareMethod.Binary, CompareMethod.Text))
+						' Replaces every occurrence in the node text (only whole words in whole-word
+						' mode), using Binary comparison for case-sensitive and Text otherwise.
+						If chkHoleWord.Checked Then
+							n.Text = ReplaceWholeWords(n.Text, txtSearch.Text, txtreplace.Text, If(chkOptionCompare.Checked = True, StringComparison.CurrentCulture, StringComparison.CurrentCultureIgnoreCase))
+						Else
+							n.Text = Replace(n.Text, txtSearch.Text, txtreplace.Text, Compare:=If(chkOptionCompare.Checked = True, CompareMethod.Binary, CompareMethod.Text))
+						End If
 						If xmlNode.NodeType = Xml.XmlNodeType.Text Then
 							xmlNode.Value = n.Text
 						Else
@@ -568,7 +594,7 @@ Friend Class frmSRLang
 		' The credits text is the first comment found among the top-level nodes after the first
 		' one. Without one the item has no tooltip.
 		xmlNode = xmlRegEx.ChildNodes(0).NextSibling
-		While xmlNode.NodeType <> Xml.XmlNodeType.Comment
+		While xmlNode IsNot Nothing AndAlso xmlNode.NodeType <> Xml.XmlNodeType.Comment
 			xmlNode = xmlNode.NextSibling
 			If xmlNode Is Nothing Then
 				Exit While
