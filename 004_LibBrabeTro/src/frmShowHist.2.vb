@@ -25,6 +25,7 @@ Public Class frmShowHist
         h = clsGrafics.GetHistogram(b)
         ClsGlobal.gStatus = "Hist Loaded Length: " & h.HistRed.Length
         _picOrig = b
+        If _PicBackup IsNot Nothing Then _PicBackup.Dispose()
         _PicBackup = New Bitmap(b)
         Me.Show()
         Me.Invalidate()
@@ -64,7 +65,7 @@ Public Class frmShowHist
                         NewValue = 0
                     End If
                     ' The low point may not pass the high point.
-                    If NewValue > hc.HighValue Then NewValue = hc.HighValue - 1
+                    If NewValue > hc.HighValue Then NewValue = Math.Max(CInt(hc.HighValue) - 1, 0)
                     hc.LowValue = CByte(NewValue)
                     Me.Invalidate()
                 Else
@@ -74,7 +75,7 @@ Public Class frmShowHist
                     ElseIf NewValue < 0 Then
                         NewValue = 0
                     End If
-                    If NewValue < hc.LowValue Then NewValue = hc.LowValue + 1
+                    If NewValue < hc.LowValue Then NewValue = Math.Min(CInt(hc.LowValue) + 1, 255)
                     hc.HighValue = CByte(NewValue)
                     Me.Invalidate()
                 End If
@@ -109,11 +110,11 @@ Public Class frmShowHist
         RRange = Me.ClientRectangle
         RHist = RRange.Width / 256.0
 
-        ' The red pen. The + 0.99 is to eliminate small gaps between zeros
-        rRed = New Pen(cRed, RHist + 0.99F)
-        rGreen = New Pen(cGreen, RHist + 0.99F)
-        rBlue = New Pen(cBlue, RHist + 0.99F)
-        rGray = New Pen(cGrey, RHist + 0.99F)
+        ' The red pen. One level wide in world units, so bars meet without gaps
+        rRed = New Pen(cRed, 1.0F)
+        rGreen = New Pen(cGreen, 1.0F)
+        rBlue = New Pen(cBlue, 1.0F)
+        rGray = New Pen(cGrey, 1.0F)
 
         rBg = New Pen(Color.Black, 3.0F)
 
@@ -144,11 +145,22 @@ Public Class frmShowHist
             g.DrawLine(rGray, CSng(i), 0.0F, CSng(i), CSng(-h.HistGrey(i)))
         Next
 
+        rRed.Dispose()
+        rGreen.Dispose()
+        rBlue.Dispose()
+        rGray.Dispose()
+        rBg.Dispose()
+
     End Sub
 
     Private Sub frmShowHist_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         ' Scaling depends on the client size, so redraw everything.
         Me.Invalidate()
+    End Sub
+
+    Private Sub frmShowHist_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+        If _PicBackup IsNot Nothing Then _PicBackup.Dispose()
+        _PicBackup = Nothing
     End Sub
 
 End Class
