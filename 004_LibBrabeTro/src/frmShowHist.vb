@@ -39,6 +39,7 @@ Public Class frmShowHist
         h = clsGrafics.GetHistogram(b)
         ClsGlobal.gStatus = "Hist Loaded Length: " & h.HistRed.Length
         _picOrig = b
+        If _PicBackup IsNot Nothing Then _PicBackup.Dispose()
         _PicBackup = New Bitmap(b)
         Me.Show()
         Me.Invalidate()
@@ -47,6 +48,14 @@ Public Class frmShowHist
 
         hc.LowValue = 0
         hc.HighValue = 255
+
+    End Sub
+    Private Sub frmShowHist_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+
+        If _PicBackup IsNot Nothing Then
+            _PicBackup.Dispose()
+            _PicBackup = Nothing
+        End If
 
     End Sub
     Private Sub frmShowHist_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseDown
@@ -83,7 +92,7 @@ Public Class frmShowHist
                     End If
                     ' Keeps LowValue below HighValue.
                     If newv > hc.HighValue Then
-                        newv = hc.HighValue - 1
+                        newv = Math.Max(hc.HighValue - 1, 0)
                     End If
                     hc.LowValue = CByte(newv)
                     Me.Invalidate()
@@ -96,7 +105,7 @@ Public Class frmShowHist
                     End If
                     ' Keeps HighValue above LowValue.
                     If newv < hc.LowValue Then
-                        newv = hc.LowValue + 1
+                        newv = Math.Min(hc.LowValue + 1, 255)
                     End If
                     hc.HighValue = CByte(newv)
                     Me.Invalidate()
@@ -161,6 +170,11 @@ Public Class frmShowHist
 
         Next iX
 
+        penHistRed.Dispose()
+        penHistGreen.Dispose()
+        penHistBlue.Dispose()
+        penHistGrey.Dispose()
+        penHC.Dispose()
 
     End Sub
     Private Sub frmShowHist_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize

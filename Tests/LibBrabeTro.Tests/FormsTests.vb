@@ -48,6 +48,17 @@ Public Class FormsTests
         Assert.Equal({"root0", "general1", "Change2", "Deutsch3", "Ändern4"}, depths)
     End Sub
 
+    <Fact> Public Sub ShowHist_HighLevelDraggedToZeroThenLowLevelRight()
+        Using f As New frmShowHist
+            f.ShowHist(Plain(20, 20, Color.Gray))
+            Dim w = f.ClientSize.Width, h = f.ClientSize.Height
+            Dim mouse = Sub(name As String, x As Integer, y As Integer) GetType(frmShowHist).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f, New MouseEventArgs(MouseButtons.Left, 1, x, y, 0)})
+            mouse("frmShowHist_MouseDown", w - 1, 1) : mouse("frmShowHist_MouseUp", -2 * w, 1)
+            mouse("frmShowHist_MouseDown", 0, h - 1) : mouse("frmShowHist_MouseUp", 2 * w, h - 1)
+            Assert.True(f.Visible)
+        End Using
+    End Sub
+
     <Fact> Public Sub Logon_EnablesOKOnlyWithNameAndPassword()
         Using f As New frmLogon, p As New frmProgress
             f.Show() : p.Show()
