@@ -133,6 +133,7 @@ Public Class UCPBox
         End Get
         Set(ByVal value As Single)
             ' Setting a scale leaves fit mode. Zoom is applied before Pbox is resized.
+            If _blnFit Then Me.AutoScroll = True
             _blnFit = False
 
             _Scale = value
