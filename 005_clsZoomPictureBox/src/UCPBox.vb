@@ -197,6 +197,11 @@ Partial Public Class UCPBox
                 Throw New System.ApplicationException("Unknown Image Format!")
         End Select
 
+        ' Formats without an installed encoder cannot be written in their own format.
+        If Array.Find(ImageCodecInfo.GetImageEncoders(), Function(c) c.FormatID = ImageFormat.Guid) Is Nothing Then
+            Throw New System.ApplicationException("Unknown Image Format!")
+        End If
+
         ' Only JPEG gets an encoder parameter. Every other format is written by the default
         ' encoder for that ImageFormat.
         If ImageFormat Is System.Drawing.Imaging.ImageFormat.Jpeg Then
