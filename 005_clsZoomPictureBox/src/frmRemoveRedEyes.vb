@@ -138,8 +138,9 @@ Public Class frmRemoveRedEyes
 	Private Sub btnUndo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUndo.Click
 		' Rebuilds from the untouched original, so every correction since opening is dropped.
 		_SourceBitmap = New Bitmap(_OriginalBitmap)
-		selImage = _selImageBack
+		selImage = New Bitmap(_selImageBack)
 		pBox.Image = _SourceBitmap
+		blnImageChanged = False
 		btnUndo.Enabled = False
 	End Sub
 
