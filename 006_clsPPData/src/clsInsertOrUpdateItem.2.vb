@@ -232,6 +232,7 @@ Public Class clsInsertOrUpdateItem
                                 End If
                             End If
                         End If
+                        If Not Img Is Nothing Then Img.Dispose() : Img = Nothing
                         'Remove old thumbs
                         If Not blnKeepThumbs AndAlso Not RemoveOldThumbs Then
                             ' AddPicture may already have requested new thumbnails. Otherwise they
@@ -334,13 +335,18 @@ Public Class clsInsertOrUpdateItem
                                             Thumb = DBPP.AddThumb(Result, imgThumb, Not CatOPicRowDeleted, Not CatOPicRowDeleted, blnThumbsFast, Dtrans)
                                             If blnThumbsFast Then
                                                 'AddSamllThumb
-                                                Thumb = DBPP.AddThumb(Result, GetThumbFastFromImg(32, imgThumb), True, Not CatOPicRowDeleted, blnThumbsFast, Dtrans)
+                                                Using imgSmall As Image = GetThumbFastFromImg(32, imgThumb)
+                                                    Thumb = DBPP.AddThumb(Result, imgSmall, True, Not CatOPicRowDeleted, blnThumbsFast, Dtrans)
+                                                End Using
                                             Else
                                                 'AddSamllThumb
-                                                Thumb = DBPP.AddThumb(Result, GetThumb(32, imgThumb), True, Not CatOPicRowDeleted, blnThumbsFast, Dtrans)
+                                                Using imgSmall As Image = GetThumb(32, imgThumb)
+                                                    Thumb = DBPP.AddThumb(Result, imgSmall, True, Not CatOPicRowDeleted, blnThumbsFast, Dtrans)
+                                                End Using
                                             End If
                                         Finally
-                                            If Not imgThumb Is Nothing Then imgThumb.Dispose() : imgThumb = Nothing
+                                            If Not imgThumb Is Nothing AndAlso imgThumb IsNot Img Then imgThumb.Dispose()
+                                            imgThumb = Nothing
                                         End Try
 
                                     End If
@@ -433,7 +439,7 @@ Public Class clsInsertOrUpdateItem
                                             If(Description = "", Exif.ImageDescription, Description),
                                             Name,
                                             FileInfo.LastWriteTime,
-                                            If(String.IsNullOrEmpty(Exif.DateTimeTaken), FileInfo.CreationTime, Exif.DateTimeTakenToDate(Exif.DateTimeTaken)),
+                                            If(String.IsNullOrEmpty(Exif.DateTimeTaken) OrElse Exif.DateTimeTakenToDate(Exif.DateTimeTaken) = Nothing, FileInfo.CreationTime, Exif.DateTimeTakenToDate(Exif.DateTimeTaken)),
                                             0, 0, FileInfo.Length,
                                             0, _
                                             blnUpdate, blnDontInsert, blnKeepPositionOnUpdate, blnKeepPicNameOnUpdate, _
@@ -443,7 +449,7 @@ Public Class clsInsertOrUpdateItem
                             If Not Result Is Nothing Then
 
                                 'Remove old thumbs
-                                If Not RemoveOldThumbs Then
+                                If Not blnKeepThumbs AndAlso Not RemoveOldThumbs Then
                                     Dim oldThumb As dsPP.ThumbsRow
                                     oldThumb = DBPP.GetThumbRow(Result, clsGrafics.ThumbSize)
                                     If oldThumb IsNot Nothing Then
@@ -468,6 +474,8 @@ Public Class clsInsertOrUpdateItem
                                     Thumb = DBPP.AddThumb(Result, imgLarge, Not CatOPicRowDeleted, Not CatOPicRowDeleted, blnThumbsFast, Dtrans)
                                     'AddSamllThumb
                                     Thumb = DBPP.AddThumb(Result, imgThumb32, True, Not CatOPicRowDeleted, blnThumbsFast, Dtrans)
+                                    If imgThumb32 IsNot Nothing AndAlso imgThumb32 IsNot imgThumb Then imgThumb32.Dispose()
+                                    If imgLarge IsNot Nothing AndAlso imgLarge IsNot imgThumb Then imgLarge.Dispose()
                                 End If
 
                                 'set listview item in picture Row
@@ -616,6 +624,7 @@ Public Class clsInsertOrUpdateItem
         End If
 
         g.DrawImage(img, (size - Width) \ 2, (size - Height) \ 2, Width, Height)
+        g.Dispose()
 
         Return imgThumb
     End Function
@@ -683,6 +692,7 @@ GetThumb:
                 imgFinishedThumb = imgThumb
             Finally
                 If Not g Is Nothing Then g.Dispose()
+                If Not imgFinished Is Nothing Then imgFinished.Dispose()
             End Try
         Catch ex As OutOfMemoryException
             imgFinishedThumb = imgThumb
