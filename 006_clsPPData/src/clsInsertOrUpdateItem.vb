@@ -98,7 +98,7 @@ Public Class clsInsertOrUpdateItem
                 End If
                 ' This is a substring search of the lowercased extension in the list, not an exact
                 ' match. Other files go to the raw branch or produce no row.
-                If ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm".IndexOf(Path.GetExtension(F).ToLower) <> -1 Then 'only pictures which are listet here are inserted
+                If Path.GetExtension(F) <> "" AndAlso ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm".IndexOf(Path.GetExtension(F).ToLower) <> -1 Then 'only pictures which are listet here are inserted
                     ' Fast path, taken only when the thumb mode matches the global setting and the
                     ' item is a plain list item with an image index above 1 and LVItemProps in its
                     ' Tag. Width, height and thumbnails come from the list view instead of
@@ -241,12 +241,16 @@ Public Class clsInsertOrUpdateItem
                                             ' cheap.
                                             Dim tn = DBPP.AddThumb(result, Thumb, Not NewPic, Not NewPic, blnThumbsFast, Dtrans)
                                             If blnThumbsFast Then
-                                                tn = DBPP.AddThumb(result, GetThumbFastFromImg(32, Thumb), True, Not NewPic, blnThumbsFast, Dtrans)
+                                                Using Thumb32 As System.Drawing.Image = GetThumbFastFromImg(32, Thumb)
+                                                    tn = DBPP.AddThumb(result, Thumb32, True, Not NewPic, blnThumbsFast, Dtrans)
+                                                End Using
                                             Else
-                                                tn = DBPP.AddThumb(result, GetThumb(32, Thumb), True, Not NewPic, blnThumbsFast, Dtrans)
+                                                Using Thumb32 As System.Drawing.Image = GetThumb(32, Thumb)
+                                                    tn = DBPP.AddThumb(result, Thumb32, True, Not NewPic, blnThumbsFast, Dtrans)
+                                                End Using
                                             End If
                                         Finally
-                                            If Thumb IsNot Nothing Then
+                                            If Thumb IsNot Nothing AndAlso Thumb IsNot scalImg Then
                                                 Thumb.Dispose()
                                                 Thumb = Nothing
                                             End If
@@ -305,7 +309,7 @@ Public Class clsInsertOrUpdateItem
                     ' A file outside the picture list is taken only when the view shows raw files
                     ' and its extension equals RawExtension. It is read through an extracted raw
                     ' thumbnail.
-                    If _lvData.ShowRaw AndAlso Path.GetExtension(F).ToLower = _lvData.RawExtension Then
+                    If _lvData IsNot Nothing AndAlso _lvData.ShowRaw AndAlso Path.GetExtension(F).ToLower = _lvData.RawExtension Then
                         Dim tmpPath As String = ""
                         ' b is disposed when the Using block ends, after all thumbs have been made
                         ' from it.
@@ -319,11 +323,11 @@ Public Class clsInsertOrUpdateItem
 
                             ' Raw pictures are stored with width and height 0. The length is the
                             ' raw file's size.
-                            result = DBPP.AddPicture(F, If(UserComment = "", Exif.UserComment, UserComment), If(Description = "", Exif.ImageDescription, Description), Name, fi.LastWriteTime, If(String.IsNullOrEmpty(Exif.DateTimeTaken), fi.CreationTime, clsExif.DateTimeTakenToDate(Exif.DateTimeTaken)), 0, 0, fi.Length, 0, blnUpdate, blnDontInsert, blnKeepPositionOnUpdate, blnKeepPicNameOnUpdate, RootDaten, CategoryOfPictureRow, Position, NewPic, NewThumb, Dtrans)
+                            result = DBPP.AddPicture(F, If(UserComment = "", Exif.UserComment, UserComment), If(Description = "", Exif.ImageDescription, Description), Name, fi.LastWriteTime, If(String.IsNullOrEmpty(Exif.DateTimeTaken) OrElse clsExif.DateTimeTakenToDate(Exif.DateTimeTaken) = Nothing, fi.CreationTime, clsExif.DateTimeTakenToDate(Exif.DateTimeTaken)), 0, 0, fi.Length, 0, blnUpdate, blnDontInsert, blnKeepPositionOnUpdate, blnKeepPicNameOnUpdate, RootDaten, CategoryOfPictureRow, Position, NewPic, NewThumb, Dtrans)
 
                             If Not result Is Nothing Then
 
-                                If Not NewThumb Then
+                                If Not blnKeepThumbs AndAlso Not NewThumb Then
                                     Dim thumb = DBPP.GetThumbRow(result, clsGrafics.ThumbSize)
                                     If thumb IsNot Nothing Then
                                         If thumb.ThumbsFast AndAlso Not blnThumbsFast Then NewThumb = True
@@ -332,19 +336,22 @@ Public Class clsInsertOrUpdateItem
                                     End If
                                 End If
                                 If NewThumb Then
-                                    Dim Thumb As Image
+                                    Dim Thumb As Image = Nothing
                                     If NewThumb Then
                                         If Not blnThumbsFast Then
                                             Thumb = GetThumb(clsGrafics.ThumbSize, b)
                                             Dim Thumb32 As Image = GetThumb(32, Thumb)
                                             Dim tn = DBPP.AddThumb(result, Thumb, Not NewPic, Not NewPic, blnThumbsFast, Dtrans)
                                             tn = DBPP.AddThumb(result, Thumb32, True, Not NewPic, blnThumbsFast, Dtrans)
+                                            If Thumb32 IsNot Nothing Then Thumb32.Dispose()
                                         Else
                                             Thumb = GetThumbFastFromImg(clsGrafics.ThumbSize, b)
                                             Dim Thumb32 As Image = GetThumbFastFromImg(32, Thumb)
                                             Dim tn = DBPP.AddThumb(result, Thumb, Not NewPic, Not NewPic, blnThumbsFast, Dtrans)
                                             tn = DBPP.AddThumb(result, Thumb32, True, Not NewPic, blnThumbsFast, Dtrans)
+                                            If Thumb32 IsNot Nothing Then Thumb32.Dispose()
                                         End If
+                                        If Thumb IsNot Nothing Then Thumb.Dispose()
                                     End If
                                 End If
                                 If LVItem IsNot Nothing AndAlso TypeOf LVItem Is clsPictureDataListview.DataLVItem Then
@@ -389,6 +396,7 @@ Public Class clsInsertOrUpdateItem
                     Dtrans = Nothing
                 End If
                 If ConWasOpen Then DBPP.ConPP.Close()
+                If scalImg IsNot Nothing Then scalImg.Dispose()
             End Try
         Else
             ' The file was not found. The row is still written, with empty dates and sizes of -1,
@@ -473,6 +481,7 @@ Public Class clsInsertOrUpdateItem
             yThumb = size
         End If
         g.DrawImage(img, CInt((size - xThumb) / 2), CInt((size - yThumb) / 2), xThumb, yThumb)
+        g.Dispose()
         Return Thumb
     End Function
     ''' <summary>
@@ -522,6 +531,7 @@ Public Class clsInsertOrUpdateItem
                     scaledImage = img.GetThumbnailImage(CInt(Size * faktor), Size, Callback, statea)
                 End If
                 g.DrawImage(scaledImage, CInt((Size - xThumb) / 2), CInt((Size - yThumb) / 2), xThumb, yThumb)
+                scaledImage.Dispose()
             End Using
             Return Thumb
 
