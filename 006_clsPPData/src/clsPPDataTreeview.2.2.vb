@@ -420,11 +420,12 @@ Partial Public Class clsPPDataTreeview
         Dim Node As TreeNode
         Dim ChildPCat As dsPP.ParentCategoriesRow
         For Each Node In FoundNodes
-            ' CInt(True) is -1 in VB, so the threshold is 1 normally and 2 when blnDelete is True.
+            ' CInt(True) is -1 in VB, so the threshold is 1 normally and 2 when blnDelete is True
+            ' for the category whose link is being removed.
             ' For example, a category with 2 parent links keeps the link icon after an add but
             ' falls back to the plain icon during a delete.
-            If Node.Parent.ImageKey.IndexOf("link") <> -1 OrElse DBPP.NumParents(PPCat.CategoriesRowByParentCatCat_Cat, Nothing) > 1 + CInt(blnDelete) * -1 Then
-                If Not PPCat.IsSlideShow Then
+            If Node.Parent.ImageKey.IndexOf("link") <> -1 OrElse DBPP.NumParents(PCat.CategoriesRowByParentCatCat_Cat, Nothing) > 1 + CInt(blnDelete AndAlso PCat.CategoriesRowByParentCatCat_Cat Is PPCat.CategoriesRowByParentCatCat_Cat) * -1 Then
+                If Not PCat.IsSlideShow Then
                     Node.ImageKey = "link"
                     Node.SelectedImageKey = "link_edit"
                 Else
@@ -432,7 +433,7 @@ Partial Public Class clsPPDataTreeview
                     Node.SelectedImageKey = "link_SlideShow_Sel"
                 End If
             Else
-                If Not PPCat.IsSlideShow Then
+                If Not PCat.IsSlideShow Then
                     Node.ImageKey = "Cat"
                     Node.SelectedImageKey = "Cat_Sel"
                 Else
