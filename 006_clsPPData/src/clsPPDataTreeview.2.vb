@@ -410,8 +410,8 @@ Partial Public Class clsPPDataTreeview
             If m < 20 Then
                 m += 1
                 SetPcatImages(PCatPar, PPCat, blnDelete)
+                m -= 1
             End If
-            m -= 1
         Next
     End Sub
     Public Sub RemoveNodesOfParentCategory(ByVal ParentCategoryRow As dsPP.ParentCategoriesRow, Optional ByVal blnCalledByParent As Boolean = False, Optional ByVal blnCalledByChild As Boolean = False)
