@@ -81,9 +81,10 @@ Partial Public Class clsPPDataTreeview
                         ' recursion below never ends.
                         If drCat.ID <> drParent.ID Then
                             Try
-                                ' If adding fails, an existing node with the same key is reused.
-                                ' The error is rethrown only when no such node exists.
-                                nNewNode = ParentNode.Nodes.Add("Node" & drParentCat.ID, drCat.Name)
+                                ' An existing node with the same key is reused, otherwise a new one is added.
+                                ' If adding fails, the error is rethrown only when no such node exists.
+                                nNewNode = ParentNode.Nodes("Node" & drParentCat.ID)
+                                If nNewNode Is Nothing Then nNewNode = ParentNode.Nodes.Add("Node" & drParentCat.ID, drCat.Name)
                             Catch ex As Exception
                                 Dim tn As TreeNode = ParentNode.Nodes("Node" & drParentCat.ID)
                                 If tn IsNot Nothing Then
