@@ -196,6 +196,8 @@ Partial Public Class clsPPDataTreeview
         ' again.
         If drPCat Is _SelPCat AndAlso (_lvData Is Nothing OrElse drPCat Is _lvData.ParentCategory) Then Exit Sub
 
+        Dim prevPCat As ParentCategoriesRow = _SelPCat
+        Dim prevNode As TreeNode = _SelNode
         _SelPCat = drPCat
         _SelNode = n
         Dim args As New ParentCategorySelectEventArgs(drPCat)
@@ -203,6 +205,8 @@ Partial Public Class clsPPDataTreeview
 
         ' A handler of ParentCategorySelected can veto the selection through Cancel.
         If args.Cancel Then
+            _SelPCat = prevPCat
+            _SelNode = prevNode
             e.Cancel = True
             Exit Sub
         End If
