@@ -146,7 +146,7 @@ Partial Public Class clsPPDataTreeview
                                         Dim PictureRow As dsPP.PicturesRow = LVItemDataLVItem.PictureRow
                                         ' A picture that already belongs to the destination
                                         ' category is not added again.
-                                        If m_dsParent.CategoriesRowByParentCatCat_Cat IsNot LVItemDataLVItem.CatOPicsRow.CategoriesRow Then
+                                        If LVItemDataLVItem.CatOPicsRow Is Nothing OrElse m_dsParent.CategoriesRowByParentCatCat_Cat IsNot LVItemDataLVItem.CatOPicsRow.CategoriesRow Then
                                             If CopyMove = ClsGlobal.enumCopyMove.Move Then
                                                 If LVItemDataLVItem.CatOPicsRow IsNot Nothing Then
                                                     If _lvData IsNot Nothing Then
@@ -160,7 +160,7 @@ Partial Public Class clsPPDataTreeview
                                             Dim Pos As Long
                                             ' Only slideshow categories use an order position;
                                             ' others always get 0.
-                                            If LVItemDataLVItem.ParentCategoriesRow.IsSlideShow = False Then
+                                            If m_dsParent.IsSlideShow = False Then
                                                 Pos = 0
                                             Else
                                                 ' z starts at 0. The first slideshow item asks the
@@ -226,6 +226,7 @@ Partial Public Class clsPPDataTreeview
                             ' RejectChanges undoes the in-memory rows so they match the
                             ' rolled-back database.
                             DBPP.RejectChanges()
+                            clsErrorHandling.HandleError(ex, "clsPPDataTreeview.clsTVDragDrop")
                         Finally
                             Me.Cursor = Cursors.Default
                             If blnTransActionCreated = True Then
@@ -303,10 +304,10 @@ Partial Public Class clsPPDataTreeview
                     End If
 
                     Try
+                        Me.Cursor = Cursors.WaitCursor
+                        Dtrans = DBPP.ConPP.BeginTransaction()
+                        blnTransActionCreated = True
                         For Each ftpProp As clsFTPWebDav.FTPProps In colftpProps
-                            Me.Cursor = Cursors.WaitCursor
-                            Dtrans = DBPP.ConPP.BeginTransaction()
-                            blnTransActionCreated = True
                             blnLoadSubCategories = True
                             blnInvertFolderName = True
                             If ClsGlobal.gBLNEsc = False Then
@@ -334,6 +335,7 @@ Partial Public Class clsPPDataTreeview
                         CopySuccessful = False
                         Dtrans.Rollback()
                         DBPP.RejectChanges()
+                        clsErrorHandling.HandleError(ex, "clsPPDataTreeview.InsertFTPWebDav")
                     Finally
                         Me.Cursor = Cursors.Default
                         If blnTransActionCreated = True Then
