@@ -30,10 +30,10 @@ Partial Public Class clsPPDataTreeview
         ' Path.GetFileName returns "" for a path ending in a separator, such as a drive root. The
         ' category name is used instead.
         If String.IsNullOrEmpty(SubName) Then SubName = cat.Name
-        Cursor = Cursors.WaitCursor
         If String.IsNullOrEmpty(F) Then
             Return
         End If
+        Cursor = Cursors.WaitCursor
         DBPP.blnDontUpdate = True
 
         ' The connection is closed in Finally only by the call that opened it.
@@ -393,7 +393,7 @@ Partial Public Class clsPPDataTreeview
                 gStatusProgressbar.Visible = True
             End If
             For Each fi As String In Arr
-                If Not clsGlobal.RegExBak.IsMatch(fi) OrElse clsGlobal.RegExThumb.IsMatch(fi) Then
+                If Not clsGlobal.RegExBak.IsMatch(fi) AndAlso Not clsGlobal.RegExThumb.IsMatch(fi) Then
                     If gStatusProgressbar IsNot Nothing Then gStatusProgressbar.Value += 1
                     SetStatusLabel(clsGlobal.GetLang("InsertingFiles", "Füge ein ", Me) & fi)
                     clsGlobal.gStatus = "clsPPDataTreeview.InsertFolder adding file: " & fi
