@@ -176,7 +176,7 @@ Partial Public Class clsPPDataTreeview
                                 End If
                                 NextPos = lngNextPos
                             End If
-                            If _lvData.MultiThread Then
+                            If _lvData IsNot Nothing AndAlso _lvData.MultiThread Then
                                 ' A new thread starts once fewer than gmaxThreadCount + 1 are
                                 ' active, so up to gmaxThreadCount + 1 run at once. With
                                 ' gmaxThreadCount = 4, that is 5 threads. DoEvents keeps the form
@@ -194,7 +194,7 @@ Partial Public Class clsPPDataTreeview
                         If gBLNEsc Then Exit For
 
                     Next
-                    If _lvData.MultiThread Then
+                    If _lvData IsNot Nothing AndAlso _lvData.MultiThread Then
                         Dim progTries As Integer
                         While clsThreadMngt.ActiveThreadCount > 0
                             Thread.Sleep(50)
@@ -346,7 +346,7 @@ UpdateFolderRet:
         Dim clsThreadMngt As clsThreadInsertOrUpdateItem = Nothing
         ' The thread manager exists only in multithread mode, and is used only under that same
         ' check.
-        If _lvData.MultiThread Then
+        If _lvData IsNot Nothing AndAlso _lvData.MultiThread Then
             clsThreadMngt = New clsThreadInsertOrUpdateItem
         End If
         If DBPP.ConPP.State = ConnectionState.Closed Then
@@ -419,7 +419,7 @@ UpdateFolderRet:
             End If
             Dim lngNextPos As Long
             For Each Picture As String In Pictures
-                If Not RegExBak.IsMatch(Picture) OrElse RegExThumb.IsMatch(Picture) Then
+                If Not RegExBak.IsMatch(Picture) AndAlso Not RegExThumb.IsMatch(Picture) Then
                     If gStatusProgressbar IsNot Nothing Then gStatusProgressbar.Value += 1
                     SetStatusLabel(GetLang("InsertingFiles", "Füge ein ", Me) & Picture)
                     gStatus = "clsPPDataTreeview.InsertFolder adding file: " & Picture
@@ -439,7 +439,7 @@ UpdateFolderRet:
                         End If
                         NextPos = lngNextPos
                     End If
-                    If _lvData.MultiThread Then
+                    If _lvData IsNot Nothing AndAlso _lvData.MultiThread Then
                         While clsThreadMngt.ActiveThreadCount >= gmaxThreadCount + 1
                             Thread.Sleep(100)
                             DoEvents(0)
@@ -452,7 +452,7 @@ UpdateFolderRet:
                 End If
                 If gBLNEsc Then Exit For
             Next
-            If _lvData.MultiThread Then
+            If _lvData IsNot Nothing AndAlso _lvData.MultiThread Then
                 Dim progTries As Integer
                 While clsThreadMngt.ActiveThreadCount > 0
                     Thread.Sleep(50)
