@@ -161,7 +161,7 @@ Partial Public Class clsPPDataTreeview
           End If
           ' The key user@uri is what the list view items are looked up by.
           strFullPath = String.Concat(ftpProps.Credentials.UserName, "@", FTPProps2.FullUri.ToString)
-          If Not RegExBak.IsMatch(strFullPath) OrElse RegExThumb.IsMatch(strFullPath) Then
+          If Not (RegExBak.IsMatch(strFullPath) OrElse RegExThumb.IsMatch(strFullPath)) Then
             If gStatusProgressbar IsNot Nothing Then gStatusProgressbar.Value += 1
             SetStatusLabel(GetLang("InsertingFiles", "Füge ein ", Me) & strFullPath)
             gStatus = "clsPPDataTreeview.InsertFolder adding file: " & strFullPath
@@ -208,6 +208,7 @@ Partial Public Class clsPPDataTreeview
           ' prompt and recurse are ByRef and may be updated by the dialog. If the user unchecks
           ' chkPrompt, the subfolders are imported without being asked again.
           InsertFolder(FTPPropsFolder, ParentCat, recurse, prompt, blnCreateNewCategory, IsSlideShow, Comment, Description, blnThumbsFast, DTrans)
+          DBPP.blnDontUpdate = True
         End If
         ' Esc stops the loop after the current entry. Rows added so far are still passed to
         ' UpdateAll and committed.
