@@ -158,8 +158,8 @@ Partial Public Class clsPPDataTreeview
                     End If
                     strFile = ftpFileInfo.FullUri.ToString
 
-                    If Not RegExBak.IsMatch(strFile) OrElse RegExThumb.IsMatch(strFile) Then
-                        If Not gStatusProgressbar Is Nothing Then gStatusProgressbar.Value += 1
+                    If Not (RegExBak.IsMatch(strFile) OrElse RegExThumb.IsMatch(strFile)) Then
+                        If Not gStatusProgressbar Is Nothing AndAlso gStatusProgressbar.Value < gStatusProgressbar.Maximum Then gStatusProgressbar.Value += 1
                         SetStatusLabel(GetLang("InsertingFiles", "Füge ein ", Me) & strFile)
                         gStatus = "clsPPDataTreeview.InsertFolder adding file: " & strFile
 
@@ -197,7 +197,7 @@ Partial Public Class clsPPDataTreeview
                         End If
                     End If
 
-                Else
+                ElseIf recurse Then
                     Dim ftpInfo As New clsFTPWebDav.FTPProps(ftpProps.FullUri, "", mystrFileArray.Name,
                         ftpProps.Credentials, ftpProps.Passive, ftpProps.ReadOnly, mystrFileArray)
                     InsertFolder(ftpInfo, ParentCat, recurse, prompt, blnCreateNewCategory,
@@ -262,6 +262,9 @@ Partial Public Class clsPPDataTreeview
         Catch ex As Exception
             If blnDoCommit Then
                 DTrans.Rollback()
+                DTrans.Dispose()
+                DTrans = Nothing
+                blnDoCommit = False
             End If
             ' Callers receive an ApplicationException that wraps the original error.
             Throw New ApplicationException("Error in clsPPDataTreeview.InsertFolder", ex)
