@@ -268,7 +268,7 @@ Partial Public Class clsPPDataTreeview
                 ' The question is asked only if a folder was already set. Yes replaces that folder
                 ' throughout the database and reloads the category, leaving this row's own Folder
                 ' assignment below unexecuted.
-                If Not String.IsNullOrEmpty(SelNodeProps.ParentCategoryRow.Folder) Then
+                If Not SelNodeProps.ParentCategoryRow.IsFolderNull AndAlso Not String.IsNullOrEmpty(SelNodeProps.ParentCategoryRow.Folder) Then
                     If MessageBox.Show(GetLang("ChangeFolderInDatabase", "Soll der Ordner in der gesamten Datenbank geändert werden?", Me), _
                     "Folder", _
                     MessageBoxButtons.YesNo, MessageBoxIcon.Question) _
