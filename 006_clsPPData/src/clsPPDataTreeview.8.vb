@@ -255,7 +255,7 @@ Partial Public Class clsPPDataTreeview
                         End If
                     End If
                     'Assure that it isn't tried to add same parent twice with same parent
-                    If DBPP.HasSameParents(newprops.CategoryRow, nodeprops.CategoryRow) Then
+                    If Not newprops Is Nothing AndAlso DBPP.HasSameParents(newprops.CategoryRow, nodeprops.CategoryRow) Then
 
                         MessageBox.Show( _
                             GetLang("CatMayNotBeAddedToItself", _
@@ -265,7 +265,7 @@ Partial Public Class clsPPDataTreeview
                     If Not newprops Is Nothing Then
                         ' Links the source category under the target, carrying over the source's
                         ' folder and its add/remove-on-check settings.
-                        Dim rowCat = DBPP.AddCategory(newprops.CategoryRow, nodeprops.CategoryRow, newprops.ParentCategoryRow.Folder, newprops.ParentCategoryRow.AddFilesOnCheck, newprops.ParentCategoryRow.RemoveFilesOnCheck, Nothing)
+                        Dim rowCat = DBPP.AddCategory(newprops.CategoryRow, nodeprops.CategoryRow, If(newprops.ParentCategoryRow.IsFolderNull, Nothing, newprops.ParentCategoryRow.Folder), newprops.ParentCategoryRow.AddFilesOnCheck, newprops.ParentCategoryRow.RemoveFilesOnCheck, Nothing)
                         If Not rowCat Is Nothing Then
                             ' For a cut, the old node, its tree nodes and its parent-category row
                             ' are removed only after the new link exists. That way the category is
@@ -440,7 +440,7 @@ Partial Public Class clsPPDataTreeview
             Dim rNodeProps As DataNodeProps = DirectCast(_SelNode.Tag, DataNodeProps)
             strProps = ""
             strProps = strProps & GetLang("ParentCategory", "Übergeordnete Kategorie: ", Me) & rNodeProps.CategoryRowParent.Name & vbCrLf
-            strProps = strProps & GetLang("ParentCategoryFolder", "Ordner: ", Me) & rNodeProps.ParentCategoryRow.Folder & vbCrLf
+            strProps = strProps & GetLang("ParentCategoryFolder", "Ordner: ", Me) & If(rNodeProps.ParentCategoryRow.IsFolderNull, "", rNodeProps.ParentCategoryRow.Folder) & vbCrLf
             strProps = strProps & GetLang("Category", "Kategorie: ", Me) & rNodeProps.CategoryRow.Name & vbCrLf
             MsgBox(strProps, MsgBoxStyle.Information, "Properties")
         End If
