@@ -250,7 +250,7 @@ Partial Public Class clsPPDataTreeview
                             DataSource = gcopiedNode.Tag
                         End If
                     End If
-                    If DBPP.HasSameParents(DataSource.CategoryRow, rowNode.CategoryRow) Then
+                    If Not DataSource Is Nothing AndAlso DBPP.HasSameParents(DataSource.CategoryRow, rowNode.CategoryRow) Then
                         MessageBox.Show(GetLang("CatMayNotBeAddedToItself", "Eine Kategorie darf nicht zu sich selber hinzugefügt werden!", Me), "", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                         Exit Sub
                     End If
