@@ -125,8 +125,10 @@ Partial Public Class clsPPDataTreeview
                             e.Effect = DragDropEffects.None
                     End Select
                 Catch ex As dsPP.CategoryMayNotBeAddedToItselfException
+                    e.Effect = DragDropEffects.None
                     MessageBox.Show(GetLang("CategoryMayNotBeAddedToItself", "Eine Kategorie kann nicht zu sich selbst hinzugefügt werden!", Me), ex.Message, MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Catch ex As Exception
+                    e.Effect = DragDropEffects.None
                     HandleError(ex, "clsPPDataTreeview.clsTVDragDrop")
 
                 End Try
@@ -187,7 +189,7 @@ Partial Public Class clsPPDataTreeview
                                             PicRow = it.PictureRow
                                             ' A picture dropped onto the category it already
                                             ' belongs to is skipped, so it is not added twice.
-                                            If SelPCat.CategoriesRowByParentCatCat_Cat IsNot it.CatOPicsRow.CategoriesRow Then
+                                            If it.CatOPicsRow Is Nothing OrElse SelPCat.CategoriesRowByParentCatCat_Cat IsNot it.CatOPicsRow.CategoriesRow Then
                                                 If CopyMove = clsGlobal.enumCopyMove.Move AndAlso it.CatOPicsRow IsNot Nothing Then
                                                     If _lvData IsNot Nothing Then
                                                         ' The source row is removed inside the same
@@ -198,7 +200,7 @@ Partial Public Class clsPPDataTreeview
                                                 Dim NewPos As Long
                                                 ' Only slide-show categories keep an order, so every
                                                 ' other category stores position 0.
-                                                If it.ParentCategoriesRow.IsSlideShow = False Then
+                                                If SelPCat.IsSlideShow = False Then
                                                     NewPos = 0
                                                 Else
                                                     ' Zero means no position has been fetched yet. Only
@@ -335,10 +337,10 @@ Partial Public Class clsPPDataTreeview
                         ConnectionOpened = True
                     End If
                     Try
+                        Me.Cursor = Cursors.WaitCursor
+                        Dtrans = Me.DBPP.ConPP.BeginTransaction()
+                        blnTransActionCreated = True
                         For Each ftp As FTPProps In colftpProps
-                            Me.Cursor = Cursors.WaitCursor
-                            Dtrans = Me.DBPP.ConPP.BeginTransaction()
-                            blnTransActionCreated = True
                             Dim blnDoUPdate As Boolean = True
                             Dim blnMove As Boolean = True
                             If gBLNEsc = False Then
