@@ -293,7 +293,7 @@ BeenderOnScrollFinished:
             Exit Sub
         End If
         _SelLVItem = Items(e.Item)
-        If _SelLVItem IsNot Nothing AndAlso TypeOf _SelLVItem Is DataLVItem Then
+        If _SelLVItem IsNot Nothing AndAlso TypeOf _SelLVItem Is clsPictureFTPListview.FTPLVItem Then
             FTPItem = CType(_SelLVItem, clsPictureFTPListview.FTPLVItem)
             ' The rename works on a copy of the FTP props; the item's own props are kept for
             ' the undo entry.
@@ -305,6 +305,18 @@ BeenderOnScrollFinished:
             Catch Ex As Exception
                 ' A failed rename cancels the edit, so the shown name still matches the file.
                 e.CancelEdit = True
+                HandleError(Ex, "clsPictureDataListview.ucPictureListview_AfterLabelEdit")
+            End Try
+        ElseIf _SelLVItem IsNot Nothing AndAlso TypeOf _SelLVItem Is DataLVItem Then
+            ' A picture of a category is renamed in the catalogue, not on disk.
+            Dim DLVItem As DataLVItem = CType(_SelLVItem, DataLVItem)
+            Dim formerName As String = DLVItem.PictureRow.Name
+            DLVItem.PictureRow.Name = strLabel
+            Try
+                UpdateDataLVItem(DLVItem, True)
+            Catch Ex As Exception
+                e.CancelEdit = True
+                DLVItem.PictureRow.Name = formerName
                 HandleError(Ex, "clsPictureDataListview.ucPictureListview_AfterLabelEdit")
             End Try
         Else
@@ -356,6 +368,7 @@ BeenderOnScrollFinished:
                     HandleError(Ex, "clsPictureDataListview.DrawLVItem")
                     Exit Sub
                 Finally
+                    Me.Cursor = Cursors.Default
                     clsGrafics.DECIsDrawing()
                 End Try
             End If
@@ -570,6 +583,7 @@ BeenderOnScrollFinished:
         Dim blnUpdate As Boolean
         For Each chkItem As clsCol.CheckedItem In colUnsavedItems
             Dim LVItem As ListViewItem
+            blnUpdate = False
             If blnESC Then Exit For
             If gBLNEsc Then Exit Sub
             LVItem = chkItem.lvItem
@@ -661,6 +675,7 @@ BeenderOnScrollFinished:
         Dim blnUpdate As Boolean
         For Each chkItem As clsCol.CheckedItem In ColChecked
             Dim LVItem As ListViewItem
+            blnUpdate = False
             If blnESC Then Exit For
             If gBLNEsc Then Exit Sub
             LVItem = chkItem.lvItem
@@ -1261,7 +1276,9 @@ BeenderOnScrollFinished:
                 If DragOverLVItem Is Nothing AndAlso ptDragOver <> _PtDragOver Then
                     'Paint between 2 LVItems if none exists at this point
                     _PtDragOver = ptDragOver
-                    PaintBetween(ptDragOver, New PaintEventArgs(CType(Me, Control).CreateGraphics, CType(Me, Control).Bounds))
+                    Using g As Graphics = CType(Me, Control).CreateGraphics
+                        PaintBetween(ptDragOver, New PaintEventArgs(g, CType(Me, Control).Bounds))
+                    End Using
                 End If
 
                 ' Highlight and auto-scroll are updated only when the item under the pointer
@@ -1349,8 +1366,10 @@ BeenderOnScrollFinished:
         End If
         ' A selection with no DataLVItem leaves clipboard and lists unchanged.
         If ColCopy.Count > 0 Then
-            Clipboard.SetFileDropList(fileList)
-            Clipboard.SetDataObject(ColCopy)
+            Dim dataObj As New DataObject()
+            dataObj.SetFileDropList(fileList)
+            dataObj.SetData(GetType(clsColDataLVItems), ColCopy)
+            Clipboard.SetDataObject(dataObj)
             ' Kept for CMnuPaste_Click in case the clipboard gives the collection back as
             ' Nothing or not at all.
             _colCopy = ColCopy
@@ -1440,7 +1459,7 @@ BeenderOnScrollFinished:
                         ' before it is linked.
                         If LVItem.PictureRow.RowState = DataRowState.Detached Then
                             LVItem.PictureRow = DP.FilldsPPTBYPictureID(LVItem.PictureID, False, Nothing)
-                            If LVItem.CatOPicsRow.RowState = DataRowState.Detached Then
+                            If LVItem.CatOPicsRow Is Nothing OrElse LVItem.CatOPicsRow.RowState = DataRowState.Detached Then
                                 LVItem.CatOPicsRow = DP.CategoriesOfPictures.FindByID(LVItem.CatOPicsID)
                             End If
                         End If
@@ -1540,7 +1559,7 @@ BeenderOnScrollFinished:
                                         DataItems.Remove(CType(DLVItem, ListViewItem))
                                     End If
                                     Dim Pos As Long
-                                    If Not DLVItem.ParentCategoriesRow.IsSlideShow Then
+                                    If Not _ParentCategory.IsSlideShow Then
                                         Pos = 0
                                     Else
                                         If LNewPos = 0 Then
@@ -1595,6 +1614,7 @@ BeenderOnScrollFinished:
                     ' RejectChanges undoes the dataset edits that the rollback removed from
                     ' the database.
                     DP.RejectChanges()
+                    HandleError(Ex, "clsPictureDataListview.CMnuPaste_Click")
                 Finally
                     If Not DTrans Is Nothing Then
                         DTrans.Dispose()
@@ -2254,6 +2274,8 @@ BeenderOnScrollFinished:
         myBottom = iBottom
         itmLeft = itm
         itmLastRight = itmRight
+        pen.Dispose()
+        erasePen.Dispose()
         af = False
     End Sub
 #End Region
@@ -2385,7 +2407,7 @@ BeenderOnScrollFinished:
                         DLVItem.UpdateFromPictureRow()
                         ' A changed Position needs a re-sort so that the slideshow order on
                         ' screen follows it.
-                        If lngPos <> DLVItem.CatOPicsRow.Position Then
+                        If lngPos <> If(DLVItem.CatOPicsRow.IsPositionNull, 0, DLVItem.CatOPicsRow.Position) Then
                             Sort(LastSortColumn, True)
                         End If
                     End Using
