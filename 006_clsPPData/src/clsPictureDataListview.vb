@@ -303,6 +303,7 @@ Public Class clsPictureDataListview
 
             Catch ex As Exception
                 e.CancelEdit = True
+                dLVItem.PictureRow.Name = formerName
                 LibBrabeTro.clsErrorHandling.HandleError(ex, "clsPictureDataListview.ucPictureListview_AfterLabelEdit")
             End Try
         Else
@@ -458,6 +459,7 @@ Public Class clsPictureDataListview
                 If ThumbLarge Is Nothing AndAlso ThumbLargest IsNot Nothing Then 'keins gefunden
                     BigImage = LibBrabeTro.clsGrafics.ImageFROMByte(ThumbLargest.Thumb)
                     ThumbLarge = LibBrabeTro.clsGrafics.GetThumb(ThumbSize, BigImage, False)
+                    If BigImage IsNot Nothing AndAlso BigImage IsNot ThumbLarge Then BigImage.Dispose()
                     _DataTreeview.DBPP.AddThumb(drPics, ThumbLarge, True, True, ThumbLargest.ThumbsFast, DTrans)
                 End If
                 If ThumbLarge Is Nothing Then
@@ -980,7 +982,7 @@ Public Class clsPictureDataListview
                 If Not myCache.Contains(LVItem) Then myCache.Add(LVItem)
             End If
             LVItem.BackColor = Color.Cyan
-            StatusProgressbar.Value += 1
+            If Not StatusProgressbar Is Nothing Then StatusProgressbar.Value += 1
         Next
     End Sub
     ''' <summary>
@@ -1056,7 +1058,7 @@ Public Class clsPictureDataListview
                 LVItem.BackColor = Color.Violet
             End If
 
-            StatusProgressbar.Value += 1
+            If Not StatusProgressbar Is Nothing Then StatusProgressbar.Value += 1
         Next
     End Sub
 
@@ -1175,7 +1177,9 @@ Public Class clsPictureDataListview
             If itemover Is Nothing Then
                 If clientPoint <> _PtDragOver Then
                     _PtDragOver = clientPoint
-                    PaintBetween(clientPoint, New PaintEventArgs(CreateGraphics, Bounds))
+                    Using g As Graphics = CreateGraphics()
+                        PaintBetween(clientPoint, New PaintEventArgs(g, Bounds))
+                    End Using
                 End If
             End If
 
@@ -1330,6 +1334,8 @@ Public Class clsPictureDataListview
 
         OldListviewItem1Between = item1
         OldListviewItem2Between = item2
+        pen1.Dispose()
+        pen2.Dispose()
         InPaint = False
     End Sub
 
@@ -1545,14 +1551,14 @@ Public Class clsPictureDataListview
                                     ' A file that is already listed under this same category is
                                     ' left as it is. A file listed from another category is linked
                                     ' here, and on a cut it is also taken out of DataItems. On
-                                    ' this path the slideshow decision follows the source item's
-                                    ' own parent category, not _ParentCategory.
+                                    ' this path the slideshow decision follows _ParentCategory,
+                                    ' the category being pasted into.
                                     If _ParentCategory.CategoriesRowByParentCatCat_Cat IsNot dLVItem.CatOPicsRow.CategoriesRow Then
                                         'Move
                                         If blnCut AndAlso Not dLVItem.CatOPicsRow Is Nothing Then [DataItems].Remove(dLVItem)
 
                                         'funktioniert für Slideshow und Unslideshow
-                                        If Not dLVItem.ParentCategoriesRow.IsSlideShow Then
+                                        If Not _ParentCategory.IsSlideShow Then
                                             InsertPosition = 0
                                         Else
                                             If Position = 0 Then Position = ds.getNextPositionOfCat(_ParentCategory.CategoriesRowByParentCatCat_Cat.ID, Dtrans) Else Position += 1
@@ -1602,6 +1608,7 @@ Public Class clsPictureDataListview
                         differentObjects = False
                         Dtrans.Rollback()
                         ds.RejectChanges()
+                        LibBrabeTro.clsErrorHandling.HandleError(ex, ClassName & ".CMnuPaste_Click")
                     Finally
                         If Not Dtrans Is Nothing Then
                             Dtrans.Dispose()
