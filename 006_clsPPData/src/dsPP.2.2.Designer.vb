@@ -41,6 +41,7 @@ Partial Public Class dsPP
                     MsgBox(GetLang("DBConcurrenceException", "DBConcurrencyException Row ", "general") & ex2.Row.ToString & " RowCount " & ex2.RowCount & " Row Error: " & ex2.Row.RowError.ToString & " Message: " & ex2.Message & " Content: " & errorString)
                 Catch ex As Exception
                     HandleError(ex, "cldDBRep.SaveChanges ")
+                    Result = MsgBoxResult.Cancel
                 End Try
             ElseIf AcceptIfNot Then
                 'Testing only -> accept changes
@@ -64,6 +65,7 @@ Partial Public Class dsPP
         Catch ex As Exception
             Throw New ApplicationException("dsPP.ExecuteCommand Error!", ex)
         Finally
+            If sqlCmd IsNot Nothing Then sqlCmd.Dispose()
             If CloseConPP Then ConPP.Close()
             sqlCmd = Nothing
         End Try
@@ -83,6 +85,7 @@ Partial Public Class dsPP
         Catch ex As Exception
             Throw New ApplicationException("dsPP.ExecuteScalarInt Error!", ex)
         Finally
+            If sqlCmd IsNot Nothing Then sqlCmd.Dispose()
             If CloseConPP Then ConPP.Close()
             sqlCmd = Nothing
         End Try
@@ -107,7 +110,7 @@ Partial Public Class dsPP
             dap.Fill(Rdt)
             Return Rdt
         Catch ex As Exception
-            Throw New ApplicationException("dsPP.GetTable: " & ex.Message, ex.InnerException)
+            Throw New ApplicationException("dsPP.GetTable: " & ex.Message, ex)
         Finally
             If CloseConPP Then ConPP.Close()
         End Try
@@ -116,9 +119,9 @@ Partial Public Class dsPP
     Public Function GetReader(ByVal qry As String, Optional ByVal CommandBehavior As CommandBehavior = CommandBehavior.CloseConnection, Optional ByRef dTrans As SQLite.SQLiteTransaction = Nothing) As SQLite.SQLiteDataReader
         Dim dcmd As SQLite.SQLiteCommand
         Dim dr As SQLite.SQLiteDataReader
+        Dim CloseConPP As Boolean
         Try
             ' An open data reader will have an open connection until it is closed. Always close the reader!
-            Dim CloseConPP As Boolean
             If ConPP.State = ConnectionState.Closed Then
                 ConPP.Open()
                 CloseConPP = True
@@ -129,6 +132,7 @@ Partial Public Class dsPP
             dr = dcmd.ExecuteReader(CommandBehavior)
             Return dr
         Catch ex As Exception
+            If CloseConPP Then ConPP.Close()
             Throw New ApplicationException("dsPP.GetReader: " & ex.Message, ex.InnerException)
         Finally
             dcmd = Nothing
@@ -173,8 +177,11 @@ Partial Public Class dsPP
                 Dim WasDontUpdate As Boolean
                 WasDontUpdate = blnDontUpdate
                 blnDontUpdate = False
-                Me.UpdateAll()
-                blnDontUpdate = WasDontUpdate
+                Try
+                    Me.UpdateAll()
+                Finally
+                    blnDontUpdate = WasDontUpdate
+                End Try
             End If
 
             Dim sqlstring As String
@@ -199,14 +206,10 @@ Partial Public Class dsPP
     End Function
     
     Friend Function getNextMaxCatOPicsID(Optional ByRef dTrans As SQLite.SQLiteTransaction = Nothing) As Integer
-        Dim disableCatOPicsID As Boolean
-        While disableCatOPicsID
-            Threading.Thread.Sleep(10)
-        End While
-        disableCatOPicsID = True
+        Static catOPicsLock As New Object
+        SyncLock catOPicsLock
         If _CatOPicsID >= 0 Then
             _CatOPicsID += 1
-            disableCatOPicsID = False
             Return _CatOPicsID
         End If
         Static sqlCmd As SQLite.SQLiteCommand
@@ -230,6 +233,7 @@ Partial Public Class dsPP
             If CloseConPP Then ConPP.Close()
             sqlCmd = Nothing
         End Try
+        End SyncLock
     End Function
     
     Friend Function getNextMaxParentCatID(Optional ByRef dTrans As SQLite.SQLiteTransaction = Nothing) As Integer
