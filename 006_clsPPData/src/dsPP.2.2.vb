@@ -298,7 +298,7 @@ Partial Public Class dsPP
         If drMyParentCat1.GetUpperBound(0) > -1 Then
             drMyParent1 = drMyParentCat1(0)
         Else
-            drMyParent1 = Me.AddParentCategory(drMyRoundCat, drMyRoundCat, False, False, False, "", Nothing)
+            drMyParent1 = Me.AddParentCategory(drMyCat, drMyCat, False, False, False, "", Nothing)
         End If
         ' Writes are deferred while importing. ImportCategories clears the flag before each
         ' UpdateAll and again in its Finally.
@@ -477,6 +477,18 @@ Partial Public Class dsPP
                     If DTrans IsNot Nothing Then
                         DTrans.Rollback()
                     End If
+                    With Me
+                        .Thumbs.Clear()
+                        .CategoriesOfPictures.Clear()
+                        .Favorites.Clear()
+                        .Pictures.Clear()
+                    End With
+                    With dshelp
+                        .Thumbs.Clear()
+                        .CategoriesOfPictures.Clear()
+                        .Favorites.Clear()
+                        .Pictures.Clear()
+                    End With
                     clsErrorHandling.HandleError(ex, "clsDBPP.GetCategories")
                 Finally
                     If blnTransStarted AndAlso DTrans IsNot Nothing Then
