@@ -126,11 +126,11 @@ Partial Public Class dsPP
                                     .DateLastChange = DateLastChange
                                     .DateCreated = DateCreated
                                 End If
-                                If Width > 0 AndAlso Height > 0 AndAlso .Width > 0 AndAlso .Height > 0 Then
+                                If Width > 0 AndAlso Height > 0 Then
                                     .Width = Width
                                     .Height = Height
                                 End If
-                                If Size > 0 AndAlso .Size > 0 Then
+                                If Size > 0 Then
                                     .Size = Size
                                 End If
                             End With
@@ -139,7 +139,7 @@ Partial Public Class dsPP
                         blnPictureHasChanged = True
                         AddPictureRow = Pictures.AddPicturesRow(getNextMaxPictureID(DTrans), File, Comment, Description, Name, DateLastChange, DateCreated, Width, Height, Size, Flags)
                     End If
-                    If AddPictureRow.RowState = DataRowState.Deleted OrElse AddPictureRow.RowState = DataRowState.Detached Then
+                    If AddPictureRow IsNot Nothing AndAlso (AddPictureRow.RowState = DataRowState.Deleted OrElse AddPictureRow.RowState = DataRowState.Detached) Then
                         ClsGlobal.gLog.WriteEntry("clsDBPP.AddPicture: " & File & " could not be added!")
                         AddPictureRow = Nothing
                         intErrorCount += 1
@@ -189,7 +189,7 @@ Partial Public Class dsPP
         Static intLastRequest As Double
 
         Try
-            If CategoryRow.ID = intPrevCatID AndAlso Timer - 1 < 1 Then
+            If CategoryRow.ID = intPrevCatID AndAlso Timer - intLastRequest >= 0 AndAlso Timer - intLastRequest < 1 Then
                 NumParents = intNumParents
                 Exit Try
             End If
@@ -408,7 +408,7 @@ Partial Public Class dsPP
                             If intTry < 5 Then
                                 Continue Do
                             Else
-                                Exit Do
+                                Throw
                             End If
                         End Try
                     Loop
@@ -426,7 +426,7 @@ Partial Public Class dsPP
     End Function
 
     Public Function AddThumb(ByVal PictureRow As PicturesRow, ByVal ArrImg As Byte(), ByVal blnDontFill As Boolean, ByVal blnDontSearch As Boolean, ByVal blnThumbsFast As Boolean, Optional ByRef DTrans As SQLiteTransaction = Nothing) As ThumbsRow
-        Dim img As Image
+        Dim img As Image = Nothing
         Dim oThumbsRow As ThumbsRow
         Dim intTry As Integer
         Dim intSize As Integer
@@ -466,7 +466,7 @@ Partial Public Class dsPP
                             If intTry < 5 Then
                                 Continue Do
                             Else
-                                Exit Do
+                                Throw
                             End If
                         End Try
                     Loop
@@ -478,6 +478,7 @@ Partial Public Class dsPP
         Catch exp As Exception
             clsErrorHandling.HandleError(exp, "dsPP.AddThumb")
         Finally
+            If img IsNot Nothing Then img.Dispose()
             _Sem.Release()
         End Try
         Return oThumbsRow
