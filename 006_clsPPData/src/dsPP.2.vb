@@ -490,6 +490,10 @@ Partial Public Class dsPP
                     Catch ex As Exception
                         If DTrans IsNot Nothing Then DTrans.Rollback()
                         HandleError(ex, "clsDBPP.GetCategories")
+                        ' The rows gathered for this child were not written, so they are dropped
+                        ' and its subtree is skipped.
+                        Me.RejectChanges()
+                        Continue For
                     Finally
                         If blnCreateTransaction AndAlso DTrans IsNot Nothing Then DTrans.Dispose() : DTrans = Nothing
                     End Try
