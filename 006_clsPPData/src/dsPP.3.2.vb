@@ -180,10 +180,11 @@ Partial Public Class dsPP
 			' LIKE limits the update to paths starting with OldFolder, and REPLACE swaps the
 			' folder text. Example: OldFolder C:\A, NewFolder D:\B turns C:\A\x.jpg into
 			' D:\B\x.jpg.
-			qry = "Update Pictures  Set File = REPLACE(File," & clsTools.MakeFitForQueryP(OldFolder, True) & "," & clsTools.MakeFitForQueryP(NewFolder, True) & ") WHERE File LIKE " & clsTools.MakeFitForQueryP(OldFolder & "%", True)
+			Dim OldPrefix As String = If(OldFolder.EndsWith(IO.Path.DirectorySeparatorChar), OldFolder, OldFolder & IO.Path.DirectorySeparatorChar)
+			qry = "Update Pictures  Set File = REPLACE(File," & clsTools.MakeFitForQueryP(OldFolder, True) & "," & clsTools.MakeFitForQueryP(NewFolder, True) & ") WHERE (File = " & clsTools.MakeFitForQueryP(OldFolder, True) & " OR File LIKE " & clsTools.MakeFitForQueryP(OldPrefix & "%", True) & ")"
 			RetVal = ExecuteCommand(qry, Dtrans)
 
-			qry = "Update ParentCategories  Set Folder = REPLACE(Folder," & clsTools.MakeFitForQueryP(OldFolder, True) & "," & clsTools.MakeFitForQueryP(NewFolder, True) & ") WHERE Folder LIKE " & clsTools.MakeFitForQueryP(OldFolder & "%", True)
+			qry = "Update ParentCategories  Set Folder = REPLACE(Folder," & clsTools.MakeFitForQueryP(OldFolder, True) & "," & clsTools.MakeFitForQueryP(NewFolder, True) & ") WHERE (Folder = " & clsTools.MakeFitForQueryP(OldFolder, True) & " OR Folder LIKE " & clsTools.MakeFitForQueryP(OldPrefix & "%", True) & ")"
 			' RetVal keeps only the value from this second update.
 			RetVal = ExecuteCommand(qry, Dtrans)
 
@@ -248,11 +249,12 @@ Partial Public Class dsPP
 
 				ClsGlobal.gStatus = "clsDBPP.GetParentsOfCatqry: " & Qry
 
+				Dim RowsBefore As Integer = dt.Rows.Count
 				GetDataTable(Qry, Nothing, dt)
 
 				' A row whose ParentCategoryID equals its own CategoryID is the top and ends the
 				' climb. The Select check above also stops when that parent is already in dt.
-				If CType(dt.Rows(dt.Rows.Count - 1).Item("ParentCategoryID"), Integer) _
+				If dt.Rows.Count > RowsBefore AndAlso CType(dt.Rows(dt.Rows.Count - 1).Item("ParentCategoryID"), Integer) _
 					<> CType(dt.Rows(dt.Rows.Count - 1).Item("CategoryID"), Integer) Then
 
 					GetParentsOfPcat(dt)
