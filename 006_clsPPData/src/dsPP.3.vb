@@ -128,18 +128,20 @@ Partial Public Class dsPP
         End If
         Try
             Try
-                ' LIKE with a trailing % selects every path that starts with OldFolder, and
+                ' LIKE with a trailing separator and % selects every path inside OldFolder, and
                 ' REPLACE then substitutes OldFolder wherever it occurs in that path. Example:
                 ' with OldFolder "C:\A" and NewFolder "D:\B", "C:\A\x.jpg" becomes "D:\B\x.jpg".
+                Dim sPrefix As String = If(OldFolder.EndsWith(IO.Path.DirectorySeparatorChar), OldFolder, OldFolder & IO.Path.DirectorySeparatorChar)
                 sSQL = "Update Pictures " & _
                         " Set File = REPLACE(File," & _
                         clsTools.MakeFitForQueryP(OldFolder, True) & "," & clsTools.MakeFitForQueryP(NewFolder, True) & ")" & _
-                        " WHERE File LIKE " & clsTools.MakeFitForQueryP(OldFolder & "%", True)
+                        " WHERE File LIKE " & clsTools.MakeFitForQueryP(sPrefix & "%", True)
                 ret = ExecuteCommand(sSQL, Dtrans)
                 sSQL = "Update ParentCategories " & _
                         " Set Folder = REPLACE(Folder," & _
                         clsTools.MakeFitForQueryP(OldFolder, True) & "," & clsTools.MakeFitForQueryP(NewFolder, True) & ")" & _
-                        " WHERE Folder LIKE " & clsTools.MakeFitForQueryP(OldFolder & "%", True)
+                        " WHERE Folder = " & clsTools.MakeFitForQueryP(OldFolder, True) & _
+                        " OR Folder LIKE " & clsTools.MakeFitForQueryP(sPrefix & "%", True)
                 ' ret is overwritten here, so the function returns the number of ParentCategories
                 ' rows changed.
                 ret = ExecuteCommand(sSQL, Dtrans)
@@ -181,10 +183,11 @@ Partial Public Class dsPP
             If ROws.GetUpperBound(0) = -1 Then
                 Dim sSql As String = "Select * FROM ParentCategories WHERE CategoryID = " & Par
                 ClsGlobal.gStatus = "clsDBPP.GetParentsOfCatqry: " & sSql
+                Dim iCountBefore As Integer = dt.Rows.Count
                 GetDataTable(sSql, , dt)
                 ' A row whose ParentCategoryID equals its CategoryID is treated as the top and
                 ' ends the walk.
-                If CInt(dt.Rows(dt.Rows.Count - 1).Item("ParentCategoryID")) <> CInt(dt.Rows(dt.Rows.Count - 1).Item("CategoryID")) Then
+                If dt.Rows.Count > iCountBefore AndAlso CInt(dt.Rows(dt.Rows.Count - 1).Item("ParentCategoryID")) <> CInt(dt.Rows(dt.Rows.Count - 1).Item("CategoryID")) Then
                     GetParentsOfPcat(dt)
                 End If
             End If
