@@ -294,7 +294,7 @@ Partial Public Class dsPP
             Dim EntrysAlreadyFound(,,) As Long
 
             ' Deduplicates across the whole Thumbs table, not just this category. The key is
-            ' ID/AbsSize, for example "12/200", and the first row with a key wins.
+            ' PictureID/AbsSize, for example "12/200", and the first row with a key wins.
             rowsFound = Thumbs.Select()
 
             ReDim EntrysAlreadyFound(rowsFound.GetUpperBound(0), 0, -1)
@@ -302,13 +302,13 @@ Partial Public Class dsPP
 
             For Each rowfound In rowsFound
                 ThumbsrowFound = rowfound
-                If alreadyfound.Contains(ThumbsrowFound.ID & "/" & ThumbsrowFound.AbsSize) Then
+                If alreadyfound.Contains(ThumbsrowFound.PictureID & "/" & ThumbsrowFound.AbsSize) Then
 
                     rowfound.Delete()
 
                 Else
                     'not found in array
-                    alreadyfound.Add(ThumbsrowFound.ID & "/" & ThumbsrowFound.AbsSize)
+                    alreadyfound.Add(ThumbsrowFound.PictureID & "/" & ThumbsrowFound.AbsSize)
                 End If
 
             Next
