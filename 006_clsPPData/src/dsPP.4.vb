@@ -66,6 +66,9 @@ Partial Public Class dsPP
                 Con.Open()
                 Con.BeginTransaction()
                 ConPP = Con
+                If TryC > 2 Then
+                    FileName = New SQLiteConnectionStringBuilder(Con.ConnectionString).DataSource
+                End If
                 DBPath = IO.Path.GetDirectoryName(FileName)
                 _FileName = FileName
                 ClsGlobal.gStatus = "Open Database succeed! Connection:" & Con.ConnectionString
@@ -93,8 +96,8 @@ Partial Public Class dsPP
                 If TryC >= 10 Then
                     Throw New ApplicationException("Could not open Database! File: " & FileName & " Connectionstring: " & Connectionstring, ex)
                 Else
-                    ' From here on FileName is the default file, so DBPath and _FileName name that
-                    ' file even when a typed connection string points somewhere else.
+                    ' From here on FileName is the default file until a typed connection string
+                    ' opens, whose data source then names DBPath and _FileName.
                     FileName = IO.Path.Combine(My.Application.Info.DirectoryPath, "PPSqlite.sqlite")
                     If TryC < 2 Then
                         Connectionstring = "Data Source=" & FileName & ";Version=3;"
