@@ -78,6 +78,7 @@ Partial Public Class dsPP
                 If NeedsTrCommited Then DTrans.Commit()
             Catch ex As Exception
                 If NeedsTrCommited Then DTrans.Rollback()
+                If Not NeedsTrCommited Then Throw
                 clsErrorHandling.HandleError(ex, "dsPP.DeletePicture")
             Finally
                 If NeedsTrCommited Then
@@ -86,6 +87,7 @@ Partial Public Class dsPP
                 End If
             End Try
         Catch ex As Exception
+            If Not NeedsTrCommited AndAlso DTrans IsNot Nothing Then Throw
             clsErrorHandling.HandleError(ex, "dsPP.DeletePicture")
         Finally
             If NeedsClosed Then ConPP.Close()
@@ -212,10 +214,6 @@ Partial Public Class dsPP
                     ' Cleared before the writes below; UpdateDTCat returns without writing while
                     ' _blnDontUpdate is set.
                     blnDontUpdate = False
-                    ClsGlobal.gStatus = "clsDBPP.DeleteParentCat UpdateDTPictures"
-                    UpdateDTPictures(DTrans, Nothing, False)
-                    ClsGlobal.gStatus = "clsDBPP.DeleteParentCat UpdateDTCat"
-                    UpdateDTCat(DTrans, Nothing, False)
                     ClsGlobal.gStatus = "clsDBPP.DeleteParentCat UpdateDTParentCat"
                     UpdateDTParentCat(DTrans, Nothing, False)
                     ClsGlobal.gStatus = "clsDBPP.DeleteParentCat UpdateDTCatOPics"
@@ -223,6 +221,10 @@ Partial Public Class dsPP
                     ClsGlobal.gStatus = "clsDBPP.DeleteParentCat UpdateDTThumbs"
                     UpdateDTThumbs(DTrans, Nothing, False)
                     UpdateDTFavorites(DTrans, Nothing, False)
+                    ClsGlobal.gStatus = "clsDBPP.DeleteParentCat UpdateDTPictures"
+                    UpdateDTPictures(DTrans, Nothing, False)
+                    ClsGlobal.gStatus = "clsDBPP.DeleteParentCat UpdateDTCat"
+                    UpdateDTCat(DTrans, Nothing, False)
                     If NeedsTrCommited Then
                         ClsGlobal.gStatus = "clsDBPP.DeleteParentCat Dtrans.commit"
                         DTrans.Commit()
@@ -263,6 +265,7 @@ Partial Public Class dsPP
             End Try
             ClsGlobal.gStatusProgressbar.Visible = False
         Catch ex As Exception
+            If internalRecurse Then Throw
             clsErrorHandling.HandleError(ex, "dsPP.DeleteParentCat")
         Finally
             If NeedsClosed Then
@@ -334,7 +337,7 @@ Partial Public Class dsPP
     ''' Single-row form; its parameter order differs from the main overload.
     ''' </summary>
     Public Function UpdateDTCat(ByRef Row As dsPP.CategoriesRow, Optional ByVal AcceptChanges As Boolean = True, Optional ByRef dTrans As System.Data.SQLite.SQLiteTransaction = Nothing) As Boolean
-        UpdateDTCat(dTrans, {Row}, AcceptChanges)
+        Return UpdateDTCat(dTrans, {Row}, AcceptChanges)
 
     End Function
     ''' <summary>
