@@ -314,7 +314,8 @@ Partial Public Class dsPP
                     ' check stops cycles in the category graph from recursing forever.
                     If pcrow IsNot ParentCategoriesRow AndAlso pcrow.CategoryID <> pcrow.ParentCategoryID AndAlso Array.IndexOf(pcrow.CategoriesRowByParentCatParentCat_Cat.GetParentCategoriesRowsByParentCatCat_Cat, ParentCategoriesRow) <> -1 AndAlso _ParentCategoriesRowsDeleted.Contains(pcrow) = False Then
                         clsGlobal.gStatus = "clsDBPP.DeleteParentCat Recurse ParentCat: " & pcrow.ID
-                        DeleteParentCat(pcrow, DTrans, True, False)
+                        Dim childNotOnlyOneParent As Boolean = LastIsNotOnlyOneParent
+                        DeleteParentCat(pcrow, DTrans, True, childNotOnlyOneParent)
                     End If
                 Next pcrow
 
@@ -400,6 +401,7 @@ Partial Public Class dsPP
 
             clsGlobal.gStatusProgressbar.Visible = False
         Catch ex As Exception
+            If internalRecurse Then Throw
             clsErrorHandling.HandleError(ex, "dsPP.DeleteParentCat")
         Finally
             If ConWasClosed Then
@@ -467,7 +469,7 @@ Partial Public Class dsPP
 
     Public Function UpdateDTCat(ByRef Row As CategoriesRow, Optional ByVal AcceptChanges As Boolean = True, Optional ByRef dTrans As SQLiteTransaction = Nothing) As Boolean
         ' The single row is wrapped in an array, so only that row is written.
-        UpdateDTCat(dTrans, New CategoriesRow() {Row}, AcceptChanges)
+        Return UpdateDTCat(dTrans, New CategoriesRow() {Row}, AcceptChanges)
     End Function
 
     Public Function UpdateDTCat(Optional ByRef dTrans As SQLiteTransaction = Nothing, Optional ByRef Rows As CategoriesRow() = Nothing, Optional ByVal AcceptChanges As Boolean = True) As Boolean
@@ -556,7 +558,6 @@ Partial Public Class dsPP
             If LocalTrans Then
                 dTrans.Rollback()
             End If
-            Me.Categories.RejectChanges()
             Throw New ApplicationException("dsPP.UpdateDTCat Error!", ex)
         Finally
             param = Nothing
