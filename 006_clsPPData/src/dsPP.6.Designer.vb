@@ -372,9 +372,9 @@ Partial Public Class dsPP
             End If
         End Function
         
+        Private Shared clsInstanceMaxCount As New Threading.Semaphore(1, gmaxThreadCount + 2)
         Public Function GetThumbsRowsAndFill() As ThumbsRow()
             gStatus = "clsDBPP.GetThumbsRowsAndFill Start"
-            Static clsInstanceMaxCount As New Threading.Semaphore(1, gmaxThreadCount + 2)
             Try
                 clsInstanceMaxCount.WaitOne()
                 If Me.RowState <> DataRowState.Deleted AndAlso Me.RowState <> DataRowState.Detached Then
