@@ -425,22 +425,23 @@ Partial Public Class dsPP
                                     ClsGlobal.gLog.WriteException(ex, System.Diagnostics.TraceEventType.Error, clsErrorHandling.MakeErrText(ex, "dsPP.UpdateDTThumbs", False))
                                 Catch
                                 End Try
-                                ' A Misuse error is logged and then treated as a save with
-                                ' changes. No dialog is shown and the code goes on to commit.
+                                ' A Misuse error is logged and then passed on to the outer
+                                ' handler. No dialog is shown and nothing is committed.
                                 If ex.ErrorCode = SQLiteErrorCode.Misuse Then
-                                    blnChanges = True
-                                    Exit Do
+                                    Throw
                                 Else
                                     ' Abort rethrows into the outer handler, which rejects, rolls
                                     ' back and wraps the error. Retry runs Update again inside the
                                     ' same transaction. Ignore falls through to Exit Do and
                                     ' commits whatever this transaction already wrote, with
-                                    ' blnChanges left False.
+                                    ' blnChanges left False and unwritten rows left pending.
                                     Dim x As DialogResult = MessageBox.Show(ex.Message, "Error", MessageBoxButtons.AbortRetryIgnore)
                                     If x = DialogResult.Abort Then
                                         Throw ex
                                     ElseIf x = DialogResult.Retry Then
                                         Continue Do
+                                    Else
+                                        AcceptChanges = False
                                     End If
                                 End If
                             End Try
@@ -475,10 +476,6 @@ Partial Public Class dsPP
                     End If
                 End If
                 If blnTrans Then dTrans.Rollback()
-                ' This always reverts the whole Thumbs table, even when AcceptChanges is False or
-                ' only some rows were passed, so unsaved edits to other thumbs are lost on
-                ' failure.
-                Thumbs.RejectChanges()
                 Throw New ApplicationException("dsPP.UpdateDTThumbs Error!", ex)
             Finally
                 ParamX = Nothing
@@ -491,7 +488,7 @@ Partial Public Class dsPP
         Finally
             semThumbs.Release()
         End Try
-        ' True only when Update reported at least one affected row or the Misuse case was hit.
+        ' True only when Update reported at least one affected row.
         ' False when nothing changed, when the user ignored an error, or when _blnDontUpdate is
         ' set.
         Return blnChanges
