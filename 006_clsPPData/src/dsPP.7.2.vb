@@ -165,7 +165,7 @@ Partial Class dsPP
     Public Function UpdateDTPictures(ByRef row As dsPP.PicturesRow, Optional ByRef dTrans As SQLiteTransaction = Nothing, Optional ByVal AcceptChanges As Boolean = True) As Boolean
         ' The single row is wrapped in a one-element array so the same transaction and accept
         ' rules apply as for a row list.
-        UpdateDTPictures(dTrans, New PicturesRow() {row}, AcceptChanges)
+        Return UpdateDTPictures(dTrans, New PicturesRow() {row}, AcceptChanges)
 
     End Function
 
@@ -488,9 +488,9 @@ Partial Class dsPP
                     End If
                 End If
                 If blnTrans Then dTrans.Rollback()
-                ' This discards pending changes in the whole Thumbs table, even when only Rows
-                ' were passed or AcceptChanges is False.
-                Thumbs.RejectChanges()
+                ' This discards pending changes in the whole Thumbs table only when no Rows
+                ' were passed and AcceptChanges is True.
+                If AcceptChanges AndAlso Rows Is Nothing Then Thumbs.RejectChanges()
                 Throw New ApplicationException("dsPP.UpdateDTThumbs Error!", ex)
 
             Finally
