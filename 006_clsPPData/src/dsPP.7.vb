@@ -63,17 +63,17 @@ Partial Public Class dsPP
                     p = .UpdateCommand.Parameters.Add("@File", System.Data.DbType.String, 0, "File")
                     p.Direction = System.Data.ParameterDirection.Input
                     p.SourceVersion = System.Data.DataRowVersion.Current
-                    p = .UpdateCommand.Parameters.Add("@ID", System.Data.DbType.Int32, 4, "ID")
-                    p.Direction = System.Data.ParameterDirection.Input
-                    ' Original version, so a row whose ID was changed still finds its stored
-                    ' record.
-                    p.SourceVersion = System.Data.DataRowVersion.Original
                     p = .UpdateCommand.Parameters.Add("@PictureID", System.Data.DbType.Int64, 8, "PictureID")
                     p.Direction = System.Data.ParameterDirection.Input
                     p.SourceVersion = System.Data.DataRowVersion.Current
                     p = .UpdateCommand.Parameters.Add("@NodePath", System.Data.DbType.StringFixedLength, 255, "NodePath")
                     p.Direction = System.Data.ParameterDirection.Input
                     p.SourceVersion = System.Data.DataRowVersion.Current
+                    p = .UpdateCommand.Parameters.Add("@ID", System.Data.DbType.Int32, 4, "ID")
+                    p.Direction = System.Data.ParameterDirection.Input
+                    ' Original version, so a row whose ID was changed still finds its stored
+                    ' record.
+                    p.SourceVersion = System.Data.DataRowVersion.Original
                 End If
 
                 If .DeleteCommand Is Nothing Then
@@ -205,7 +205,7 @@ Partial Public Class dsPP
                         ' original values. A row that is already stored is marked for deletion.
                         dr.RejectChanges()
                     Else
-                        dr.Delete()
+                        If Me.ExecuteScalarInt(sFind & " AND ID < " & dr.ID, DTrans) > 0 Then dr.Delete()
                     End If
 
                 End If
