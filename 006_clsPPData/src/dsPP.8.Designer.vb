@@ -122,6 +122,7 @@ Partial Public Class dsPP
                 strWHEREPictures &= whereModified
                 and1 = True
             End If
+            If Not and1 Then strWHEREPictures = "1=1"
             Using cmd As New SQLiteCommand(strSQLZ & strWHEREPictures, ConPP)
                 cmd.Transaction = DTrans
                 If String.IsNullOrEmpty(whereCreated) = False Then
