@@ -264,10 +264,10 @@ End Sub
             For Each DR As DataRow In FaultTh
 
                 T = DirectCast(DR, dsPP.ThumbsRow)
-                If PkEntry.Contains(T.ID & "/" & T.AbsSize) Then
+                If PkEntry.Contains(T.PictureID & "/" & T.AbsSize) Then
                     DR.Delete()
                 Else
-                    PkEntry.Add(T.ID & "/" & T.AbsSize)
+                    PkEntry.Add(T.PictureID & "/" & T.AbsSize)
                 End If
             Next
 
