@@ -29,8 +29,10 @@ Partial Public Class dsPP
                         strER = strER & vbCrLf & "Row deleted"
                     End If
                     MsgBox(GetLang("DBConcurrenceException", "DBConcurrencyException Row ", "general") & ex.Row.ToString & " RowCount " & ex.RowCount & " Row Error: " & ex.Row.RowError.ToString & " Message: " & ex.Message & " Content: " & strER)
+                    result = MsgBoxResult.Cancel
                 Catch ex As Exception
                     HandleError(ex, "cldDBRep.SaveChanges ")
+                    result = MsgBoxResult.Cancel
                 End Try
             ElseIf AcceptIfNot Then
                 Me.AcceptChanges()
@@ -95,7 +97,7 @@ Partial Public Class dsPP
             If Not dTrans Is Nothing Then adp.SelectCommand.Transaction = dTrans
             adp.Fill(lclDT)
         Catch ex As Exception
-            Throw New ApplicationException("dsPP.GetTable: " & ex.Message, ex.InnerException)
+            Throw New ApplicationException("dsPP.GetTable: " & ex.Message, ex)
         Finally
             If bClose Then Me.ConPP.Close()
         End Try
@@ -116,7 +118,8 @@ Partial Public Class dsPP
             reader = cmd.ExecuteReader(CommandBehavior)
             Return reader
         Catch ex As Exception
-            Throw New ApplicationException("dsPP.GetReader: " & ex.Message, ex.InnerException)
+            If bClose Then Me.ConPP.Close()
+            Throw New ApplicationException("dsPP.GetReader: " & ex.Message, ex)
         Finally
             cmd = Nothing
             reader = Nothing
@@ -181,7 +184,9 @@ Partial Public Class dsPP
     End Function
 
     Friend Function getNextMaxCatOPicsID(Optional ByRef dTrans As SQLite.SQLiteTransaction = Nothing) As Integer
+        Static COPIDSync As New Object
         Dim bClose, Getting_COPID As Boolean
+        SyncLock COPIDSync
         Do While Getting_COPID
             Thread.Sleep(10)
         Loop
@@ -211,6 +216,7 @@ Partial Public Class dsPP
             End Try
         End If
         Getting_COPID = False
+        End SyncLock
     End Function
     Friend Function getNextMaxParentCatID(Optional ByRef dTrans As SQLite.SQLiteTransaction = Nothing) As Integer
         If Me._ParentCatID >= 0 Then
