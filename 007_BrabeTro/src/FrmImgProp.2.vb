@@ -140,14 +140,15 @@ Public Class frmImgProp
                 Case clsExif.ExifDataType.Ascii_String
                     v = clsExif.GetBytes(tb.Text)
                 Case clsExif.ExifDataType.U32bit_twos_comp
-                    v = BitConverter.GetBytes(Val(tb.Text))
+                    v = BitConverter.GetBytes(CInt(Val(tb.Text)))
                 Case clsExif.ExifDataType.Undefined
                     ' This is reached only for an existing Undefined item, which is rewritten as a
                     ' null-terminated ASCII item.
                     v = System.Text.ASCIIEncoding.UTF8.GetBytes(tb.Text & vbNullChar)
                     t = clsExif.ExifDataType.Ascii_String
                 Case Else
-                    Throw New ApplicationException(String.Format("PropertyItem Type {0} not implementet!", pi.Type))
+                    MsgBox(String.Format("PropertyItem Type {0} not implementet!", t), MsgBoxStyle.Exclamation)
+                    Exit Sub
             End Select
             clsExif.SetProperty(_img, prop.ID, v, t)
             _Changed = True
