@@ -275,7 +275,7 @@ Public Class frmImport
             ' A selection containing txtPath keeps the path and takes the remainder as folder.
             ' Otherwise the selection is split into parent path and last name.
             If fbDlg.SelectedPath.IndexOf(txtPath.Text) <> -1 Then
-                txtFolder.Text = fbDlg.SelectedPath.Substring(txtPath.Text.Length)
+                txtFolder.Text = fbDlg.SelectedPath.Substring(txtPath.Text.Length).TrimStart(IO.Path.DirectorySeparatorChar, IO.Path.AltDirectorySeparatorChar)
             Else
                 txtPath.Text = IO.Path.GetDirectoryName(fbDlg.SelectedPath)
                 txtFolder.Text = IO.Path.GetFileName(fbDlg.SelectedPath)
