@@ -166,7 +166,7 @@ Partial Public Class frmMain
         Dim BlnAbort As Boolean
         Dim columns As Integer = _Columns
         Dim rows As Integer = _Rows
-        Dim BlnRot As Boolean
+        Dim BlnRot As Boolean = _blnImageLoaded
         Dim blnNextImage As Boolean
         Dim blnNewpage As Boolean
         Dim rWidth, rHeight As Integer
@@ -292,6 +292,7 @@ Partial Public Class frmMain
                             ElseIf TypeOf item Is clsPictureFTPListview.FTPLVItem Then
                                 _lPrintImg =
                                     clsFTPWebDav.DownloadImage(CType(item, clsPictureFTPListview.FTPLVItem).FTPProps, 0)
+                                BlnRot = True
                             ElseIf File.Exists(lvip.Path) AndAlso
                                    ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm.".IndexOf(
                                        Path.GetExtension(lvip.Path) & ".", StringComparison.CurrentCultureIgnoreCase) _
@@ -465,7 +466,7 @@ Partial Public Class frmMain
         ' upright, and with one image per page it is centred.
         Static dwidth, dheight As Double
         Static _lItem2 As ListViewItem
-        Dim BlnAbort, BlnRot As Boolean
+        Dim BlnAbort As Boolean, BlnRot As Boolean = _blnImageLoaded
         Dim columns As Integer = _Columns
         Dim rows As Integer = _Rows
         Dim blnNextImage As Boolean
@@ -574,6 +575,7 @@ Partial Public Class frmMain
                                 ElseIf TypeOf item2 Is clsPictureFTPListview.FTPLVItem Then
                                     _lPrintImg =
                                         clsFTPWebDav.DownloadImage(CType(item2, clsPictureFTPListview.FTPLVItem).FTPProps, 0)
+                                    BlnRot = True
                                 ElseIf File.Exists(lvip.Path) Then
                                     _lPrintImg = Image.FromFile(lvip.Path, clsGrafics.UseEmbeddedColorProfile)
                                     BlnRot = True
