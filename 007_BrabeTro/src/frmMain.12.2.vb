@@ -30,7 +30,7 @@ Partial Public Class frmMain
         Dim blnReset As Boolean
         Dim blnError As Boolean
         Dim blnResetPrintPic As Boolean
-        Dim blnImageLoaded As Boolean
+        Dim blnImageLoaded As Boolean = _blnImageLoaded
         Dim rowMax As Integer = _Columns
         Dim ie As ListViewItem
         Dim tmpI As Integer
@@ -143,7 +143,8 @@ Partial Public Class frmMain
                             If LVP.Img IsNot Nothing Then
                                 _lPrintImg = LVP.img
                                 blnImageLoaded = False
-                                ' Only landscape pictures are copied. The copy is marked as owned
+                                ' Landscape pictures are copied here; others are copied before they
+                                ' are turned. The copy is marked as owned
                                 ' so it is disposed later, while the list item's own image is left
                                 ' alone.
                                 If _lPrintImg.Width > _lPrintImg.Height Then
@@ -167,6 +168,8 @@ Partial Public Class frmMain
                             Else
                                 'We don't have the image
                                 'Fallback to Thumbnail !
+                                _lPrintImg = Nothing
+                                blnImageLoaded = False
                                 If ie.ImageIndex > 0 Then
                                     _lPrintImg = ie.ListView.LargeImageList.Images.Item(ie.ImageIndex)
                                 End If
@@ -185,6 +188,10 @@ Partial Public Class frmMain
                                 ' differs from the slot's. Square pictures and square slots are
                                 ' never turned.
                                 If ((_lPrintImg.Width > _lPrintImg.Height) AndAlso PHeight > PWidth) OrElse ((_lPrintImg.Height > _lPrintImg.Width) AndAlso PWidth > PHeight) Then
+                                    If Not blnImageLoaded Then
+                                        _lPrintImg = New Bitmap(_lPrintImg)
+                                        blnImageLoaded = True
+                                    End If
                                     _lPrintImg.RotateFlip(RotateFlipType.Rotate90FlipNone)
                                 End If
                                 rImg = _lPrintImg.Width / _lPrintImg.Height
