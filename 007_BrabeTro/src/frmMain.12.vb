@@ -136,7 +136,7 @@ Partial Public Class frmMain
             Case System.Drawing.Printing.PrintRange.SomePages
                 ' PrintPage still holds the page just printed, so printing stops after ToPage or
                 ' after NumPages.
-                e.HasMorePages = (PrintPage < e.PageSettings.PrinterSettings.ToPage)
+                e.HasMorePages = (PrintPage < e.PageSettings.PrinterSettings.ToPage) AndAlso (PrintPage < NumPages)
             Case System.Drawing.Printing.PrintRange.AllPages
                 e.HasMorePages = (PrintPage < NumPages)
         End Select
@@ -262,21 +262,22 @@ Partial Public Class frmMain
                             If t.Img IsNot Nothing Then
                                 _lPrintImg = t.Img
                                 blnLandScape = False
-                                ' A wide image is copied into a new bitmap, and blnLandScape marks
+                                ' A portrait image is copied into a new bitmap, and blnLandScape marks
                                 ' the copy for disposal.
-                                If _lPrintImg.Width > _lPrintImg.Height Then
+                                If _lPrintImg.Width < _lPrintImg.Height Then
                                     _lPrintImg = New Bitmap(_lPrintImg)
                                     blnLandScape = True
                                 End If
                             ElseIf _frmViewer.PicPath = t.Path Then
                                 _lPrintImg = _frmViewer.UcpB.Image
                                 blnLandScape = False
-                                If _lPrintImg.Width > _lPrintImg.Height Then
+                                If _lPrintImg.Width < _lPrintImg.Height Then
                                     _lPrintImg = New Bitmap(_lPrintImg)
                                     blnLandScape = True
                                 End If
                             ElseIf TypeOf currentItemB Is FTPLVItem Then
                                 _lPrintImg = DownloadImage(CType(currentItemB, FTPLVItem).FTPProps, 0)
+                                blnLandScape = True
                             ElseIf File.Exists(t.Path) AndAlso (".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm.".IndexOf(IO.Path.GetExtension(t.Path) & ".", StringComparison.CurrentCultureIgnoreCase) <> -1) Then
                                 _lPrintImg = Image.FromFile(t.Path, UseEmbeddedColorProfile)
                                 blnLandScape = True
@@ -550,6 +551,7 @@ Partial Public Class frmMain
                                     End If
                                 ElseIf TypeOf currentItemB Is FTPLVItem Then
                                     _lPrintImg = DownloadImage(CType(currentItemB, FTPLVItem).FTPProps, 0)
+                                    blnLandScape = True
                                 ElseIf File.Exists(t.Path) Then
                                     _lPrintImg = Image.FromFile(t.Path, UseEmbeddedColorProfile)
                                     blnLandScape = True
