@@ -44,9 +44,9 @@ Partial Public Class frmMain
                             ' from its path with the old folder part replaced by the new one.
                             If _frmViewer IsNot Nothing AndAlso _
                             String.IsNullOrEmpty(_frmViewer.UcpB.path) = False Then
-                                If _frmViewer.UcpB.path.IndexOf(e.OldFullPath) <> -1 Then
+                                If _frmViewer.UcpB.path.StartsWith(e.OldFullPath & Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase) Then
                                     Dim lvi As ListViewItem = Nothing
-                                    _frmViewer.GetImage(_frmViewer.UcpB.path.Replace(e.OldFullPath, e.FullPath), lvi, Nothing)
+                                    _frmViewer.GetImage(e.FullPath & _frmViewer.UcpB.path.Substring(e.OldFullPath.Length), lvi, Nothing)
                                 End If
                             End If
                             If mnuShowSubfolders.Checked = True Then
@@ -132,7 +132,7 @@ SkipAdd:
                                 DeleteLVItem(e.OldFullPath)
                             End If
                         End If
-                        If e.OldFullPath = _frmViewer.PicPath Then
+                        If _frmViewer IsNot Nothing AndAlso e.OldFullPath = _frmViewer.PicPath Then
                             _frmViewer.UcpB.Image = Nothing
                             If (_frmViewer IsNot Nothing) AndAlso _frmViewer.Visible Then
                                 ' After the shown picture is deleted, the viewer stays at the same
@@ -351,7 +351,7 @@ SkipAdd:
                 ' Path.GetExtension includes the leading dot, so _RawExt must too. For "IMG_1.cr2"
                 ' with ThumbSize 160, the thumbnail file is "IMG_1_Thumb160.jpg".
                 If Path.GetExtension(strPath).ToLower = _RawExt AndAlso _SaveRawThumbs Then
-                    Dim thumbpath As String = Path.GetFileNameWithoutExtension(strPath) & "_Thumb" & Listview.ThumbSize & ".jpg"
+                    Dim thumbpath As String = Path.Combine(Path.GetDirectoryName(strPath), Path.GetFileNameWithoutExtension(strPath) & "_Thumb" & Listview.ThumbSize & ".jpg")
                     If File.Exists(thumbpath) Then
                         gStatus = "frmMain DeleteDirOrFile DeleteThumb"
                         File.Delete(thumbpath)
@@ -365,7 +365,7 @@ SkipAdd:
                     gDelete = True
                     ' The viewer's stream on this file is closed first, so the viewer no longer
                     ' holds it while it is renamed.
-                    If _frmViewer.PicPath = strPath Then
+                    If _frmViewer IsNot Nothing AndAlso _frmViewer.PicPath = strPath Then
                         If _frmViewer.UcpB.Stream IsNot Nothing Then
                             _frmViewer.UcpB.Stream.Close()
                             _frmViewer.UcpB.Stream = Nothing
@@ -377,6 +377,7 @@ SkipAdd:
                     WaitForRenameReady(5000)
                 Catch ex As Exception
                     MsgBox(ex.Message, , Nothing)
+                    gDelete = False
                     U = Nothing
                 Finally
                     If U IsNot Nothing Then
@@ -413,6 +414,7 @@ SkipAdd:
                 ClsGlobal.AddToUndo(strPath, strBackPath, GetLang("Delete", "Löschen", "general"), clsUndo.EnumActionType.Löschen, Nothing, Nothing, ParentUndo, False, Nothing, "")
                 UpdateWatchers(strPath, strBackPath)
             Catch ex As Exception
+                gDelete = False
                 MsgBox(ex.Message, , Nothing)
             End Try
         End If
