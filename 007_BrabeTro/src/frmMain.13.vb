@@ -40,7 +40,7 @@ Partial Public Class frmMain
     Private Sub PrintPageSized(ByVal e As Printing.PrintPageEventArgs, ByVal PrintPage As Integer)
         Dim CurVal As Integer
         Dim blnStop As Boolean
-        Dim blnOrgNeedsDispose As Boolean
+        Dim blnOrgNeedsDispose As Boolean = _blnImageLoaded
         Dim blnprint As Boolean
         Dim blnLoadImage As Boolean
         Dim PicPerPage As Integer = _Columns
@@ -168,10 +168,10 @@ Partial Public Class frmMain
                             If curLVItemProps.Img Is Nothing = False Then
                                 _lPrintImg = curLVItemProps.Img
                                 blnOrgNeedsDispose = False
-                                If _lPrintImg.Width > _lPrintImg.Height Then
-                                    ' RotateFlip below changes the image in place. A wide shared
-                                    ' image is therefore copied before it can be rotated into a
-                                    ' tall cell, and the copy is owned and disposed here.
+                                If _lPrintImg.Width <> _lPrintImg.Height Then
+                                    ' RotateFlip below changes the image in place. A shared image
+                                    ' that is not square is therefore copied before it can be
+                                    ' rotated, and the copy is owned and disposed here.
                                     _lPrintImg = New Bitmap(_lPrintImg)
                                     blnOrgNeedsDispose = True
                                 End If
@@ -179,7 +179,7 @@ Partial Public Class frmMain
                                 If _frmViewer.PicPath = curLVItemProps.Path AndAlso _frmViewer.UcpB.Stream IsNot Nothing Then
                                     _lPrintImg = _frmViewer.UcpB.Image
                                     blnOrgNeedsDispose = False
-                                    If _lPrintImg.Width > _lPrintImg.Height Then
+                                    If _lPrintImg.Width <> _lPrintImg.Height Then
                                         _lPrintImg = New Bitmap(_lPrintImg)
                                         blnOrgNeedsDispose = True
                                     End If
@@ -190,7 +190,7 @@ Partial Public Class frmMain
                                     Else
                                         ' If the file is gone, the list's thumbnail is used
                                         ' instead, but only for an image index above 0.
-                                        If curLVItem.ImageIndex > 0 Then _lPrintImg = curLVItem.ListView.LargeImageList.Images(curLVItem.ImageIndex)
+                                        If curLVItem.ImageIndex > 0 Then _lPrintImg = curLVItem.ListView.LargeImageList.Images(curLVItem.ImageIndex) Else _lPrintImg = Nothing
                                     End If
                                 End If
                             Else
