@@ -182,8 +182,11 @@ Partial Public Class frmMain
                                             Undo.RemoveAt(Undo.Count - 1)
                                             Throw ex
                                         End Try
+                                    Else
+                                        MsgBox(_ex.Message)
                                     End If
-                                Catch
+                                Catch _ex2 As Exception
+                                    MsgBox(_ex2.Message)
                                 End Try
                             End Try
                         Else
