@@ -104,7 +104,7 @@ Ende:               If Not _frmViewer Is Nothing Then
                             DeleteLVItem(e.OldFullPath)
                         End If
                     End If
-                    If e.OldFullPath = _frmViewer.PicPath Then
+                    If Not _frmViewer Is Nothing AndAlso e.OldFullPath = _frmViewer.PicPath Then
                         _frmViewer.UcpB.Image = Nothing
                         If Not _frmViewer Is Nothing AndAlso _frmViewer.Visible Then
                             ' When the removed picture was past the end of the list, the viewer
@@ -270,7 +270,7 @@ Ende:               If Not _frmViewer Is Nothing Then
                 ' For raw files with saved thumbnails, the cached JPEG goes too. For example,
                 ' "photo" at thumb size 160 gives "photo_Thumb160.jpg".
                 If GetExtension(path).ToLower = _RawExt AndAlso _SaveRawThumbs Then
-                    thumb = GetFileNameWithoutExtension(path) & "_Thumb" & Listview.ThumbSize & ".jpg"
+                    thumb = Combine(GetDirectoryName(path), GetFileNameWithoutExtension(path) & "_Thumb" & Listview.ThumbSize & ".jpg")
                     If File.Exists(thumb) Then
                         gStatus = "frmMain DeleteDirOrFile DeleteThumb"
                         File.Delete(thumb)
@@ -284,7 +284,7 @@ Ende:               If Not _frmViewer Is Nothing Then
                     gDelete = True
                     ' The viewer's open stream on this file is closed first, because an open
                     ' handle would lock the file and make the rename fail.
-                    If _frmViewer.PicPath = path AndAlso Not _frmViewer.UcpB.Stream Is Nothing Then
+                    If Not _frmViewer Is Nothing AndAlso _frmViewer.PicPath = path AndAlso Not _frmViewer.UcpB.Stream Is Nothing Then
                         _frmViewer.UcpB.Stream.Close()
                         _frmViewer.UcpB.Stream = Nothing
                     End If
