@@ -61,7 +61,9 @@ Partial Public Class frmMain
             ' Worked example: PathAndQuery "/a/b/c/" loses its last character to give "/a/b/c".
             ' The last "/" is then at index 4, so the parent is "/a/b". For "/a/" the result is
             ' "", which is the server root.
-            Dim ftpDir As String = newFTPPs.FullUri.PathAndQuery.Substring(0, newFTPPs.FullUri.PathAndQuery.Substring(0, newFTPPs.FullUri.PathAndQuery.Length - 1).LastIndexOf("/"))
+            Dim lastSlash As Integer = newFTPPs.FullUri.PathAndQuery.Substring(0, newFTPPs.FullUri.PathAndQuery.Length - 1).LastIndexOf("/")
+            If lastSlash = -1 Then Exit Sub
+            Dim ftpDir As String = newFTPPs.FullUri.PathAndQuery.Substring(0, lastSlash)
             ' Only the scheme and host are kept here, because the parent path is carried by Folder
             ' alone.
             newFTPPs.ServerUri = New Uri(newFTPPs.ServerUri.Scheme & Uri.SchemeDelimiter & newFTPPs.ServerUri.Host)
@@ -373,13 +375,13 @@ Partial Public Class frmMain
                                 ' match. For example ".JPG" becomes ".jpg.", which is found, while
                                 ' ".jp." is not. RAW files count only when blnCheckRawItems is
                                 ' set.
-                                If (".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm.".IndexOf(System.IO.Path.GetExtension(LVItem.Name).ToLower() & ".") <> -1) OrElse _
+                                If (System.IO.Path.GetExtension(LVItem.Name) <> "" AndAlso ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm.".IndexOf(System.IO.Path.GetExtension(LVItem.Name).ToLower() & ".") <> -1) OrElse _
                                 (Listview.blnCheckRawItems AndAlso System.IO.Path.GetExtension(LVItem.Name).ToLower() = Listview.RawExtension) Then
                                     LVItem.Checked = True
                                 End If
                             End If
                         End If
-                        If Not wasChecked Then
+                        If Not wasChecked AndAlso LVItem.Checked Then
                             gStatus = "frmMain.mnuCheckSelected_Click AddItemToColChecked " & LVItem.Name
                             Dim lvItemChecked As New clsCol.CheckedItem
                             lvItemChecked.lvItem = LVItem
@@ -473,6 +475,8 @@ Partial Public Class frmMain
                 Catch ex As Exception
                     myException = ex
                     MsgBox(myException.Message)
+                Finally
+                    Me.Cursor = Cursors.Default
                 End Try
             Else
                 ' A new viewer is created when there is none or the old one is being disposed. The
