@@ -499,6 +499,7 @@ CheckIsDir:
             ' If GetThumbnailImage fails, the full-quality GetThumb path is used instead.
             imgThumb = img.GetThumbnailImage(iWidth, iHeight, Nothing, Nothing)
             gr.DrawImage(imgThumb, CInt((Size - iWidth) / 2), CInt((Size - iHeight) / 2), iWidth, iHeight)
+            imgThumb.Dispose()
           Catch ex As Exception
             imgThumb = Nothing
           End Try
