@@ -136,9 +136,9 @@ Public Class clsFTPFolderTreeview
                         Dim OtherFTP As FTPProps = ftp.Clone
                         OtherFTP.ServerUri = New Uri(ftp.GetDirectory)
                         OtherFTP.Folder = e.Label
+                        LibBrabeTro.clsFTPWebDav.RenameFile(ftp, e.Label)
                         e.Node.Tag = OtherFTP
                         e.Node.Name = OtherFTP.Credentials.UserName & "@" & OtherFTP.FullUri.ToString
-                        LibBrabeTro.clsFTPWebDav.RenameFile(ftp, e.Label)
                         ClsGlobal.AddToUndo(ftp.Clone, OtherFTP, GetLang("Rename", "Umbenennen", Me), clsUndo.EnumActionType.Rename, Nothing, "", Nothing, False, Nothing, "")
                         ftp.Folder = e.Label
                         ClsGlobal.RemoveFromRedo(n)
@@ -717,6 +717,8 @@ Public Class clsFTPFolderTreeview
                                     End Try
                                 End If
                             Catch
+                                MsgBox(ex.Message)
+                                Continue For
                             End Try
                         End Try
                     Else
@@ -1021,7 +1023,7 @@ Public Class clsFTPFolderTreeview
         Dim transform As ICryptoTransform = algorithm.CreateEncryptor(key, iV)
         Dim outStream As New MemoryStream
         Dim cStream As New CryptoStream(outStream, transform, CryptoStreamMode.Write)
-        Dim b As Byte() = Encoding.ASCII.GetBytes(s)
+        Dim b As Byte() = Encoding.GetEncoding("iso-8859-1").GetBytes(s)
         cStream.Write(b, 0, b.Length)
         cStream.FlushFinalBlock()
         Dim EncryptedBuffer() As Byte
@@ -1148,6 +1150,7 @@ Public Class clsFTPFolderTreeview
                         lvFTP.OnScrollFinished(False)
                     Catch ex As Exception
                         DoneFirst = False
+                        clsErrorHandling.HandleError(ex, "clsFTPFolderTreeview.CMnuPaste_Click")
                     Finally
                     End Try
                 End If
