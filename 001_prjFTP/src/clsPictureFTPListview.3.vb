@@ -334,8 +334,8 @@ CheckFolder:
             If Not FTPProps.extFileInfo Is Nothing Then
 
                 If VirtualMode Then
-                    If myCache.Contains(FileName) Then
-                        LVItem = myCache.Item(FileName)
+                    If myCache.Contains(OldF) Then
+                        LVItem = myCache.Item(OldF)
                     Else
                         LVItem = Nothing
                     End If
