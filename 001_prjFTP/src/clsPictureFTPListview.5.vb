@@ -372,12 +372,6 @@ Partial Public Class clsPictureFTPListview
                                             MoveDir(dFTP, dragFtpProps, True, Nothing, False, False)
                                         End If
                                     End If
-                                Else
-                                    If dFTP.File <> "" Then
-                                        Copy(dFTP, dragFtpProps, True, Nothing, False, False)
-                                    Else
-                                        CopyDir(dFTP, dragFtpProps, True, Nothing, False, False)
-                                    End If
                                 End If
 
                                 bSuccess = True
