@@ -16,8 +16,9 @@ Partial Public Class clsPictureFTPListview
                     MsgBox(ex.Message)
                 End Try
             Catch ex As Exception
-                Dim Props As LibBrabeTro.LVItemProps = If(VirtualMode, myCache(ftpProps.Credentials.UserName & "@" & ftpProps.FullUri.ToString), Me.Items.Item(ftpProps.Credentials.UserName & "@" & ftpProps.FullUri.ToString)).Tag
-                If Not Props.Img Is Nothing Then
+                Dim Item As ListViewItem = If(VirtualMode, myCache(ftpProps.Credentials.UserName & "@" & ftpProps.FullUri.ToString), Me.Items.Item(ftpProps.Credentials.UserName & "@" & ftpProps.FullUri.ToString))
+                Dim Props As LibBrabeTro.LVItemProps = If(Item Is Nothing, Nothing, Item.Tag)
+                If Props IsNot Nothing AndAlso Not Props.Img Is Nothing Then
                     ClsGlobal.AddToUndo(ftpProps, Nothing, ClsGlobal.GetLang("Delete", "Löschen", "general"), clsUndo.EnumActionType.DeleteImg, SelLVItem, SelImagePath, ParentUndo, False, Props.Img, "")
                 Else
                     Throw New ApplicationException("Could not delete " & ftpProps.FullUri.ToString, ex)
@@ -82,7 +83,7 @@ Partial Public Class clsPictureFTPListview
                     ' above.
                     MoveDir = clsFTPWebDav.WebDavClient.Move(SourceFTPProps.GetFile, newFTPProps.FullUri.ToString, Nothing, True) = 200
                     If MoveDir = False Then Return False
-                    ClsGlobal.AddToUndo(newFTPProps, Nothing, ClsGlobal.GetLang("Move", "Verschieben", "general"), clsUndo.EnumActionType.Move, SelLVItem, SelImagePath, Nothing, False, Nothing, SourceFTPProps.FullUri.ToString)
+                    If DontAddToUndo = False Then ClsGlobal.AddToUndo(newFTPProps, Nothing, ClsGlobal.GetLang("Move", "Verschieben", "general"), clsUndo.EnumActionType.Move, SelLVItem, SelImagePath, clsUndoParent, False, Nothing, SourceFTPProps.FullUri.ToString)
                     GoTo success
                 End If
             End If
