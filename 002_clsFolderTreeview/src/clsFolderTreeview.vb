@@ -724,9 +724,11 @@ addDummy:
             Next
             If nstart > 0 Then
                 If start > -1 Then
-                    For i As Integer = nstart To word.Length - 1
+                    last = word.Length
+                    For i As Integer = start To word.Length - 1
                         If " ,.;-".IndexOf(word.Substring(i, 1)) <> -1 Then
                             last = i
+                            Exit For
                         End If
                     Next
                 End If
