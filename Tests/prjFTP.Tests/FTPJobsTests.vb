@@ -131,6 +131,9 @@ Public Class FTPJobsTests
             Assert.Contains(Path.GetFileName(local), ListedNames(h.LV))
             Assert.Equal(undos + 1, ClsGlobal.Undo.Count)
             Assert.Equal(clsUndo.EnumActionType.Create, LastUndo.ActionType)
+            h.LV.UploadFile(local, root) ' the name is taken now, so it goes up under a copy name
+            Assert.NotEqual(Path.GetFileName(local), LastUndo.ftpPropsOrig.File)
+            Assert.Contains(LastUndo.ftpPropsOrig.File, ListedNames(h.LV))
         End Using
     End Sub
 
