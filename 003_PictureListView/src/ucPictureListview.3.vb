@@ -353,10 +353,8 @@ Partial Public Class ucPictureListview
         ' An empty OldF means the item is updated in place under F.
         If OldF = "" Then OldF = F
         If InvokeRequired Then
-            Dim d As New UpdateLVItemCallBack(AddressOf UpdateLVItem)
-            ' Only F and OldF are forwarded, so isFolder and isFile take their defaults on the
-            ' UI thread.
-            Return CType(Invoke(d, New Object() {F, OldF}), ListViewItem)
+            Dim d As New Func(Of String, String, Boolean, Boolean, ListViewItem)(AddressOf UpdateLVItem)
+            Return CType(Invoke(d, New Object() {F, OldF, isFolder, isFile}), ListViewItem)
         Else
             TargetPath = ""
             gStatus = "ucPictureListview.UpdateLVItem CheckLink"
