@@ -138,10 +138,9 @@ Partial Public Class ucPictureListview
         If F Is Nothing Then F = GetInsertPath(Me.path, "New_ScannedImage.jpg", False)
 
         If Me.InvokeRequired Then
-            Dim d As New InsertLVItemImgCallback(AddressOf InsertLVItem)
-            ' Only Img and sort cross to the UI thread. F was already chosen on the calling
-            ' thread, and the remaining arguments take their defaults there.
-            Return CType(Me.Invoke(d, New Object() {Img, sort}), ListViewItem)
+            ' F was already chosen on the calling thread and crosses with the other arguments.
+            Dim tImg As Image = Img, tLarge As Image = LargeImage, tSmall As Image = SmallImage
+            Return CType(Me.Invoke(New Func(Of ListViewItem)(Function() InsertLVItem(tImg, sort, UpdateVCache, blnLoadIfvisible, tLarge, tSmall, F, blnNoMultiTask))), ListViewItem)
         Else
             ' Multi-threading is switched off for the insert, and the saved value is restored
             ' before returning.
@@ -168,6 +167,7 @@ Partial Public Class ucPictureListview
                 If Not sort Then
                     If Me.VirtualMode Then
                         Me._myCache.Add(lvItem)
+                        If UpdateVCache Then Me.VirtualListSize = Me._myCache.Count
                     Else
                         Me.Items.Add(lvItem)
                     End If
@@ -308,8 +308,8 @@ Partial Public Class ucPictureListview
         ' but ".ti." is not. _RawExtension must begin with a dot, for example ".cr2", to match.
         Dim ValidFormats As String = ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm" & If(_ShowRaw, _RawExtension, "") & "."
         If Me.InvokeRequired Then
-            Dim d As New InsertLVItemCallback(AddressOf InsertLVItem)
-            Return CType(Me.Invoke(d, New Object() {F, sort}), ListViewItem)
+            Dim tLarge As Image = LargeImage, tSmall As Image = SmallImage
+            Return CType(Me.Invoke(New Func(Of ListViewItem)(Function() InsertLVItem(F, sort, UpdateVCache, blnLoadIfvisible, tLarge, tSmall, blnIsDirectory, blnIsFile))), ListViewItem)
         Else
             Try
                 gStatus = "ucPictureListview.InsertLVItem CheckLink"
@@ -353,6 +353,7 @@ Partial Public Class ucPictureListview
                             If Not sort Then
                                 If Me.VirtualMode Then
                                     Me._myCache.Add(lvItem)
+                                    If UpdateVCache Then Me.VirtualListSize = Me._myCache.Count
                                 Else
                                     Me.Items.Add(lvItem)
                                 End If
