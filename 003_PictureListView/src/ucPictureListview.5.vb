@@ -521,7 +521,8 @@ Retry:
     Public Function RestoreLVItemFromChecked(ByVal item As CheckedItem, Optional ByVal blnAddSubItems As Boolean = False) As ListViewItem
         ' The visible text is the file name only. Name holds the full path and is the key used for
         ' lookups and renames.
-        Dim lvi As ListViewItem = Items.Add(System.IO.Path.GetFileName(item.FileName))
+        ' In virtual mode Items cannot be added to; the callers put the item in the cache.
+        Dim lvi As ListViewItem = If(VirtualMode, New ListViewItem(System.IO.Path.GetFileName(item.FileName)), Items.Add(System.IO.Path.GetFileName(item.FileName)))
         lvi.Tag = item.lvItemProps
 
         lvi.Name = item.FileName
