@@ -233,8 +233,7 @@ SavePrompt:
                     If blnSaved = False Then
                         If Not String.IsNullOrEmpty(strOldFile) Then
 
-                            If undo.Count = 0 OrElse
-                                undo(undo.Count - 1).OrigPath <> cdlg2.FileName Then
+                            If IO.File.Exists(strOldFile) Then
                                 My.Computer.FileSystem.RenameFile(strOldFile, System.IO.Path.GetFileName(strNewFile))
                             End If
 
@@ -475,16 +474,16 @@ SavePrompt:
                             ' Files opened elsewhere are asked to close before the rename; the
                             ' event carries the file being renamed.
                             RaiseEvent CloseAllOpenFiles(Me, New CloseAllOpenFilesEventArgs(ColIgnore))
-                            ' The undo entry is recorded before the rename on disk.
-                            AddToUndo(_SelLVItem.Name, IO.Path.Combine(IO.Path.GetDirectoryName(_SelLVItem.Name), strNewName),
-                                      GetLang("Rename", "Umbenennen", Me),
-                                   clsUndo.EnumActionType.Rename, _SelLVItem, _SelImagePath, Nothing, False, Nothing, "")
                             RemoveFromRedo(_SelLVItem)
 
 
                             ' RenameFile accepts a plain name only. A name that contains a path
                             ' throws, and the Catch cancels the edit.
                             My.Computer.FileSystem.RenameFile(_SelLVItem.Name, strNewName)
+                            ' The undo entry is recorded once the rename on disk succeeded.
+                            AddToUndo(_SelLVItem.Name, IO.Path.Combine(IO.Path.GetDirectoryName(_SelLVItem.Name), strNewName),
+                                      GetLang("Rename", "Umbenennen", Me),
+                                   clsUndo.EnumActionType.Rename, _SelLVItem, _SelImagePath, Nothing, False, Nothing, "")
 
                         Catch ex As Exception
                             e.CancelEdit = True
@@ -545,11 +544,11 @@ SavePrompt:
                     ' The watchers for the folder are disabled before it is renamed. On failure
                     ' they are updated back to the unchanged path.
                     DisableWatchers(_SelLVItem.Name, True)
+                    RemoveFromRedo(_SelLVItem.Name)
+                    My.Computer.FileSystem.RenameDirectory(_SelLVItem.Name, strNewName)
                     AddToUndo(_SelLVItem.Name, IO.Path.Combine(IO.Path.GetDirectoryName(_SelLVItem.Name), strNewName),
                               GetLang("Rename", "Umbenennen", Me),
                                clsUndo.EnumActionType.Rename, _SelLVItem, _SelImagePath, Nothing, False, Nothing, "")
-                    RemoveFromRedo(_SelLVItem.Name)
-                    My.Computer.FileSystem.RenameDirectory(_SelLVItem.Name, strNewName)
 
 
                 Catch ex As Exception
