@@ -300,7 +300,8 @@ Partial Public Class UCPBox
     Public Property Scale() As Single
         Set(ByVal Value As Single)
             ' Fit mode is cleared first. Otherwise ScalePicture would call Fit and the new scale
-            ' would be ignored.
+            ' would be ignored. Fit switched scrolling off; a zoom needs it back.
+            If _blnFit Then AutoScroll = True
             _blnFit = False
             _Scale = Value
             SizeMode = PictureBoxSizeMode.Zoom
