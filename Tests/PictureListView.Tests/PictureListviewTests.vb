@@ -247,6 +247,30 @@ Public Class PictureListviewTests
     End Sub
 
     <Fact>
+    Public Sub VirtualMode_InsertedPictureAndRenamedFolderShowOnce()
+        LV.LoadListView(Dir, True, True)
+        Application.DoEvents()
+        Assert.Equal(4, LV.VirtualListSize)
+        LV.InsertLVItem(New Bitmap(30, 20), False, True, True)
+        Assert.Equal(5, LV.VirtualListSize)
+        Directory.Move(Path.Combine(Dir, "sub"), Path.Combine(Dir, "sub2"))
+        LV.UpdateLVItem(Path.Combine(Dir, "sub2"), Path.Combine(Dir, "sub"), True, False)
+        Assert.Equal(5, LV.myCache.Count)
+        Assert.Equal(1, LV.myCache.Cast(Of ListViewItem).Count(Function(i) i.Text = "sub2"))
+    End Sub
+
+    <Fact>
+    Public Sub InsertFromWorkerThread_KeepsTheGivenName()
+        Load()
+        Dim f As String = Path.Combine(Dir, "scan.jpg")
+        Dim t = Threading.Tasks.Task.Run(Function() LV.InsertLVItem(New Bitmap(30, 20), False, True, False, Nothing, Nothing, f))
+        While Not t.IsCompleted
+            Application.DoEvents()
+        End While
+        Assert.Equal(f, t.Result.Name)
+    End Sub
+
+    <Fact>
     Public Sub DeleteLVItem_MovesSelectionOffTheDeletedItem()
         Load()
         LV.SelImagePath = Path.Combine(Dir, "b.jpg")

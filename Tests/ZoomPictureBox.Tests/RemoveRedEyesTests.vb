@@ -28,4 +28,26 @@ Public Class RemoveRedEyesTests
             Assert.Equal(200, src.GetPixel(c.X - 5, c.Y).R)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub RemoveThenUndo_ReturnsNothing()
+        ClsGlobal.gStatusProgressbar = New ClsGlobal.NonErrorToolStripProgressBar(New ToolStripProgressBar())
+        Dim src As New Bitmap(100, 100)
+        Using g = Graphics.FromImage(src)
+            g.Clear(Color.FromArgb(200, 40, 40))
+        End Using
+        Using f As New frmRemoveRedEyes
+            AddHandler f.Shown, Sub()
+                                    Dim pb = DirectCast(f.Controls("pBox"), UCPBox).Pbox
+                                    Dim s As Double = Math.Min(pb.ClientSize.Width / 100, pb.ClientSize.Height / 100)
+                                    Dim ox As Double = (pb.ClientSize.Width - 100 * s) / 2, oy As Double = (pb.ClientSize.Height - 100 * s) / 2
+                                    UCPBoxTests.Drag(pb, CInt(ox + 20 * s), CInt(oy + 20 * s), CInt(ox + 60 * s), CInt(oy + 60 * s))
+                                    DirectCast(f.Controls("btnRemove"), Button).PerformClick()
+                                    DirectCast(f.Controls("btnUndo"), Button).PerformClick()
+                                    DirectCast(f.Controls("btnOK"), Button).PerformClick()
+                                End Sub
+            Assert.Null(f.EditBitmap(src))
+            Assert.InRange(f.selRect.Width, 38, 42)
+        End Using
+    End Sub
 End Class

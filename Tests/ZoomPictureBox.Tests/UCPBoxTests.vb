@@ -83,6 +83,15 @@ Public Class UCPBoxTests
     End Sub
 
     <Fact>
+    Public Sub ZoomAfterFit_CanScroll()
+        Using f As New Form
+            Dim u = Host(f)
+            u.Scale = 4
+            Assert.True(u.AutoScroll)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Load_ShowsLocalPictureAndKeepsItsStream()
         Dim file As String = Path.Combine(Path.GetTempPath(), "ucpbox_load.png")
         Gradient().Save(file, Imaging.ImageFormat.Png)
