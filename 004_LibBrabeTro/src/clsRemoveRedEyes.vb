@@ -99,6 +99,8 @@ Public Class clsThreadRedEyes
             Threading.Thread.Sleep(0)
         Loop
         b.UnlockBits(bmd)
+        manual.Close()
+        Return True
     End Function
     Public ReadOnly Property colRedEyes() As ObjectModel.Collection(Of clsRemoveRedEyes)
         Get
