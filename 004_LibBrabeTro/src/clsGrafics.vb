@@ -1631,7 +1631,7 @@ Public Class clsGrafics
                 cmd = cmd.Replace("$Thumb", """" & tmpPath & """")
 
                 ClsGlobal.gStatus = "clsGetImgThumbRaw.GetImageRawThumb Start " & RawProgram & " cmd: " & cmd
-                Dim p As New Process
+                Using p As New Process
                 Dim pinfo As ProcessStartInfo = p.StartInfo
 
                 pinfo.FileName = RawProgram
@@ -1709,6 +1709,7 @@ Public Class clsGrafics
                     MsgBox(String.Format(ClsGlobal.GetLang("CouldNotCreateRawThumbfor", "Miniaturansicht für {0} konnte nicht generiert werden!", "general"), F))
                     Exit Do
                 End If
+                End Using
             Loop
             ClsGlobal.gStatus = "clsGetImgThumbRaw.GetImageRawThumb Finished"
             Return thumb
