@@ -2004,9 +2004,9 @@ Public Class clsGrafics
 
 
     ''' <summary>
-    ''' Draws up to Number randomly chosen thumbnails from folder F onto BackImage and returns
-    ''' it. BackImage is changed in place. Returns Nothing when the folder holds no picture
-    ''' files.
+    ''' Draws up to Number randomly chosen thumbnails from folder F onto BackImage scaled to Size
+    ''' and returns it. A BackImage already Size x Size is itself drawn on. Returns Nothing when
+    ''' the folder holds no picture files.
     ''' </summary>
     Public Shared Function GetPictureFolderImage(ByVal Size As Integer, ByVal F As String, ByVal BackImage As Image, ByVal Number As Integer, ByVal Border As Integer) As Image
         ClsGlobal.gStatus = "clsGrafics.GetPictureFolderImage Start"
@@ -2090,7 +2090,7 @@ Public Class clsGrafics
         Dim col As Integer = (colRows - 1)
         Dim row As Integer = (colRows - 1)
         ClsGlobal.gStatus = "clsGrafics.GetPictureFolderImage Draw Images"
-        Using g As Graphics = Graphics.FromImage(BackImage)
+        Using g As Graphics = Graphics.FromImage(emptyImage)
             For x = 0 To col
                 For y As Integer = 0 To row
                     Dim z As Integer = x * colRows + y
@@ -2104,7 +2104,7 @@ Public Class clsGrafics
 
             Next x
         End Using
-        Return BackImage
+        Return emptyImage
 
     End Function
     ''' <summary>
