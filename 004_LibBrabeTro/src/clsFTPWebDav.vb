@@ -222,10 +222,10 @@ Public Class clsFTPWebDav
                         Dim Extension As String = Path.GetExtension(filename)
                         If Not String.IsNullOrEmpty(Extension) AndAlso Extension <> "." Then
                             ' The extension is searched for as a substring of the joined list, and
-                            ' the test is case-sensitive, so ".JPG" does not match. The raw
+                            ' the test ignores case, so ".JPG" matches too. The raw
                             ' extension joins the list only while ShowRaw is set. When nothing
                             ' matches, the function returns its default value, False.
-                            If (".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm" & If(clsGrafics.ShowRaw, clsGrafics.RawExtension, "") & ".").IndexOf(Extension) <> -1 Then
+                            If (".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm" & If(clsGrafics.ShowRaw, clsGrafics.RawExtension, "") & ".").IndexOf(Extension, StringComparison.OrdinalIgnoreCase) <> -1 Then
                                 Return True
                             End If
                         End If
