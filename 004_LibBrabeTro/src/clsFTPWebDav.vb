@@ -1559,8 +1559,8 @@ Public Class clsFTPWebDav
     Class ExtFileInfo
         Public Permission As String
         ''' <summary>
-        ''' Values come straight from the number parsed out of FTP listing lines. Directory2 never
-        ''' survives parsing.
+        ''' FTP listing lines give Directory or Normal by their permissions, other entries the number
+        ''' parsed after them. Directory2 never survives parsing.
         ''' </summary>
         Enum ExtFileType
             undefined = 0
@@ -1611,9 +1611,11 @@ Public Class clsFTPWebDav
 
                 Dim eM As System.Text.RegularExpressions.Match = m.Match(ExtFileInfo)
                 If eM.Success Then
-                    ' The first number after the permissions is taken as the file type. Directory2
-                    ' is folded into Directory, so callers test only one directory value.
-                    FileType = CInt(eM.Value)
+                    ' The first number after the permissions is the link count. A permission
+                    ' starting with "d" gives Directory and one starting with "-" gives Normal;
+                    ' otherwise the number is taken as the file type. Directory2 is folded into
+                    ' Directory, so callers test only one directory value.
+                    FileType = If(Permission.StartsWith("d"), ExtFileType.Directory, If(Permission.StartsWith("-"), ExtFileType.Normal, CType(CInt(eM.Value), ExtFileType)))
                     If FileType = ExtFileType.Directory2 Then
                         FileType = ExtFileType.Directory
                     End If
