@@ -67,6 +67,7 @@ Public Class ColTests
         Assert.Equal(ExtFileInfo.ExtFileType.File, f.FileType)
         Assert.Equal(2048, f.Size)
         Assert.Equal(New Date(Now.Year, 3, 5, 12, 30, 0), f.Date)
+        Assert.Equal(ExtFileInfo.ExtFileType.Directory, New ExtFileInfo("drwxr-xr-x 2 user group 4096 Mar 5 12:30 sub").FileType)
         Dim d As New ExtFileInfo("/dav/pics/" & ChrW(8) & "<d:resourcetype xmlns:d=""DAV:""><d:collection/></d:resourcetype>" &
                                  "<d:getlastmodified xmlns:d=""DAV:"">Tue, 05 Mar 2024 12:30:00 GMT</d:getlastmodified>")
         Assert.Equal(ExtFileInfo.ExtFileType.Directory, d.FileType)
