@@ -334,8 +334,8 @@ Public Class clsFTPWebDav
                 WebDavClient.Pass = Credentials.Password
                 WebDavClient.User = Credentials.UserName
                 WebDavClient.UploadImage(img, FileName)
-                ' Only 200 counts as success here.
-                Return WebDavClient.statusCode = HttpStatusCode.OK
+                ' 200 or 201 counts as success, as in UploadFile.
+                Return WebDavClient.statusCode = HttpStatusCode.OK OrElse WebDavClient.statusCode = HttpStatusCode.Created
             End If
             Throw New ApplicationException("Wrong Scheme!")
         End If
@@ -588,10 +588,11 @@ Public Class clsFTPWebDav
             WebDavClient.BasePath = createDirPath.LocalPath
             WebDavClient.User = Credentials.UserName
             WebDavClient.Pass = Credentials.Password
-            ' The WebDAV destination is the full parent URI plus the new name, and only 200 counts
-            ' as success. FTP's RenameTo below takes the bare name.
+            ' The WebDAV destination is the full parent URI plus the new name, and 200, 201 or 204
+            ' counts as success. FTP's RenameTo below takes the bare name.
             NewName = tmpFTPProps.GetDirectory & "/" & NewName
-            Return WebDavClient.Move(tmpFTPProps.GetFile, NewName, Nothing, True) = 200
+            Dim moveStatus As Integer = WebDavClient.Move(tmpFTPProps.GetFile, NewName, Nothing, True)
+            Return moveStatus = 200 OrElse moveStatus = 201 OrElse moveStatus = 204
         End If
         request = CType(WebRequest.Create(ServerURI), FtpWebRequest)
         request.UsePassive = Passive
@@ -655,8 +656,8 @@ Public Class clsFTPWebDav
             WebDavClient.User = Credentials.UserName
             WebDavClient.Pass = Credentials.Password
             WebDavClient.Delete(tmpFTPProps.GetFile)
-            ' WebDAV success here is 200 only.
-            Return WebDavClient.statusCode = HttpStatusCode.OK
+            ' WebDAV success here is 200 or 204.
+            Return WebDavClient.statusCode = HttpStatusCode.OK OrElse WebDavClient.statusCode = HttpStatusCode.NoContent
         End If
 
         request = CType(WebRequest.Create(ServerURI), FtpWebRequest)
