@@ -426,10 +426,12 @@ Public Class clsFTPWebDav
         Try
             Dim arrDetails As String() = ListDirectoryDetails(ftpProps)
             If Not arrDetails Is Nothing Then
-                ' A single listing line is returned without comparing its name. With several
-                ' lines, the one whose Name equals file exactly is returned.
+                ' The line whose Name equals file exactly is returned, also when it is the only
+                ' one, so the lone entry of a listed folder is not taken for the folder itself.
                 If arrDetails.Length = 1 Then
-                    Return New ExtFileInfo(arrDetails(0))
+                    Dim oneExtFileInfo As New ExtFileInfo(arrDetails(0))
+                    If oneExtFileInfo.Name = file Then Return oneExtFileInfo
+                    Return Nothing
                 ElseIf arrDetails.Length = 0 Then
                     Return Nothing
                 Else
