@@ -977,9 +977,11 @@ Public Class clsFTPWebDav
                     FTPStream.Close()
                     FTPStream.Dispose()
                     FTPStream = Nothing
-                    oReadStream.Close()
-                    oReadStream.Dispose()
-                    oReadStream = Nothing
+                    If oReadStream IsNot Nothing Then
+                        oReadStream.Close()
+                        oReadStream.Dispose()
+                        oReadStream = Nothing
+                    End If
                 End Try
                 Return True
             Else
@@ -1164,6 +1166,7 @@ Public Class clsFTPWebDav
 
         MakeDir(tmpFTPProps)
         Dim aDir() As String = ListDirectoryDetails(SourceFTPProps)
+        If aDir Is Nothing Then Return True
         For Each sDir As String In aDir
             Dim tmpFileExt = New ExtFileInfo(sDir)
             If tmpFileExt.FileType = ExtFileInfo.ExtFileType.Normal Then
