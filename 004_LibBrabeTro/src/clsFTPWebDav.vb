@@ -1461,7 +1461,7 @@ Public Class clsFTPWebDav
         Dim Extensions As String
         Extensions = ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm" & If(clsGrafics.ShowRaw, clsGrafics.RawExtension, "")
         Dim i As Integer, j As Integer
-        tmpImage = clsGrafics.GetThumb(Size, BackImage, False)
+        Dim returnImage As Image = clsGrafics.GetThumb(Size, BackImage, False)
 
         Dim DirList As String() = ListDirectory(FTPProps)
 
@@ -1522,9 +1522,9 @@ Public Class clsFTPWebDav
         Dim l As Integer = GridW - 1
         gStatus = "clsFTPWebDav.GetPictureFolderImage Draw Images"
 
-        ' Draws straight onto the caller's BackImage, which is also the return value, so the
-        ' caller's image is changed.
-        Using g As Graphics = Graphics.FromImage(BackImage)
+        ' Draws onto BackImage scaled to Size, which is also the return value. A BackImage already
+        ' Size x Size is itself changed.
+        Using g As Graphics = Graphics.FromImage(returnImage)
             tmpNumber = 0
             Dim K0 As Integer
             Dim L0 As Integer
@@ -1539,7 +1539,7 @@ Public Class clsFTPWebDav
                         g.DrawImage(thumbImages(iNumber), K0 * tmpSize + Border, L0 * tmpSize + Border, tmpSize, tmpSize)
 
                         ' Each thumbnail is disposed once it is drawn. Cells without a picture
-                        ' keep what BackImage already shows.
+                        ' keep what the background already shows.
                         thumbImages(iNumber).Dispose()
                         thumbImages(iNumber) = Nothing
 
@@ -1549,7 +1549,7 @@ Public Class clsFTPWebDav
         End Using
 
 
-        Return BackImage
+        Return returnImage
     End Function
     ''' <summary>
     ''' Removes one trailing "/" only. Strings under two characters, including "/", are returned
