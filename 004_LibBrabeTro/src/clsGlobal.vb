@@ -195,14 +195,15 @@ Partial Public Class ClsGlobal
 
     Public Shared Sub DoEvents(Optional ByVal Ticks As Long = 0)
         Static intCallDepth As Integer
+        Static intOwnerThread As Integer
         Dim t As Long = Now.Ticks
         Try
-            ' Ticks are 100 ns each, so 20,000,000 is two seconds. A caller that arrives while
-            ' another call is pumping spins here. After two seconds the depth is forced to
-            ' zero, so a stale count cannot block forever. A nested call from the UI thread
-            ' itself waits the full two seconds, because the outer call cannot return in the
-            ' meantime.
-            While intCallDepth > 0
+            ' Ticks are 100 ns each, so 20,000,000 is two seconds. A caller on another thread
+            ' that arrives while a call is pumping spins here. After two seconds the depth is
+            ' forced to zero, so a stale count cannot block forever. A nested call from the
+            ' pumping thread itself goes on at once, because the outer call cannot return in
+            ' the meantime.
+            While intCallDepth > 0 AndAlso intOwnerThread <> System.Threading.Thread.CurrentThread.ManagedThreadId
                 System.Threading.Thread.Sleep(0)
                 If Now.Ticks - t >= 20000000 Then
                     intCallDepth = 0
@@ -210,6 +211,7 @@ Partial Public Class ClsGlobal
             End While
 
             intCallDepth = intCallDepth + 1
+            intOwnerThread = System.Threading.Thread.CurrentThread.ManagedThreadId
             t = Now.Ticks
             ' The pump always runs at least once. Ticks is a duration in 100 ns units, so
             ' 5,000,000 keeps pumping for half a second. With the default of 0 it makes one
