@@ -1753,6 +1753,7 @@ Partial Public Class ClsGlobal
                         End Using
                         SaveSetting("PhotoPrinter", "Settings", "RegAutoPlay", CStr(False))
                     End If
+                    AutoPlayHandler = True
                 Catch ex As UnauthorizedAccessException
                     MessageBox.Show(GetLang("AdminRightsrequired", "Sie müssen Administrator sein, um die Registry zu verändern!"), "Admin required", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Catch ex As Exception
@@ -1780,8 +1781,9 @@ Partial Public Class ClsGlobal
                                 .UseShellExecute = False
                             End With
                             Try
-                                Dim p As Process = Process.Start(info)
-                                If p.WaitForExit(30000) Then Exit Do
+                                Using p As Process = Process.Start(info)
+                                    If p.WaitForExit(30000) Then AutoPlayHandler = True : Exit Do
+                                End Using
                                 Throw New ApplicationException("RegisterApp failed!")
                             Catch ex As Exception
                                 MsgBox(ex.Message)
@@ -1793,7 +1795,7 @@ Partial Public Class ClsGlobal
         Else
             Try
                 If Not blnRemove Then
-                    Using regClass As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Classes", RegistryKeyPermissionCheck.ReadWriteSubTree, RegistryRights.CreateSubKey).CreateSubKey(Name, RegistryKeyPermissionCheck.ReadWriteSubTree)
+                    Using regClasses As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Classes", RegistryKeyPermissionCheck.ReadWriteSubTree, RegistryRights.CreateSubKey), regClass As RegistryKey = regClasses.CreateSubKey(Name, RegistryKeyPermissionCheck.ReadWriteSubTree)
                         Using regImport As RegistryKey = regClass.CreateSubKey("shell\import\command")
                             regImport.SetValue(Nothing, """" & path & """ ""-i"" ""%1""")
                         End Using
@@ -1802,11 +1804,13 @@ Partial Public Class ClsGlobal
                         End Using
                     End Using
                 Else
-                    Registry.CurrentUser.OpenSubKey("Software\Classes", RegistryKeyPermissionCheck.ReadWriteSubTree, RegistryRights.Delete).DeleteSubKeyTree(Name)
+                    Using regClasses As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Classes", RegistryKeyPermissionCheck.ReadWriteSubTree, RegistryRights.Delete)
+                        regClasses.DeleteSubKeyTree(Name)
+                    End Using
                 End If
 
                 If Not blnRemove Then
-                    Using regHandler As RegistryKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\AutoPlayHandlers", RegistryKeyPermissionCheck.ReadWriteSubTree, RegistryRights.CreateSubKey).CreateSubKey("Handlers\" & Name & "AutoPlay", RegistryKeyPermissionCheck.ReadWriteSubTree)
+                    Using regHandlers As RegistryKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\AutoPlayHandlers", RegistryKeyPermissionCheck.ReadWriteSubTree, RegistryRights.CreateSubKey), regHandler As RegistryKey = regHandlers.CreateSubKey("Handlers\" & Name & "AutoPlay", RegistryKeyPermissionCheck.ReadWriteSubTree)
                         regHandler.SetValue("Action", "BrabeTro")
                         regHandler.SetValue("DefaultIcon", path)
                         regHandler.SetValue("InvokeProgID", Name)
@@ -1814,11 +1818,13 @@ Partial Public Class ClsGlobal
                         regHandler.SetValue("Provider", "BrabeTro")
                     End Using
                 Else
-                    Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\AutoPlayHandlers\Handlers", RegistryKeyPermissionCheck.ReadWriteSubTree, RegistryRights.Delete).DeleteSubKey(Name & "AutoPlay")
+                    Using regHandlers As RegistryKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\AutoPlayHandlers\Handlers", RegistryKeyPermissionCheck.ReadWriteSubTree, RegistryRights.Delete)
+                        regHandlers.DeleteSubKey(Name & "AutoPlay")
+                    End Using
                 End If
 
                 If Not blnRemove Then
-                    Using regEvent As RegistryKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\AutoPlayHandlers", RegistryKeyPermissionCheck.ReadWriteSubTree, RegistryRights.CreateSubKey).CreateSubKey("EventHandlers\ShowPicturesOnArrival", RegistryKeyPermissionCheck.ReadWriteSubTree)
+                    Using regHandlers As RegistryKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\AutoPlayHandlers", RegistryKeyPermissionCheck.ReadWriteSubTree, RegistryRights.CreateSubKey), regEvent As RegistryKey = regHandlers.CreateSubKey("EventHandlers\ShowPicturesOnArrival", RegistryKeyPermissionCheck.ReadWriteSubTree)
                         regEvent.SetValue(Name & "AutoPlay", String.Empty)
                     End Using
                     SaveSetting("PhotoPrinter", "Settings", "RegAutoPlay", CStr(True))
@@ -1828,6 +1834,7 @@ Partial Public Class ClsGlobal
                     End Using
                     SaveSetting("PhotoPrinter", "Settings", "RegAutoPlay", CStr(False))
                 End If
+                AutoPlayHandler = True
             Catch ex As UnauthorizedAccessException
                 MessageBox.Show(GetLang("AdminRightsrequired", "Sie müssen Administrator sein, um die Registry zu verändern!"), "Admin required", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Catch ex As Exception
