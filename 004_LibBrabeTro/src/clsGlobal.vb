@@ -1462,12 +1462,11 @@ Partial Public Class ClsGlobal
             Next
         End If
 
-        ' Line breaks become %0D and %0A because the whole message travels as one mailto URI;
-        ' all other characters are passed as given. Attachments are quoted and separated by
+        ' Subject and body are percent-encoded, line breaks becoming %0D and %0A, because the
+        ' whole message travels as one mailto URI. Attachments are quoted and separated by
         ' spaces.
-        Body = Body.Replace(ControlChars.Cr, "%0D")
-        Body = Body.Replace(ControlChars.Lf, "%0A")
-        mailto = "mailto:" & address & "?subject=" & Subject & "&body=" & Body & "" & If(String.IsNullOrEmpty(sAttachments), "", "&attachment=" & sAttachments & "")
+        Body = Uri.EscapeDataString(Body)
+        mailto = "mailto:" & address & "?subject=" & Uri.EscapeDataString(Subject) & "&body=" & Body & "" & If(String.IsNullOrEmpty(sAttachments), "", "&attachment=" & sAttachments & "")
         If Not c Is Nothing Then
             c.Cursor = Cursors.WaitCursor
         End If
@@ -1584,8 +1583,6 @@ Partial Public Class ClsGlobal
     Public Shared Sub SendMail(ByVal address As String, ByVal Subject As String, ByVal Body As String, Optional ByVal attachments As String() = Nothing, Optional ByVal c As System.Windows.Forms.Control = Nothing)
 
         Dim sAttachments As String = ""
-        Body = Body.Replace(ControlChars.Cr, "%0D")
-        Body = Body.Replace(ControlChars.Lf, "%0A")
         Dim m As System.Net.Mail.MailMessage
         m = New System.Net.Mail.MailMessage("noreply@test.org", If(String.IsNullOrEmpty(address), "test@test.org", address), Subject, Body)
         If Not attachments Is Nothing Then
@@ -1604,6 +1601,8 @@ Partial Public Class ClsGlobal
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
+        s.Dispose()
+        m.Dispose()
 
     End Sub
 
