@@ -1629,7 +1629,7 @@ Partial Public Class ClsGlobal
         ' stripped when blnRemove is set; a name without one gets it added in front. 7 and
         ' Urlaub.jpg give _00007_Urlaub.jpg, and 12 and _00007_Urlaub.jpg give
         ' _00012_Urlaub.jpg.
-        Dim regBak As New Regex("_\d{5}.*_")
+        Dim regBak As New Regex("^_\d{5}_")
         Dim MBak As Match = regBak.Match(Text)
         If MBak.Success Then
             If Not blnRemove Then
