@@ -116,6 +116,11 @@ Public Class GlobalTests
         Assert.Equal(Path.Combine(dir, "Kopie 1 von S"), ClsGlobal.GetcopyDir(dir, "S"))
     End Sub
 
+    <Fact> Public Sub Number_RenumbersOnlyThePrefix()
+        Assert.Equal("_00012_Urlaub_2020.jpg", ClsGlobal.Number(12, "_00007_Urlaub_2020.jpg"))
+        Assert.Equal("Urlaub_2020.jpg", ClsGlobal.Number(0, "_00007_Urlaub_2020.jpg", True))
+    End Sub
+
     <Fact> Public Sub InitCMenu_MovesEveryItem()
         Dim src As New ToolStripMenuItem("Edit"), dest As New ContextMenuStrip
         src.DropDownItems.Add("Copy") : src.DropDownItems.Add("Paste")
