@@ -139,7 +139,7 @@ Public Class frmSRFiles
         Else
             btnSearch.Enabled = False
         End If
-        tslbl1.Text = ""
+        If Not (chkRegEx.Checked AndAlso txtSearch.Text.Length > 0 AndAlso _RegEx Is Nothing) Then tslbl1.Text = ""
         tspb1.Value = 0
     End Sub
 
@@ -545,9 +545,15 @@ Public Class frmSRFiles
             If Not chkRegEx.Checked Then
                 ' Start 1 and count -1 replace every occurrence. Binary compares case-sensitively
                 ' and Text ignores case. For example, with case ignored, "img" replaced by "Foto"
-                ' turns "IMG_IMG.jpg" into "Foto_Foto.jpg".
+                ' turns "IMG_IMG.jpg" into "Foto_Foto.jpg". In whole-word mode only occurrences
+                ' between the word borders of ChkFoundWholeWord are replaced.
+                If chkHoleWord.Checked Then
+                    strnewFilname = Regex.Replace(f, "(?<=^|[ ,.;_])" & Regex.Escape(Me.txtSearch.Text) & "(?=$|[ ,.;_])", Me.txtreplace.Text.Replace("$", "$$"), _
+                                If(chkOptionCompare.Checked, RegexOptions.None, RegexOptions.IgnoreCase))
+                Else
                 strnewFilname = Replace(f, Me.txtSearch.Text, Me.txtreplace.Text, 1, -1, _
                                 If(chkOptionCompare.Checked, Microsoft.VisualBasic.CompareMethod.Binary, Microsoft.VisualBasic.CompareMethod.Text))
+                End If
             Else
                 ' The replacement text may use $1 to $9 for the groups of the search pattern, as
                 ' offered in the replace menu.
@@ -638,7 +644,7 @@ Public Class frmSRFiles
         myTIP = cmnuRegExSearch.Items.Add(GetLang("Credits", "Credits", Me))
         'Get Credits
         XN = oReg.ChildNodes(0).NextSibling
-        Do Until XN.NodeType = XmlNodeType.Comment
+        Do Until XN Is Nothing OrElse XN.NodeType = XmlNodeType.Comment
             XN = XN.NextSibling
             If XN Is Nothing Then Exit Do
         Loop
