@@ -17,6 +17,12 @@ Public Class GraficsTests
         Using t = clsGrafics.GetThumbnailFast(50, f)
             Assert.True(t.Width <= 50 AndAlso t.Height <= 50)
         End Using
+        ' A picture already of the thumbnail size comes back usable.
+        Dim q = Path.Combine(Path.GetDirectoryName(f), "q.jpg")
+        Plain(64, 64, Color.Green).Save(q, Imaging.ImageFormat.Jpeg)
+        Using t As Bitmap = CType(clsGrafics.GetThumb(64, q, False), Bitmap)
+            Assert.True(t.GetPixel(32, 32).G > 100)
+        End Using
         Assert.True(clsGrafics.hasPictureFiles(Path.GetDirectoryName(f)))
     End Sub
 
