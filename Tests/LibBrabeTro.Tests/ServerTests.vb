@@ -26,6 +26,8 @@ Public Class ServerTests
         Dim info = ListDirectoryDetails(server, folder, "", cred, passive).Select(Function(l) New ExtFileInfo(l)).Single(Function(i) i.Name.EndsWith("p.jpg"))
         Assert.Equal(ExtFileInfo.ExtFileType.File, info.FileType)
         Assert.Equal(New FileInfo(local).Length, info.Size)
+        ' The folder's lone picture is not taken for the folder itself.
+        Assert.NotEqual(ExtFileInfo.ExtFileType.File, If(FileExistsExt(New FTPProps(server, "", folder, cred, passive, False, Nothing))?.FileType, ExtFileInfo.ExtFileType.undefined))
         Assert.True(Download(Path.Combine(dir, "back.jpg"), "p.jpg", server, folder, cred, passive))
         Assert.Equal(File.ReadAllBytes(local), File.ReadAllBytes(Path.Combine(dir, "back.jpg")))
         Using img = DownloadImage("p.jpg", server, folder, cred, passive)
