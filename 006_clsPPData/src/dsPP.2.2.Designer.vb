@@ -39,6 +39,7 @@ Partial Public Class dsPP
                         errorString &= ControlChars.NewLine & "Row deleted"
                     End If
                     MsgBox(GetLang("DBConcurrenceException", "DBConcurrencyException Row ", "general") & ex2.Row.ToString & " RowCount " & ex2.RowCount & " Row Error: " & ex2.Row.RowError.ToString & " Message: " & ex2.Message & " Content: " & errorString)
+                    Result = MsgBoxResult.Cancel
                 Catch ex As Exception
                     HandleError(ex, "cldDBRep.SaveChanges ")
                     Result = MsgBoxResult.Cancel
@@ -133,7 +134,7 @@ Partial Public Class dsPP
             Return dr
         Catch ex As Exception
             If CloseConPP Then ConPP.Close()
-            Throw New ApplicationException("dsPP.GetReader: " & ex.Message, ex.InnerException)
+            Throw New ApplicationException("dsPP.GetReader: " & ex.Message, ex)
         Finally
             dcmd = Nothing
             dr = Nothing
