@@ -328,8 +328,7 @@ Partial Public Class dsPP
                 blnConWasClosed = True
             End If
 
-            ' At least one criterion must produce a clause. Otherwise query stays empty and every
-            ' statement below ends in WHERE.
+            ' Without any criterion, query is 1=1 and every picture matches.
             s = "Select * FROM Pictures WHERE "
             If Not String.IsNullOrEmpty(wPicComment) Then
                 query = query & wPicComment
@@ -372,6 +371,7 @@ Partial Public Class dsPP
                 query = query & wDateLastChange
                 blnHasFirst = True
             End If
+            If Not blnHasFirst Then query = "1=1"
 
             Using DtCommand As New SQLiteCommand(s & query, ConPP)
                 ' DTrans is passed to every command here. Nothing runs the commands outside any
