@@ -197,14 +197,13 @@ Partial Public Class dsPP
                                     .DateCreated = DateCreated
                                 End If
 
-                                ' Stored dimensions are replaced only when the new and the
-                                ' stored values are both above zero, so a stored zero stays
-                                ' zero. Size below follows the same rule.
-                                If Width > 0 AndAlso Height > 0 AndAlso .Width > 0 AndAlso .Height > 0 Then
+                                ' Stored dimensions are replaced only by new values above zero.
+                                ' Size below follows the same rule.
+                                If Width > 0 AndAlso Height > 0 Then
                                     .Width = Width
                                     .Height = Height
                                 End If
-                                If Size > 0 AndAlso .Size > 0 Then
+                                If Size > 0 Then
                                     .Size = Size
                                 End If
                             End If
@@ -488,16 +487,15 @@ Partial Public Class dsPP
                 End If
                 If thr Is Nothing Then
                     Dim a As Integer
-                    ' Up to five attempts are made. If all fail, thr stays Nothing, the
-                    ' ThumbsFast line throws, the handler below catches it and Nothing is
-                    ' returned.
+                    ' Up to five attempts are made. If all fail, the last error goes to the
+                    ' handler below and Nothing is returned.
                     Do
                         Try
                             thr = Thumbs.AddThumbsRow(getNextMaxThumbID(Nothing), PictureRow, Size, clsGrafics.ImageToByte(Img))
                             Exit Do
                         Catch ex As Exception
                             a += 1
-                            If a < 5 Then Continue Do
+                            If a < 5 Then Continue Do Else Throw
                         End Try
                         Exit Do
                     Loop
