@@ -35,6 +35,7 @@ Partial Public Class dsPP
                 Else
                     size = IMG.Height
                 End If
+                IMG.Dispose()
                 Dim rows(0) As ThumbsRow
 
                 ' This check comes after the image is decoded. When ArrImg does not decode, the
@@ -67,7 +68,7 @@ Partial Public Class dsPP
                         Catch ex As Exception
                             counter += 1
                             If counter >= 5 Then
-                                Exit Do
+                                Throw
                             Else
                                 Continue Do
                             End If
@@ -208,6 +209,7 @@ Partial Public Class dsPP
                 If LocalTrans Then
                     DTrans.Rollback()
                 End If
+                If Not LocalTrans Then Throw
                 clsErrorHandling.HandleError(ex, "dsPP.DeletePicture")
             Finally
                 If LocalTrans Then
@@ -218,8 +220,9 @@ Partial Public Class dsPP
                 End If
             End Try
         Catch ex As Exception
-            ' Errors are reported through HandleError and not rethrown, so a caller that passed a
-            ' transaction decides itself whether to commit.
+            ' Errors are reported through HandleError. With a caller's transaction they go to the
+            ' caller, who rolls it back.
+            If Not LocalTrans AndAlso DTrans IsNot Nothing Then Throw
             clsErrorHandling.HandleError(ex, "dsPP.DeletePicture")
         Finally
             If ConWasClosed Then ConPP.Close()
@@ -352,10 +355,6 @@ Partial Public Class dsPP
                 If internalRecurse = False Then
                     _ParentCategoriesRow = Nothing
                     blnDontUpdate = False
-                    clsGlobal.gStatus = "clsDBPP.DeleteParentCat UpdateDTPictures"
-                    UpdateDTPictures(DTrans, Nothing, False)
-                    clsGlobal.gStatus = "clsDBPP.DeleteParentCat UpdateDTCat"
-                    UpdateDTCat(DTrans, Nothing, False)
                     clsGlobal.gStatus = "clsDBPP.DeleteParentCat UpdateDTParentCat"
                     UpdateDTParentCat(DTrans, Nothing, False)
                     clsGlobal.gStatus = "clsDBPP.DeleteParentCat UpdateDTCatOPics"
@@ -363,6 +362,10 @@ Partial Public Class dsPP
                     clsGlobal.gStatus = "clsDBPP.DeleteParentCat UpdateDTThumbs"
                     UpdateDTThumbs(DTrans, Nothing, False)
                     UpdateDTFavorites(DTrans, Nothing, False)
+                    clsGlobal.gStatus = "clsDBPP.DeleteParentCat UpdateDTPictures"
+                    UpdateDTPictures(DTrans, Nothing, False)
+                    clsGlobal.gStatus = "clsDBPP.DeleteParentCat UpdateDTCat"
+                    UpdateDTCat(DTrans, Nothing, False)
                     If LocalTrans Then
                         clsGlobal.gStatus = "clsDBPP.DeleteParentCat Dtrans.commit"
                         DTrans.Commit()
