@@ -79,6 +79,21 @@ Public Class CatalogueTests
     End Sub
 
     <Fact>
+    Public Sub ChangeFolderInDatabase_LeavesASiblingFolderAlone()
+        Using c As New Catalogue
+            Dim trip = c.MakeTrip()
+            Directory.CreateDirectory(trip & "2")
+            Catalogue.MakePicture(Path.Combine(trip & "2", "d.jpg"))
+            c.InsertFolder(trip, c.RootPCat)
+            c.InsertFolder(trip & "2", c.RootPCat)
+            c.DB.ChangeFolderInDatabase(trip, trip & "X")
+            Assert.Equal(Path.Combine(trip & "X", "a.jpg"), CStr(c.Scalar("SELECT File FROM Pictures WHERE Name = 'a.jpg'")))
+            Assert.Equal(Path.Combine(trip & "2", "d.jpg"), CStr(c.Scalar("SELECT File FROM Pictures WHERE Name = 'd.jpg'")))
+            Assert.Equal(trip & "2", CStr(c.Scalar("SELECT Folder FROM ParentCategories WHERE CategoryID = (SELECT ID FROM Categories WHERE Name = 'Trip2')")))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CopyCategory_AsPasteDoes()
         Using c As New Catalogue
             c.InsertFolder(c.MakeTrip(), c.RootPCat)
@@ -144,6 +159,8 @@ Public Class CatalogueTests
             Assert.Equal(3, c.DB.Pictures.Count)
             c.DB.FilldsPPTSearch("", "", "sea", "", Today.AddDays(1), Today.AddDays(2))
             Assert.Equal(0, c.DB.Pictures.Count)
+            c.DB.FilldsPPTSearch("", "", "", "")
+            Assert.Equal(3, c.DB.Pictures.Select("ID >= 0").Length)
         End Using
     End Sub
 
@@ -172,6 +189,9 @@ Public Class CatalogueTests
             c.DB.UpdateDTFavorites(Nothing, New dsPP.FavoritesRow() {fav}, True)
             Assert.Single(c.DB.GetFavoritesOfFolder(folder))
             Assert.Equal("/pics/a.jpg", CStr(c.Scalar("SELECT File FROM Favorites WHERE FolderID = " & folder.ID)))
+            fav.NodePath = "Trip"
+            c.DB.UpdateDTFavorites(Nothing, New dsPP.FavoritesRow() {fav}, True)
+            Assert.Equal("Trip", CStr(c.Scalar("SELECT NodePath FROM Favorites WHERE ID = " & fav.ID)))
         End Using
     End Sub
 
