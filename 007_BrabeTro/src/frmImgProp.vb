@@ -151,7 +151,8 @@ Public Class frmImgProp
                 value = System.Text.Encoding.UTF8.GetBytes(txt.Text & Chr(0))
                 type = clsExif.ExifDataType.ASCIIstring
             Case Else
-                Throw New ApplicationException("PropertyItem Type " & CInt(type) & " not implementet!")
+                MsgBox("PropertyItem Type " & CInt(type) & " not implementet!", MsgBoxStyle.Exclamation)
+                Exit Sub
         End Select
         clsExif.SetProperty(_img, prop.ID, value, type)
         _Changed = True
