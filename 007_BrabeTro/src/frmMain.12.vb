@@ -144,7 +144,7 @@ Partial Public Class frmMain
 
     Private Sub PrintPageLandScape(ByVal e As System.Drawing.Printing.PrintPageEventArgs, ByVal PrintPage As Integer)
         Dim blnReprint As Boolean
-        Dim blnLandScape As Boolean
+        Dim blnLandScape As Boolean = _blnImageLoaded
         Dim blnLastPage As Boolean
 
         If e.PageSettings.Landscape Then
@@ -424,7 +424,7 @@ Partial Public Class frmMain
 
     Private Sub PrintPageSqareNumbers(ByVal e As System.Drawing.Printing.PrintPageEventArgs, ByVal PrintPage As Integer)
         Dim blnReprint As Boolean
-        Dim blnLandScape As Boolean
+        Dim blnLandScape As Boolean = _blnImageLoaded
         Dim blnLastPage As Boolean
 
         Dim imgHT As Integer
