@@ -239,6 +239,7 @@ Partial Public Class frmMain
                                     GC.Collect()
                                 End If
                             End If
+                            _lPrintImg = Nothing
 
                             If Listview.VirtualMode Then
                                 currentItemB = Listview.ColSelected.Item(i)
@@ -512,6 +513,7 @@ Partial Public Class frmMain
                                     GC.Collect()
                                 End If
                             End If
+                            _lPrintImg = Nothing
 
                             If Listview.VirtualMode Then
                                 currentItemB = Listview.ColSelected.Item(i)
