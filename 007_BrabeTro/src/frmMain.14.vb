@@ -35,8 +35,8 @@ Partial Public Class frmMain
                         clsTV.UpdateTreeview(e.FullPath, e.OldFullPath, False)
                         If Not _frmViewer Is Nothing Then
                             If Not String.IsNullOrEmpty(_frmViewer.UcpB.path) Then
-                                If _frmViewer.UcpB.path.IndexOf(e.OldFullPath) <> -1 Then
-                                    _frmViewer.GetImage(_frmViewer.UcpB.path.Replace(e.OldFullPath, e.FullPath), Nothing, Nothing)
+                                If _frmViewer.UcpB.path.StartsWith(e.OldFullPath & Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase) Then
+                                    _frmViewer.GetImage(e.FullPath & _frmViewer.UcpB.path.Substring(e.OldFullPath.Length), Nothing, Nothing)
                                 End If
                             End If
                         End If
