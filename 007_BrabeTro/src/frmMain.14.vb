@@ -295,6 +295,7 @@ Ende:               If Not _frmViewer Is Nothing Then
                     WaitForRenameReady(5000)
                 Catch ex
                     MsgBox(ex.Message)
+                    gDelete = False
                     ' On failure no undo entry is kept; on success the Finally block files it
                     ' under ParentUndo.
                     undoP = Nothing
@@ -336,6 +337,7 @@ Ende:               If Not _frmViewer Is Nothing Then
                 AddToUndo(path, BakPath, GetLang("Delete", "Löschen", "general"), clsUndo.EnumActionType.delete, Nothing, Nothing, ParentUndo, False, Nothing, "")
                 UpdateWatchers(path, BakPath)
             Catch ex
+                gDelete = False
                 MsgBox(ex.Message)
             End Try
         End If
