@@ -278,8 +278,8 @@ Partial Public Class frmMain
                                 Listview.SelImagePath, Nothing, False, Nothing, "")
                         Catch webEx As WebException
                             ' If the download fails, the cached picture is inserted instead when
-                            ' the item has one. Any failure in this fallback is swallowed by the
-                            ' empty Catch below, so the loop goes on with the next item.
+                            ' the item has one. Otherwise, or when this fallback fails, the error
+                            ' is shown and the loop goes on with the next item.
                             Try
                                 Dim lvprops As LVItemProps = ftpLVItem.Tag
                                 If Not lvprops.Img Is Nothing Then
@@ -302,8 +302,11 @@ Partial Public Class frmMain
                                         Undo.RemoveAt(Undo.Count - 1)
                                         Throw ex
                                     End Try
+                                Else
+                                    MsgBox(webEx.Message)
                                 End If
-                            Catch
+                            Catch ex As Exception
+                                MsgBox(ex.Message)
                             End Try
                         End Try
                     Else
