@@ -273,7 +273,8 @@ Partial Public Class frmMain
                 Dim FTPProps As clsFTPWebDav.FTPProps = Listview.FTPProps.Clone()
                 ' Expects PathAndQuery to end in "/" and to sit below the root. Example:
                 ' "/pics/trip/" loses its last character to give "/pics/trip", the last "/" is at
-                ' index 5, and Substring(0, 5) yields "/pics".
+                ' index 5, and Substring(0, 5) yields "/pics". The server root "/" has no parent.
+                If FTPProps.FullUri.PathAndQuery.Length <= 1 Then Exit Sub
                 Dim ParentFolder As String = FTPProps.FullUri.PathAndQuery.Substring(0, FTPProps.FullUri.PathAndQuery.Substring(0, FTPProps.FullUri.PathAndQuery.Length - 1).LastIndexOf("/"))
 
                 ' Scheme and host only, so the parent folder reaches the event through Folder
