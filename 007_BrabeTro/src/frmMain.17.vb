@@ -48,7 +48,7 @@ Partial Public Class frmMain
                                 ( _
                                 ((CType(lvItem.Tag, LVItemProps)).isFile OrElse _
                                 (Not (CType(lvItem.Tag, LVItemProps)).isFolder AndAlso Not ClsGlobal.DirectoryExists(lvItem.Name))) _
-                                AndAlso (".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm.".IndexOf(System.IO.Path.GetExtension(lvItem.Name).ToLower & ".") <> -1 OrElse (Listview.blnCheckRawItems AndAlso System.IO.Path.GetExtension(lvItem.Name).ToLower = Listview.RawExtension)) _
+                                AndAlso ((System.IO.Path.GetExtension(lvItem.Name).Length > 0 AndAlso ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm.".IndexOf(System.IO.Path.GetExtension(lvItem.Name).ToLower & ".") <> -1) OrElse (Listview.blnCheckRawItems AndAlso System.IO.Path.GetExtension(lvItem.Name).ToLower = Listview.RawExtension)) _
                                 ) Then
                                 lvItem.Checked = True
                             End If
