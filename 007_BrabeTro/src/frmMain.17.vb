@@ -38,7 +38,7 @@ Partial Public Class frmMain
                         Listview.blnDontCallItemChecked = True
                         For Each lvItem In Listview.SelectedItems
                             ' Captured before the check below, so only items that were unchecked
-                            ' on entry are added to ColChecked.
+                            ' on entry and are checked now are added to ColChecked.
                             Dim blnAlreadyChecked As Boolean = lvItem.Checked
 
                             ' The extension is looked up with a trailing dot so partial names do
@@ -53,7 +53,7 @@ Partial Public Class frmMain
                                 lvItem.Checked = True
                             End If
 
-                            If blnAlreadyChecked = False Then
+                            If blnAlreadyChecked = False AndAlso lvItem.Checked Then
                                 ClsGlobal.gStatus = "frmMain.mnuCheckSelected_Click AddItemToColChecked " & lvItem.Name
                                 Dim newCheckItem As New clsCol.CheckedItem
                                 newCheckItem.lvItem = lvItem
