@@ -143,6 +143,8 @@ Partial Public Class frmMain
                 Cursor = Cursors.Default
             Catch ex As Exception
                 MsgBox(ex.Message)
+            Finally
+                Cursor = Cursors.Default
             End Try
         Else
             ' A new viewer is made when none exists or the old one is being disposed, and the
