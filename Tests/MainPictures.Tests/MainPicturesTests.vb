@@ -252,6 +252,33 @@ Public Class MainPicturesTests
     End Sub
 
     <Fact>
+    Public Sub PrintPreview_TwoPerPage_LeavesTheViewersUprightPictureUpright()
+        Dim p As String = MakeJpeg("p.jpg", 40, 60)
+        Dim lv As ListView = Folder("p.jpg")
+        Dim frm As BrabeTro.frmMain = Main()
+        Click(frm, "mnuStartViewer_Click")
+        Pump(500)
+        Dim v As Form = CType(Mb(frm, "_frmViewer"), Form)
+        Assert.Equal(p, CStr(Mb(v, "PicPath")))
+        lv.Items(p).Checked = True
+        Answer = Function(f As Form)
+                     If TypeOf f IsNot BrabeTro.frmPrintPreview Then Return False
+                     ' Drawing the preview prints its page.
+                     Dim ppc As PrintPreviewControl = CType(Mb(f, "PPC"), PrintPreviewControl)
+                     Using b As New Bitmap(ppc.Width, ppc.Height)
+                         ppc.DrawToBitmap(b, New Rectangle(Point.Empty, b.Size))
+                     End Using
+                     f.Close()
+                     Return True
+                 End Function
+        SetMb(frm, "_picsPerPage", 2)
+        Click(frm, "PrintPreviewToolStripMenuItem_Click")
+        lv.Items(p).Checked = False
+        Assert.Equal(New Size(40, 60), CType(CType(Mb(v, "UcpB"), Object).Image, Image).Size)
+        v.Hide()
+    End Sub
+
+    <Fact>
     Public Sub Print_NothingChecked_ReportsNoPictures()
         MakeJpeg("a.jpg", 80, 60)
         Dim lv As ListView = Folder("a.jpg")
