@@ -212,4 +212,25 @@ Public Class MainFoldersTests
         Click("mnuUncheck_Click")
         Assert.Equal(0, Lv.CheckedItems.Count)
     End Sub
+
+    <Fact>
+    Public Sub CheckSelected_MoreThanFive_LeavesTheSubfolderOutOfTheCheckedList()
+        Main()
+        Dim many As String = Path.Combine(Path.GetDirectoryName(Dir), "mainfolders6")
+        If Directory.Exists(many) Then Directory.Delete(many, True)
+        Directory.CreateDirectory(Path.Combine(many, "sub"))
+        For Each n As String In {"a", "b", "c", "d", "e"}
+            Using b As New Bitmap(40, 30)
+                b.Save(Path.Combine(many, n & ".jpg"), ImageFormat.Jpeg)
+            End Using
+        Next
+        Load(many)
+        Pump(500)
+        Click("SelectAllToolStripMenuItem_Click")
+        Assert.Equal(6, Lv.SelectedItems.Count)
+        Click("mnuCheckSelected_Click")
+        Assert.Equal(5, Lv.CheckedItems.Count)
+        Assert.False(Lv.ColChecked.Contains(Path.Combine(many, "sub")))
+        Click("mnuUncheck_Click")
+    End Sub
 End Class
