@@ -141,7 +141,7 @@ Public Class clsInsertOrUpdateItem
                 If Dtrans Is Nothing Then Dtrans = DBPP.ConPP.BeginTransaction() : BeginTransaction = True
 
                 'Insert File row
-                If (".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm").IndexOf(Path.GetExtension(F).ToLower) <> -1 Then
+                If Path.GetExtension(F) <> "" AndAlso (".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm").IndexOf(Path.GetExtension(F).ToLower) <> -1 Then
 
                     ' Fast path: it reuses the thumbnail already shown in the list instead of
                     ' decoding the image. It needs a plain ListViewItem, not a DataLVItem, with
@@ -420,8 +420,8 @@ Public Class clsInsertOrUpdateItem
                 Else
                     ' Non-image files are handled only as raw files, when the list shows raw files
                     ' and the extension matches exactly. Every other file gives Nothing without
-                    ' touching the database. This branch needs _lvData to be set.
-                    If _lvData.ShowRaw AndAlso Path.GetExtension(F).ToLower() = _lvData.RawExtension Then
+                    ' touching the database.
+                    If _lvData IsNot Nothing AndAlso _lvData.ShowRaw AndAlso Path.GetExtension(F).ToLower() = _lvData.RawExtension Then
                         Dim tmpPath As String
                         tmpPath = ""
                         ' The raw file's embedded thumbnail, already at ThumbSize, serves both as
