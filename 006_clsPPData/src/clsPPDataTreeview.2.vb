@@ -378,11 +378,12 @@ Partial Public Class clsPPDataTreeview
     Private Sub SetPcatImages(ByVal PCat As dsPP.ParentCategoriesRow, ByVal PPCat As dsPP.ParentCategoriesRow, Optional ByVal blnDelete As Boolean = False)
         For Each ParentNode As TreeNode In Me.Nodes.Find("Node" & PCat.ID, True)
 
-            ' The link threshold depends on blnDelete: it is 1 normally and 2 when deleting. With
-            ' 2 parents, for example, the node shows "link" normally but "Cat" when blnDelete is
-            ' set. A parent already showing a link icon forces the link icon either way.
-            If ParentNode.Parent.ImageKey.IndexOf("link") <> -1 OrElse DBPP.NumParents(PPCat.CategoriesRowByParentCatCat_Cat, Nothing) > 1 + (If(blnDelete, -1, 0) * -1) Then
-                If Not PPCat.IsSlideShow Then
+            ' The link threshold depends on blnDelete: it is 1 normally and 2 when deleting a link of
+            ' this category. With 2 parents, for example, the node shows "link" normally but "Cat"
+            ' when blnDelete is set. A parent already showing a link icon forces the link icon
+            ' either way.
+            If ParentNode.Parent.ImageKey.IndexOf("link") <> -1 OrElse DBPP.NumParents(PCat.CategoriesRowByParentCatCat_Cat, Nothing) > 1 + (If(blnDelete AndAlso PCat.CategoriesRowByParentCatCat_Cat Is PPCat.CategoriesRowByParentCatCat_Cat, -1, 0) * -1) Then
+                If Not PCat.IsSlideShow Then
                     ParentNode.ImageKey = "link"
                     ParentNode.SelectedImageKey = "link_edit"
                 Else
@@ -391,7 +392,7 @@ Partial Public Class clsPPDataTreeview
 
                 End If
             Else
-                If Not PPCat.IsSlideShow Then
+                If Not PCat.IsSlideShow Then
                     ParentNode.ImageKey = "Cat"
                     ParentNode.SelectedImageKey = "Cat_Sel"
 
