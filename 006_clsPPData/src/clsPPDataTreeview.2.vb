@@ -512,10 +512,11 @@ Partial Public Class clsPPDataTreeview
                         ' the root from being added under itself endlessly.
                         If drCatSub.ID <> drCat.ID Then
 
-                            ' If Add fails, an existing child with the same key is reused. When
-                            ' there is none, the error is raised again.
+                            ' An existing child with the same key is reused, otherwise a new one is
+                            ' added. If adding fails, the error is raised again.
                             Try
-                                ChildNode = ParentNode.Nodes.Add("Node" & drParentCategoryToAdd.ID, drCatSub.Name)
+                                ChildNode = ParentNode.Nodes("Node" & drParentCategoryToAdd.ID)
+                                If ChildNode Is Nothing Then ChildNode = ParentNode.Nodes.Add("Node" & drParentCategoryToAdd.ID, drCatSub.Name)
                             Catch ex As Exception
                                 Dim newChildNode As TreeNode
                                 newChildNode = ParentNode.Nodes("Node" & drParentCategoryToAdd.ID)
