@@ -109,6 +109,28 @@ Public Class CatalogueTests
     End Sub
 
     <Fact>
+    Public Sub DragCategoryOntoItself_ReportsNoMove()
+        Using c As New Catalogue
+            c.InsertFolder(c.MakeTrip(), c.RootPCat)
+            Dim trip = c.Tree.Nodes(0).Nodes.Cast(Of TreeNode).First(Function(n) n.Text = "Trip")
+            trip.EnsureVisible()
+            Dim pt = c.Tree.PointToScreen(New Point(trip.Bounds.X + 2, trip.Bounds.Y + 2))
+            ' The drag-over showed a move; the user picks "Move" and confirms the message.
+            Dim e As New DragEventArgs(New DataObject(trip), 0, pt.X, pt.Y, DragDropEffects.All, DragDropEffects.Move)
+            Dim tm As New Timer With {.Interval = 100}
+            AddHandler tm.Tick, Sub()
+                                    tm.Stop()
+                                    Catalogue.Invoke(c.Tree, "cmnuMove_Click", c.Tree, EventArgs.Empty)
+                                End Sub
+            tm.Start()
+            Catalogue.Answer("MessageBoxForm", DialogResult.OK)
+            Catalogue.Invoke(c.Tree, "clsTVDragDrop", c.Tree, e)
+            ' The drag source deletes the category when the drop reports Move.
+            Assert.Equal(DragDropEffects.None, e.Effect)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub RenameAndDeletePicture()
         Using c As New Catalogue
             c.InsertFolder(c.MakeTrip(), c.RootPCat)
@@ -240,6 +262,18 @@ Public Class CatalogueTests
             Catalogue.Invoke(c.Tree, "cmnuUpdate_Click", c.Tree, EventArgs.Empty)
             Assert.Equal(3L, CLng(c.Scalar("SELECT COUNT(*) FROM CategoriesOfPictures WHERE CategoryID = " & c.PCat("Trip").CategoryID)))
             Assert.Equal(3, c.List.Items.Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UpdateFolder_WithSubFoldersKeepsOneNodeEach()
+        Using c As New Catalogue
+            c.InsertFolder(c.MakeTrip(), c.RootPCat)
+            Dim trip = c.Tree.Nodes(0).Nodes.Cast(Of TreeNode).First(Function(n) n.Text = "Trip")
+            c.Tree.SelectedNode = trip
+            Catalogue.Answer("frmUpdateFolder", DialogResult.OK, Sub(f) CType(Catalogue.Ctl(f, "chkPrompt"), CheckBox).Checked = False)
+            Catalogue.Invoke(c.Tree, "cmnuUpdate_Click", c.Tree, EventArgs.Empty)
+            Assert.Equal(1, trip.Nodes.Count)
         End Using
     End Sub
 
