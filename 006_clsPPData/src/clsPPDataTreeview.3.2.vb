@@ -366,6 +366,8 @@ SkipImageAssign:
                 ' Loads when the parent category changed or when the list shows another one.
                 If drPCat IsNot _SelPCat OrElse (
                 _lvData IsNot Nothing AndAlso drPCat IsNot _lvData.ParentCategory) Then
+                    Dim prevPCat As dsPP.ParentCategoriesRow = _SelPCat
+                    Dim prevNode As TreeNode = _SelNode
                     _SelPCat = drPCat
                     _SelNode = n
                     Dim pArgs As New ParentCategorySelectEventArgs(drPCat)
@@ -373,6 +375,8 @@ SkipImageAssign:
                     ' A subscriber can set Cancel to keep the current selection. The list is then
                     ' left unchanged.
                     If pArgs.Cancel Then
+                        _SelPCat = prevPCat
+                        _SelNode = prevNode
                         e.Cancel = True
                     Else
                         If _lvData IsNot Nothing Then _lvData.LoadCategory(drPCat, _blnSelSearch, 2)
