@@ -267,6 +267,7 @@ Partial Public Class clsPPDataTreeview
                                 DatenbankStand = False
                                 Dtrans.Rollback()
                                 Me.DBPP.RejectChanges()
+                                HandleError(ex, "clsPPDataTreeview.clsTVDragDrop")
                             Finally
                                 Me.Cursor = Cursors.Default
                                 If blnTransActionCreated Then
@@ -363,6 +364,7 @@ Partial Public Class clsPPDataTreeview
                         CopySuccessful = False
                         Dtrans.Rollback()
                         Me.DBPP.RejectChanges()
+                        HandleError(ex, "clsPPDataTreeview.InsertFTPWebDav")
                     Finally
                         Me.Cursor = Cursors.Default
                         If blnTransActionCreated Then
