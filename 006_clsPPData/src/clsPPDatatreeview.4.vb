@@ -109,7 +109,7 @@ Partial Public Class clsPPDataTreeview
                         Case clsGlobal.enumCopyMove.Move, clsGlobal.enumCopyMove.Link 'Move
                             ' Move and Link both create the dragged category under the target. The
                             ' effect tells clsTVItemDrag whether to delete the original.
-                            Dim NewCatOPic As dsPP.ParentCategoriesRow = Me.DBPP.AddCategory(MovedNodeProps.CategoryRow, sNodeProps.CategoryRow, MovedNodeProps.ParentCategoryRow.Folder, MovedNodeProps.ParentCategoryRow.AddFilesOnCheck, MovedNodeProps.ParentCategoryRow.RemoveFilesOnCheck, Nothing)
+                            Dim NewCatOPic As dsPP.ParentCategoriesRow = Me.DBPP.AddCategory(MovedNodeProps.CategoryRow, sNodeProps.CategoryRow, If(MovedNodeProps.ParentCategoryRow.IsFolderNull, Nothing, MovedNodeProps.ParentCategoryRow.Folder), MovedNodeProps.ParentCategoryRow.AddFilesOnCheck, MovedNodeProps.ParentCategoryRow.RemoveFilesOnCheck, Nothing)
                             If CopyMove = clsGlobal.enumCopyMove.Move Then
                                 e.Effect = DragDropEffects.Move
                             ElseIf CopyMove = clsGlobal.enumCopyMove.Link Then
