@@ -75,6 +75,7 @@ Partial Public Class clsPPDataTreeview
 
                 End Select
             Catch ex As dsPP.CategoryMayNotBeAddedToItselfException
+                e.Effect = DragDropEffects.None
                 Dim Name As String = "CategoryMayNotBeAddedToItself"
                 Dim Description As String = "Eine Kategorie kann nicht zu sich selbst hinzugefügt werden!"
                 MessageBox.Show(ClsGlobal.GetLang(Name, Description, Me),
@@ -82,6 +83,7 @@ Partial Public Class clsPPDataTreeview
                                 MessageBoxButtons.OK,
                                 MessageBoxIcon.Error)
             Catch ex As Exception
+                e.Effect = DragDropEffects.None
                 clsErrorHandling.HandleError(ex, "clsPPDataTreeview.clsTVDragDrop")
             End Try
 
