@@ -50,7 +50,7 @@ Partial Public Class clsPPDataTreeview
                         ' deletes the original parent-category entry.
                         Dim NewParentCategoriesRow As dsPP.ParentCategoriesRow = DBPP.AddCategory(SourceProps.CategoryRow, _
                                                                                                   DestNodeProps.CategoryRow, _
-                                                                                                  SourceProps.ParentCategoryRow.Folder, _
+                                                                                                  If(SourceProps.ParentCategoryRow.IsFolderNull, Nothing, SourceProps.ParentCategoryRow.Folder), _
                                                                                                   SourceProps.ParentCategoryRow.AddFilesOnCheck, _
                                                                                                   SourceProps.ParentCategoryRow.RemoveFilesOnCheck, _
                                                                                                   Nothing)
