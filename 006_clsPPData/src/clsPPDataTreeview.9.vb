@@ -259,7 +259,7 @@ Partial Public Class clsPPDataTreeview
                         Dim row As dsPP.ParentCategoriesRow
                         ' The new link copies the folder and the add and remove on check settings
                         ' from the source's parent-category row.
-                        row = DBPP.AddCategory(DataSource.CategoryRow, rowNode.CategoryRow, DataSource.ParentCategoryRow.Folder, DataSource.ParentCategoryRow.AddFilesOnCheck, DataSource.ParentCategoryRow.RemoveFilesOnCheck, Nothing)
+                        row = DBPP.AddCategory(DataSource.CategoryRow, rowNode.CategoryRow, If(DataSource.ParentCategoryRow.IsFolderNull, Nothing, DataSource.ParentCategoryRow.Folder), DataSource.ParentCategoryRow.AddFilesOnCheck, DataSource.ParentCategoryRow.RemoveFilesOnCheck, Nothing)
                         If Not row Is Nothing Then
                             ' For a cut, the old link is removed from this tree, from the other
                             ' nodes of that parent category and from the database. gcutNode is
@@ -472,7 +472,7 @@ Partial Public Class clsPPDataTreeview
             row = _SelNode.Tag
             Msg = ""
             Msg &= GetLang("ParentCategory", "Übergeordnete Kategorie: ", Me) & row.CategoryRowParent.Name & vbCrLf
-            Msg &= GetLang("ParentCategoryFolder", "Ordner: ", Me) & row.ParentCategoryRow.Folder & vbCrLf
+            Msg &= GetLang("ParentCategoryFolder", "Ordner: ", Me) & If(row.ParentCategoryRow.IsFolderNull, "", row.ParentCategoryRow.Folder) & vbCrLf
             Msg &= GetLang("Category", "Kategorie: ", Me) & row.CategoryRow.Name & vbCrLf
             MsgBox(Msg, MsgBoxStyle.Information, "Properties")
         End If
