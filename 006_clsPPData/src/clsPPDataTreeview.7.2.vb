@@ -202,6 +202,7 @@ Partial Public Class clsPPDataTreeview
                         ftpProps.Credentials, ftpProps.Passive, ftpProps.ReadOnly, mystrFileArray)
                     InsertFolder(ftpInfo, ParentCat, recurse, prompt, blnCreateNewCategory,
                        IsSlideShow, Comment, Description, blnThumbsFast, DTrans)
+                    DBPP.blnDontUpdate = True
                 End If
                 ' gBLNEsc is checked after every entry. A cancel inside a subfolder also ends the
                 ' parent loops, because the flag is still set when the recursion returns.
