@@ -955,7 +955,7 @@ Public Class clsPictureDataListview
             If blnESC Then Exit For
             If LibBrabeTro.ClsGlobal.gBLNEsc Then Exit Sub
             Dim LVItem As ListViewItem = ColItem.lvItem
-            Dim blnDontCheckAddCache As Boolean
+            Dim blnDontCheckAddCache As Boolean = False
 
             If String.IsNullOrEmpty(LVItem.Name) OrElse String.IsNullOrEmpty(LVItem.Text) Then
                 'nur wenn nicht von datei gezeichnet
@@ -1026,7 +1026,7 @@ Public Class clsPictureDataListview
             If blnESC Then Exit For
             If LibBrabeTro.ClsGlobal.gBLNEsc Then Exit Sub
             Dim LVItem As ListViewItem = ColItem.lvItem
-            Dim blnDontCheckAddCache As Boolean
+            Dim blnDontCheckAddCache As Boolean = False
 
             If String.IsNullOrEmpty(LVItem.Name) OrElse String.IsNullOrEmpty(LVItem.Text) Then
                 'nur wenn nicht von datei gezeichnet
