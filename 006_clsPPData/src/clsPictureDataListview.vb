@@ -1471,7 +1471,7 @@ Public Class clsPictureDataListview
                             ' stored ID before it is linked.
                             If DLVItem.PictureRow.RowState = DataRowState.Detached Then
                                 DLVItem.PictureRow = ds.FilldsPPTBYPictureID(DLVItem.PictureID, False, Nothing)
-                                If DLVItem.CatOPicsRow.RowState = DataRowState.Detached Then
+                                If DLVItem.CatOPicsRow Is Nothing OrElse DLVItem.CatOPicsRow.RowState = DataRowState.Detached Then
                                     DLVItem.CatOPicsRow = ds.CategoriesOfPictures.FindByID(DLVItem.CatOPicsID)
                                 End If
                             End If
@@ -1553,7 +1553,7 @@ Public Class clsPictureDataListview
                                     ' here, and on a cut it is also taken out of DataItems. On
                                     ' this path the slideshow decision follows _ParentCategory,
                                     ' the category being pasted into.
-                                    If _ParentCategory.CategoriesRowByParentCatCat_Cat IsNot dLVItem.CatOPicsRow.CategoriesRow Then
+                                    If dLVItem.CatOPicsRow Is Nothing OrElse _ParentCategory.CategoriesRowByParentCatCat_Cat IsNot dLVItem.CatOPicsRow.CategoriesRow Then
                                         'Move
                                         If blnCut AndAlso Not dLVItem.CatOPicsRow Is Nothing Then [DataItems].Remove(dLVItem)
 
