@@ -1642,7 +1642,7 @@ Public Class clsPictureDataListview
                         Dim lngPrevLI As Long = If(dLVItem.CatOPicsRow.IsPositionNull, Nothing, dLVItem.CatOPicsRow.Position)
                         frm.Edit(dLVItem.PictureRow, dLVItem.CatOPicsRow)
                         dLVItem.UpdateFromPictureRow()
-                        If Not lngPrevLI = dLVItem.CatOPicsRow.Position Then Sort(LastSortColumn, True)
+                        If Not lngPrevLI = If(dLVItem.CatOPicsRow.IsPositionNull, Nothing, dLVItem.CatOPicsRow.Position) Then Sort(LastSortColumn, True)
                     End Using
                 End If
             End If
