@@ -187,8 +187,7 @@ Inherits ucPictureListview
 
         ' List controls must be touched on the UI thread, so the call is re-run there.
         If InvokeRequired Then
-            Dim d As New UpdateFTPLVItemCallBack(AddressOf UpdateLVItem)
-            Return Invoke(d, New Object() {FTPProps, OldF})
+            Return Invoke(New Func(Of ListViewItem)(Function() UpdateLVItem(FTPProps, OldF, isFolder, isFile)))
         End If
 
         Ext = IO.Path.GetExtension(Fil).ToLower
@@ -429,8 +428,8 @@ CheckFolder:
         If F Is Nothing Then F = ftpProps.Credentials.UserName & "@" & ftpProps.FullUri.ToString
 
         If InvokeRequired Then
-            Dim d As New InsertFTPLVItemImgCallback(AddressOf InsertLVItem)
-            Return Invoke(d, New Object() {Img, ftpProps, sort})
+            Dim tImg As Image = Img, tLarge As Image = LargeImage, tSmall As Image = SmallImage
+            Return Invoke(New Func(Of ListViewItem)(Function() InsertLVItem(tImg, ftpProps, sort, UpdateVCache, blnLoadIfvisible, tLarge, tSmall, F, blnNoMultiTask)))
         End If
 
         ' Multithreaded drawing is off during insertion, so a draw started here runs at once. The
