@@ -500,8 +500,7 @@ Public Class clsPictureDataListview
             File = drPics.File
             If InvokeRequired Then
                 'File, sort, findbyfile, LargeImage, SmallImage, UpdateVCache, blnLoadIfVisible, ValidFiles, drPics, drCatOPics, drParentCat
-                Dim d As PictureListView.ucPictureListview.InsertLVItemCallback = New PictureListView.ucPictureListview.InsertLVItemCallback(AddressOf InsertLVItem)
-                Return CType(Invoke(d, New Object() {File, sort}), DataLVItem)
+                Return CType(Invoke(New Func(Of DataLVItem)(Function() InsertLVItem(drPics, drCatOPics, drParentCat, sort, UpdateVCache, blnLoadIfVisible))), DataLVItem)
             End If
 
             Try
