@@ -976,6 +976,7 @@ Public Class clsFTPFolderTreeview
             Dim ftp As FTPProps
             Dim ok As Boolean
             ftp = SelectedNode.Tag
+            Dim strOwnEntry As String = "Server" & clsXML.CreateXMLKey(ftp.Credentials.UserName & "_" & ftp.FullUri.ToString.Replace(ftp.FullUri.Scheme & System.Uri.SchemeDelimiter, "").Replace("/", ""))
             FtpServerAdress = "ftp://"
             Using dlg As New frmLogonFTP
                 ok = dlg.Login(ftp) = DialogResult.OK
@@ -983,12 +984,12 @@ Public Class clsFTPFolderTreeview
             End Using
             If ok Then
                 Dim User = ftp.Credentials.UserName
-                FTPServerEntry = User & "_" & ftp.ServerUri.ToString.Replace(FtpServerAdress, "").Replace("/", "")
+                FTPServerEntry = User & "_" & ftp.FullUri.ToString.Replace(FtpServerAdress, "").Replace("/", "")
                 FtpServerAdress = ftp.FullUri.ToString()
                 FTPServerEntry = "Server" & clsXML.CreateXMLKey(FTPServerEntry)
                 Dim strBORG As String = FTPServerEntry
                 Dim Counter As Integer = 2
-                Do While ClsGlobal.GetSetting("PhotoPrinter", FTPServerEntry, "Address", "", "") <> ""
+                Do While FTPServerEntry <> strOwnEntry AndAlso ClsGlobal.GetSetting("PhotoPrinter", FTPServerEntry, "Address", "", "") <> ""
                     FTPServerEntry = strBORG & "_number" & Counter
                     Counter += 1
                 Loop

@@ -25,6 +25,14 @@ Partial Public Class FTPJobsTests
             Next
             Dim entries As List(Of String) = saved()
             Assert.Equal(2, entries.Count)
+            Dim all As Integer = ClsGlobal.EnumSetting("PhotoPrinter", "FTPServer").Length
+            h.TV.SelectedNode = ftpRoot.Nodes.Cast(Of TreeNode).First(Function(x) x.Name.Contains(h.Run))
+            h.Reply = DialogResult.OK ' the box that ends Properties
+            Using FTPHost.Answer(Of frmLogonFTP)(Sub(f) FTPHost.Ctl(Of Button)(f, "OK").PerformClick())
+                Menu(h.TV, "CMnuPPFTPFolder", "cmnuProperties")
+            End Using
+            Assert.Equal(entries, saved())
+            Assert.Equal(all, ClsGlobal.EnumSetting("PhotoPrinter", "FTPServer").Length) ' Properties saves the server under its own entry, not as another one
             For Each n As TreeNode In ftpRoot.Nodes.Cast(Of TreeNode).Where(Function(x) x.Name.Contains(h.Run)).ToList
                 h.TV.SelectedNode = n
                 h.Reply = DialogResult.Yes ' "Really remove the server from the list?"
