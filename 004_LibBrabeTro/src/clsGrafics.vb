@@ -32,8 +32,7 @@ Public Class clsGrafics
     ''' </summary>
     Private Shared sIsDrawing As New Semaphore(1, ClsGlobal.gmaxThreadCount + 2)
 
-    Public Delegate Sub SetLVItemPropsCallBack(ByRef LVitem As ListViewItem, ByRef pImg As Image, ByRef Size As Size, ByVal length As Long, ByVal FileName As String, ByVal Number As Integer)
-    Private Delegate Sub SetLVItemPropsFullCallBack(ByRef LVitem As ListViewItem, ByRef pImg As Image, ByRef Size As Size, ByVal length As Long, ByVal FileName As String, ByVal Number As Integer, ByVal isFolder As Boolean, ByVal isFile As Boolean)
+    Public Delegate Sub SetLVItemPropsCallBack(ByRef LVitem As ListViewItem, ByRef pImg As Image, ByRef Size As Size, ByVal length As Long, ByVal FileName As String, ByVal Number As Integer, ByVal isFolder As Boolean, ByVal isFile As Boolean)
 
     ''' <summary>
     ''' Created on the first access and reused after that.
@@ -534,7 +533,7 @@ Public Class clsGrafics
             Exit Sub
         End If
         If LVitem.ListView IsNot Nothing AndAlso LVitem.ListView.InvokeRequired Then
-            Dim MI As New SetLVItemPropsFullCallBack(AddressOf SetLVItemProps)
+            Dim MI As New SetLVItemPropsCallBack(AddressOf SetLVItemProps)
             LVitem.ListView.Invoke(MI, New Object() {LVitem, pImg, Size, length, FileName, Number, isFolder, isFile})
             Exit Sub
         End If
