@@ -1553,7 +1553,6 @@ Public Class clsGrafics
 
         Private Const ClassName As String = "clsGetImgThumbRaw"
         Private disposedValue As Boolean = False        ' To detect redundant calls
-        Private Delegate Function ReadToEndCallBack() As String
 
         ''' <summary>
         ''' Returns the DELETE image if RawProgram is missing or the output is still absent
@@ -1649,8 +1648,8 @@ Public Class clsGrafics
 
                 Dim se As System.IO.StreamReader = p.StandardError
                 Dim so As System.IO.StreamReader = p.StandardOutput
-                Dim readErr As New ReadToEndCallBack(AddressOf se.ReadToEnd)
-                Dim readOut As New ReadToEndCallBack(AddressOf so.ReadToEnd)
+                Dim readErr As Func(Of String) = AddressOf se.ReadToEnd
+                Dim readOut As Func(Of String) = AddressOf so.ReadToEnd
                 Dim arErr As IAsyncResult = readErr.BeginInvoke(Nothing, Nothing)
                 Dim arOut As IAsyncResult = readOut.BeginInvoke(Nothing, Nothing)
                 Dim Errors As String = ""
