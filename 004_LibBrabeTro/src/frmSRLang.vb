@@ -301,26 +301,6 @@ Friend Class frmSRLang
 		End If
 	End Sub
 
-	Private Function ReplaceWholeWords(ByVal text As String, ByVal search As String, ByVal repl As String, ByVal cmp As StringComparison) As String
-		If search.Length = 0 Then Return text
-		Dim sb As New System.Text.StringBuilder
-		Dim start As Integer = 0
-		Dim pos As Integer = text.IndexOf(search, cmp)
-		While pos > -1
-			Dim before As Boolean = pos = 0 OrElse " ,.;".IndexOf(text(pos - 1)) > -1
-			Dim after As Boolean = pos + search.Length = text.Length OrElse " ,.;".IndexOf(text(pos + search.Length)) > -1
-			If before AndAlso after Then
-				sb.Append(text, start, pos - start).Append(repl)
-				start = pos + search.Length
-				pos = text.IndexOf(search, start, cmp)
-			Else
-				pos = text.IndexOf(search, pos + 1, cmp)
-			End If
-		End While
-		sb.Append(text, start, text.Length - start)
-		Return sb.ToString
-	End Function
-
 	''' <summary>
 	''' A step of 1 moves forward, 0 re-shows the current hit and -1 moves back. Passing either end
 	''' asks whether to wrap. Declining a forward wrap sets blnCancel. With no hits it resets the
@@ -472,8 +452,8 @@ Friend Class frmSRLang
 					If chkRegEx.Checked = False Then
 						' Replaces every occurrence in the node text (only whole words in whole-word
 						' mode), using Binary comparison for case-sensitive and Text otherwise.
-						If chkHoleWord.Checked Then
-							n.Text = ReplaceWholeWords(n.Text, txtSearch.Text, txtreplace.Text, If(chkOptionCompare.Checked = True, StringComparison.CurrentCulture, StringComparison.CurrentCultureIgnoreCase))
+						If chkHoleWord.Checked AndAlso txtSearch.Text <> "" Then
+							n.Text = System.Text.RegularExpressions.Regex.Replace(n.Text, "(?<=^|[ ,.;])" & System.Text.RegularExpressions.Regex.Escape(txtSearch.Text) & "(?=$|[ ,.;])", txtreplace.Text.Replace("$", "$$"), If(chkOptionCompare.Checked = True, System.Text.RegularExpressions.RegexOptions.None, System.Text.RegularExpressions.RegexOptions.IgnoreCase))
 						Else
 							n.Text = Replace(n.Text, txtSearch.Text, txtreplace.Text, Compare:=If(chkOptionCompare.Checked = True, CompareMethod.Binary, CompareMethod.Text))
 						End If
