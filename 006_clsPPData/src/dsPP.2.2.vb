@@ -451,21 +451,6 @@ Partial Public Class dsPP
                     If blnTransStarted Then
                         DTrans.Commit()
                     End If
-                    ' After each category, the picture, link, thumb and favourite rows are dropped
-                    ' from both sets. Only category rows stay in memory for the next iteration and
-                    ' the recursion.
-                    With Me
-                        .Thumbs.Clear()
-                        .CategoriesOfPictures.Clear()
-                        .Favorites.Clear()
-                        .Pictures.Clear()
-                    End With
-                    With dshelp
-                        .Thumbs.Clear()
-                        .CategoriesOfPictures.Clear()
-                        .Favorites.Clear()
-                        .Pictures.Clear()
-                    End With
                     ' A cancel is honoured only after the current category has been committed and
                     ' cleared.
                     If gBLNEsc Then
@@ -477,6 +462,11 @@ Partial Public Class dsPP
                     If DTrans IsNot Nothing Then
                         DTrans.Rollback()
                     End If
+                    clsErrorHandling.HandleError(ex, "clsDBPP.GetCategories")
+                Finally
+                    ' After each category, also a failed one, the picture, link, thumb and favourite
+                    ' rows are dropped from both sets. Only category rows stay in memory for the next
+                    ' iteration and the recursion.
                     With Me
                         .Thumbs.Clear()
                         .CategoriesOfPictures.Clear()
@@ -489,8 +479,6 @@ Partial Public Class dsPP
                         .Favorites.Clear()
                         .Pictures.Clear()
                     End With
-                    clsErrorHandling.HandleError(ex, "clsDBPP.GetCategories")
-                Finally
                     If blnTransStarted AndAlso DTrans IsNot Nothing Then
                         DTrans.Dispose()
                         DTrans = Nothing
