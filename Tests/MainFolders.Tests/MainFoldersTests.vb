@@ -220,9 +220,7 @@ Public Class MainFoldersTests
         If Directory.Exists(many) Then Directory.Delete(many, True)
         Directory.CreateDirectory(Path.Combine(many, "sub"))
         For Each n As String In {"a", "b", "c", "d", "e"}
-            Using b As New Bitmap(40, 30)
-                b.Save(Path.Combine(many, n & ".jpg"), ImageFormat.Jpeg)
-            End Using
+            MakeJpeg(many, n & ".jpg", 40, 30)
         Next
         Load(many)
         Pump(500)
