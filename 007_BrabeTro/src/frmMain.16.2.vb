@@ -181,7 +181,9 @@ Partial Public Class frmMain
             Listview.LoadPicsOnScroll = _LoadPicsOnScroll
 
             jpgCompression = CInt(frmSettings2.nudCompression.Value)
-            _frmViewer.UcpB.PicCompression = jpgCompression
+            If _frmViewer IsNot Nothing Then
+                _frmViewer.UcpB.PicCompression = jpgCompression
+            End If
 
         End If
 
@@ -265,7 +267,7 @@ Partial Public Class frmMain
                     ' If the viewer shows the same file, its image and stream are reused.
                     ' blnWasLoaded stays False then, so Finally does not dispose the viewer's
                     ' image.
-                    If _frmViewer.PicPath = Listview.SelLVItem.Name Then
+                    If _frmViewer IsNot Nothing AndAlso _frmViewer.PicPath = Listview.SelLVItem.Name Then
                         img = _frmViewer.UcpB.Image
                         pStream = _frmViewer.UcpB.Stream
                     Else
@@ -276,6 +278,7 @@ Partial Public Class frmMain
                                 img = System.Drawing.Image.FromStream(pStream)
                                 blnWasLoaded = True
                             Catch ex As Exception
+                                pStream.Dispose()
                                 Throw ex
                             Finally
                             End Try
@@ -310,7 +313,7 @@ Partial Public Class frmMain
 
 
                         'reload image
-                        If _frmViewer.PicPath = Listview.SelLVItem.Name Then
+                        If _frmViewer IsNot Nothing AndAlso _frmViewer.PicPath = Listview.SelLVItem.Name Then
                             _frmViewer.GetImage(Listview.SelLVItem.Name, Listview.SelLVItem, Nothing)
                         End If
 
@@ -324,6 +327,7 @@ Partial Public Class frmMain
                     If blnWasLoaded Then
                         img.Dispose()
                         img = Nothing
+                        If pStream IsNot Nothing Then pStream.Dispose()
                     End If
                     _blnDontUpdate = False
                 End Try
@@ -489,6 +493,7 @@ Partial Public Class frmMain
                         Dim p As Process = System.Diagnostics.Process.Start(Listview.SelLVItem.Name)
                         Me.Cursor = Cursors.Default
                     Catch ex As Exception
+                        Me.Cursor = Cursors.Default
                         MsgBox(ex.Message)
                     End Try
 

@@ -342,8 +342,8 @@ Partial Public Class frmMain
             Dim p As Integer = 0, props As LVItemProps = CType(Listview.SelLVItem.Tag, LVItemProps)
             If props.Img Is Nothing Then
                 Dim newimage As System.Drawing.Image = Nothing
+                Dim fstream As FileStream = Nothing
                 Try
-                    Dim fstream As FileStream
                     ' When the viewer shows this file, its image and stream are reused rather than
                     ' opening the file again.
                     If _frmViewer.PicPath = Listview.SelLVItem.Name Then
@@ -358,6 +358,7 @@ Partial Public Class frmMain
                             p = 1
 
                         Catch ex As Exception
+                            fstream.Close()
                             Throw ex
                         Finally
                         End Try
@@ -394,6 +395,8 @@ Partial Public Class frmMain
                     If p = 1 Then
                         newimage.Dispose()
                         newimage = Nothing
+                        ' SaveImgProperties closes the stream of a saved JPEG and sets it to Nothing.
+                        If fstream IsNot Nothing Then fstream.Close()
                     End If
                     _blnDontUpdate = False
                 End Try
