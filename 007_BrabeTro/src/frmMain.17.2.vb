@@ -296,8 +296,8 @@ Partial Public Class frmMain
             answer = InputBox(ClsGlobal.GetLang("EnterStartNumber", "Bitte geben sie den Anfang für die Nummerierung ein!", Me),
                               "NumberCount", _Start)
             ' InputBox returns an empty string when cancelled, so cancelling switches numbering
-            ' off again; any other answer must be text CInt can convert.
-            If Not String.IsNullOrEmpty(answer) Then
+            ' off again; an answer that is not numeric switches it off as well.
+            If Not String.IsNullOrEmpty(answer) AndAlso IsNumeric(answer) Then
                 Listview.NumberCount = CInt(answer)
             Else
                 mnuNumber.Checked = False
@@ -385,6 +385,7 @@ Partial Public Class frmMain
         ' Ticks count 100-nanosecond steps, so a phase of 15,000,000 ticks is printed as 1.5
         ' seconds; n is reset after each phase so each line times one phase.
         Dim n As Long = Now.Ticks
+        Dim inUpdate As Boolean = False
         ' InitFinal is called on every Activate; this flag lets it do its work only once.
         If _Initialized Then Exit Sub
         Try
@@ -393,6 +394,7 @@ Partial Public Class frmMain
             Me.Show()
             Me.BringToFront()
             Listview.BeginUpdate()
+            inUpdate = True
             Debug.Print("InitListview: " & New TimeSpan(Now.Ticks - n).TotalSeconds.ToString)
             n = Now.Ticks
             InitData(Nothing)
@@ -409,6 +411,7 @@ Partial Public Class frmMain
             ' updated and the menus are not enabled.
             If ClsGlobal.gShutdown Then Exit Sub
             Listview.EndUpdate()
+            inUpdate = False
             Listview.AutoResizeColumns(ColumnHeaderAutoResizeStyle.ColumnContent)
             ClsGlobal.SetStatusLabel(ClsGlobal.GetLang("LoadFinished", "Laden des StartFormulars beendet", "general"))
             enableMenus()
@@ -416,6 +419,7 @@ Partial Public Class frmMain
             InitFav(Nothing)
             Debug.Print("InitFinalLast" & New TimeSpan(Now.Ticks - n).TotalSeconds.ToString)
         Catch ex As Exception
+            If inUpdate Then Listview.EndUpdate()
             If Not ClsGlobal.gShutdown Then clsErrorHandling.HandleError(ex, "frmMain.InitFinal")
         End Try
 

@@ -107,6 +107,7 @@ Partial Public Class frmMain
     Private Sub InitFinal()
         Dim dblStart As Long = Now.Ticks
         Dim sp As TimeSpan
+        Dim blnUpdating As Boolean
 
         ' _Initialized is set only after the command line is evaluated. An exception before that
         ' leaves it False, so the next call retries the whole setup.
@@ -124,6 +125,7 @@ Partial Public Class frmMain
                 'This code makes it possible to load a bunch of items 
                 ' and then display them 'all at once.'
                 Listview.BeginUpdate()
+                blnUpdating = True
 
 
                 sp = New TimeSpan(Now.Ticks - dblStart)
@@ -145,6 +147,7 @@ Partial Public Class frmMain
                 If gShutdown Then Exit Sub
                 'All items are added, so tell listview to paint them all 'at once'.
                 Listview.EndUpdate()
+                blnUpdating = False
                 Listview.AutoResizeColumns(System.Windows.Forms.ColumnHeaderAutoResizeStyle.ColumnContent)
 
                 SetStatusLabel(GetLang("LoadFinished", "Laden des StartFormulars beendet", "general"))
@@ -158,6 +161,7 @@ Partial Public Class frmMain
                 sp = New TimeSpan(Now.Ticks - dblStart)
 
             Catch ex As Exception
+                If blnUpdating Then Listview.EndUpdate()
                 If gShutdown Then Exit Sub
                 HandleError(ex, "frmMain.InitFinal")
             End Try
