@@ -19,7 +19,7 @@ Partial Public Class frmMain
     Implements LibBrabeTro.IFrmLang
 
     Friend Sub EvaluateCommandLine(ByRef CommandLineArgs As Collections.ObjectModel.ReadOnlyCollection(Of String))
-        Static rxArg As New Regex("-\w+")
+        Static rxArg As New Regex("^-\w+$")
         Dim tmp As String
         Dim tmpCurDir As String
         Dim tmpSelPath As String
@@ -45,23 +45,22 @@ Partial Public Class frmMain
             ClsGlobal.gStatus = "frmMain.Evaluate CommandLine Commandline: " & Command()
 
             ClsGlobal.gStatus = "frmMain.Evaluate CommandLine Parsing Commandline"
-            Try
-                For Each Arg As String In CommandLineArgs
+            For Each Arg As String In CommandLineArgs
+                Try
                     ' The argument that follows -connect is kept in tmp and is not treated as
                     ' a path. Later it is passed to clsWIA.TransferImages.
                     If blnDoConnect Then
                         tmp = Arg
                         blnDoConnect = False
                     Else
-                        ' The pattern is not anchored, so any argument containing a hyphen
-                        ' followed by a word character, such as a path like "my-pics", goes to
-                        ' the option branch and is ignored unless it equals one of the
-                        ' options.
+                        ' The pattern is anchored, so only an argument made of a hyphen
+                        ' followed by word characters goes to the option branch and is
+                        ' ignored unless it equals one of the options.
                         If rxArg.IsMatch(Arg) = False Then
                             If blnDoImport Then
                                 ' Import folders get a trailing separator. An empty argument
-                                ' would throw here, and the empty Catch below then ends the
-                                ' parsing of all remaining arguments.
+                                ' would throw here, and the Catch below then skips only this
+                                ' argument.
                                 If Arg.Substring(Arg.Length - 1) <> IO.Path.DirectorySeparatorChar Then
                                     Arg &= IO.Path.DirectorySeparatorChar
                                 End If
@@ -94,9 +93,10 @@ Partial Public Class frmMain
                             End If
                         End If
                     End If
-                Next
-            Catch
-            End Try
+                Catch ex As Exception
+                    ClsGlobal.gStatus = "frmMain.Evaluate CommandLine Argument skipped: " & Arg & " " & ex.Message
+                End Try
+            Next
 
             tSpan = New TimeSpan(Now.Ticks - timeStart)
             Debug.Print("PARSE COMMANDLINE: " & tSpan.TotalSeconds)
@@ -107,9 +107,12 @@ Partial Public Class frmMain
             _blnDataTreeviewSelected = CBool(ClsGlobal.GetSetting("PhotoPrinter", "Settings", "blnDataTreeviewSelected", CStr(False), ""))
 
             If Not String.IsNullOrEmpty(tmpSelPath) Then
-                ' tmpSelPath must be an absolute path or URI. A relative value makes New Uri
-                ' throw, and the outer Catch then skips tree and list loading.
-                Dim Uri As New Uri(tmpSelPath)
+                ' A relative tmpSelPath is turned into a full path before the Uri is built.
+                Dim Uri As System.Uri = Nothing
+                If Not System.Uri.TryCreate(tmpSelPath, UriKind.Absolute, Uri) Then
+                    tmpSelPath = Path.GetFullPath(tmpSelPath)
+                    Uri = New System.Uri(tmpSelPath)
+                End If
                 If Uri.Scheme = Uri.UriSchemeFile Then
                     clsTV.InitialDir = Path.GetDirectoryName(tmpSelPath)
                     ' GetDirectoryName returns Nothing for a root such as "C:\". In that case

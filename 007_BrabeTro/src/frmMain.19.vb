@@ -195,8 +195,8 @@ Partial Public Class frmMain
             gStatus = "frmMain.Evaluate CommandLine Commandline: " & Command()
             gStatus = "frmMain.Evaluate CommandLine Parsing Commandline"
 
-            Try
-                For Each arg As String In CommandLineArgs
+            For Each arg As String In CommandLineArgs
+                Try
                     ' After "-connect", the next argument is taken verbatim as the WIA import
                     ' source, even if it looks like an option.
                     If blnNextItem Then
@@ -207,7 +207,7 @@ Partial Public Class frmMain
                         If blnImportWebCam Then
                             ' A trailing separator is appended (and quotes removed) only when
                             ' missing, so "E:" becomes "E:\". An empty argument throws here, and
-                            ' the empty Catch ends parsing of the remaining arguments.
+                            ' the empty Catch skips only this argument.
                             If arg.Substring(arg.Length - 1) <> Path.DirectorySeparatorChar Then arg = arg.Replace("""", "") & Path.DirectorySeparatorChar
                             strLastPic = ""
                             clsTV.InitialDir = arg
@@ -242,9 +242,9 @@ Partial Public Class frmMain
 
                         End 'We don't want to see these dumb little messageboxes, so just quit!
                     End If
-                Next
-            Catch
-            End Try
+                Catch
+                End Try
+            Next
 
             sp = New TimeSpan(Now.Ticks - dblStart)
             dblStart = Now.Ticks
@@ -255,9 +255,12 @@ Partial Public Class frmMain
             _blnDataTreeviewSelected = CBool(GetSetting("PhotoPrinter", "Settings", "blnDataTreeviewSelected", False, ""))
             If Not String.IsNullOrEmpty(strLastPic) Then
 
-                ' strLastPic must be absolute here. A relative path makes Uri throw, and the outer
-                ' handler ends the evaluation.
-                Dim uriLastPic As New Uri(strLastPic)
+                ' A relative strLastPic is made a full path before the Uri is built.
+                Dim uriLastPic As Uri = Nothing
+                If Not Uri.TryCreate(strLastPic, UriKind.Absolute, uriLastPic) Then
+                    strLastPic = Path.GetFullPath(strLastPic)
+                    uriLastPic = New Uri(strLastPic)
+                End If
                 If uriLastPic.Scheme = Uri.UriSchemeFile Then
                     clsTV.InitialDir = Path.GetDirectoryName(strLastPic)
                     ' GetDirectoryName returns Nothing for a root such as "C:\", in which case the
