@@ -147,9 +147,9 @@ Partial Public Class frmMain
                 Cursor = Cursors.Default
             End Try
         Else
-            ' A new viewer is made when none exists or the old one is being disposed, and the
+            ' A new viewer is made when none exists or the old one is or has been disposed, and the
             ' shared references in frmResizePictures and modGrafics are repointed to it.
-            If _frmViewer Is Nothing OrElse _frmViewer.Disposing Then
+            If _frmViewer Is Nothing OrElse _frmViewer.IsDisposed OrElse _frmViewer.Disposing Then
                 _frmViewer = New frmViewer
                 _frmViewer.lFrmMain = Me
                 frmResizePictures._frmViewer = _frmViewer

@@ -68,7 +68,7 @@ Partial Public Class frmMain
     Private Sub mnuStartViewer_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuStartViewer.Click
         ' The viewer is created lazily and recreated after disposal. The same instance is handed
         ' to frmResizePictures and modGrafics so all three work on one window.
-        If _frmViewer Is Nothing OrElse _frmViewer.Disposing Then
+        If _frmViewer Is Nothing OrElse _frmViewer.IsDisposed Then
             _frmViewer = New frmViewer
             _frmViewer.lFrmMain = Me
             frmResizePictures._frmViewer = _frmViewer
@@ -534,16 +534,16 @@ Partial Public Class frmMain
 
 #Region "Number"
     Private Sub mnuNumber_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuNumber.Click
-        Dim strNumber As String
+        Dim strNumber As String, intNumber As Integer
         ' Xor True toggles the checked state.
         mnuNumber.Checked = mnuNumber.Checked Xor True
         Listview.Number = mnuNumber.Checked
         If mnuNumber.Checked Then
             strNumber = InputBox(GetLang("EnterStartNumber", "Bitte geben sie den Anfang für die Nummerierung ein!", Me), "NumberCount", "1")
-            ' InputBox returns an empty string on Cancel, which switches numbering back off. Any
-            ' other input must convert to Integer, e.g. "1" starts counting at 1.
-            If Not String.IsNullOrEmpty(strNumber) Then
-                Listview.NumberCount = CType(strNumber, Integer)
+            ' InputBox returns an empty string on Cancel, which switches numbering back off, as
+            ' does input that is not a whole number. "1" starts counting at 1.
+            If Not String.IsNullOrEmpty(strNumber) AndAlso Integer.TryParse(strNumber, intNumber) Then
+                Listview.NumberCount = intNumber
             Else
                 mnuNumber.Checked = False
                 Listview.Number = False
