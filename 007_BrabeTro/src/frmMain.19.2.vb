@@ -108,7 +108,7 @@ Partial Public Class frmMain
                 blnerr = True
                 LangSettings = Nothing
             End Try
-            If blnerr Or (IO.File.GetAttributes(LangSettingsPath) And IO.FileAttributes.ReadOnly) = IO.FileAttributes.ReadOnly Then
+            If blnerr OrElse (IO.File.GetAttributes(LangSettingsPath) And IO.FileAttributes.ReadOnly) = IO.FileAttributes.ReadOnly Then
                 Dim strOldLangSettingsPath As String = LangSettingsPath
                 LangSettingsPath = IO.Path.Combine(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "BrabeTro"), "BrabeTroLangSettings.XML")
                 If IO.Directory.Exists(IO.Path.GetDirectoryName(LangSettingsPath)) = False Then My.Computer.FileSystem.CreateDirectory(IO.Path.GetDirectoryName(LangSettingsPath))
