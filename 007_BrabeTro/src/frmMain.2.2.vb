@@ -71,7 +71,7 @@ Partial Public Class frmMain
                             End If
                         End If
                         ' The viewer's open stream would hold the file and make the rename fail.
-                        If _frmViewer.PicPath = clsUndo.OrigPath Then
+                        If _frmViewer IsNot Nothing AndAlso _frmViewer.PicPath = clsUndo.OrigPath Then
                             If _frmViewer.UcpB.Stream IsNot Nothing Then
                                 _frmViewer.UcpB.Stream.Close()
                                 _frmViewer.UcpB.Stream = Nothing
@@ -81,11 +81,14 @@ Partial Public Class frmMain
                         ' Watchers are off during the rename and the handler is called directly,
                         ' so the list sees this rename exactly once.
                         DisableWatchers(IO.Path.GetDirectoryName(clsUndo.OrigPath), False)
-                        ' RenameFile takes only a file name, so newFile must sit in OrigPath's
-                        ' folder.
-                        My.Computer.FileSystem.RenameFile(clsUndo.OrigPath, IO.Path.GetFileName(newFile))
-                        FSWatcher_Renamed(Me, New IO.RenamedEventArgs(IO.WatcherChangeTypes.Renamed, IO.Path.GetDirectoryName(clsUndo.OrigPath), IO.Path.GetFileName(newFile), IO.Path.GetFileName(clsUndo.OrigPath)))
-                        EnableWatchers(IO.Path.GetDirectoryName(clsUndo.OrigPath), False)
+                        Try
+                            ' RenameFile takes only a file name, so newFile must sit in OrigPath's
+                            ' folder.
+                            My.Computer.FileSystem.RenameFile(clsUndo.OrigPath, IO.Path.GetFileName(newFile))
+                            FSWatcher_Renamed(Me, New IO.RenamedEventArgs(IO.WatcherChangeTypes.Renamed, IO.Path.GetDirectoryName(clsUndo.OrigPath), IO.Path.GetFileName(newFile), IO.Path.GetFileName(clsUndo.OrigPath)))
+                        Finally
+                            EnableWatchers(IO.Path.GetDirectoryName(clsUndo.OrigPath), False)
+                        End Try
                         ' oldimage was read before the rename so redo can restore it.
                         AddToRedo(clsUndo.OrigPath, newFile, clsUndo.Action, clsUndo.ActionType, clsUndo.SelLVItem, ListView.SelImagePath, Parent, oldimage, clsUndo.OldName)
                         If Parent Is Nothing AndAlso clsUndo.BakPath = "" AndAlso Not _frmViewer Is Nothing AndAlso Not String.IsNullOrEmpty(clsUndo.SelPath) AndAlso File.Exists(clsUndo.SelPath) Then
@@ -107,9 +110,11 @@ Partial Public Class frmMain
                                 AddToRedo(clsUndo.OrigPath, newFile, clsUndo.Action, clsUndo.ActionType, Nothing, Nothing, Parent, Nothing)
                                 UpdateWatchers(clsUndo.OrigPath, newFile)
                             Catch
-                                ' A failed folder rename only shows a message; the backup step
-                                ' below still runs.
+                                ' A failed folder rename shows a message, turns the watchers back
+                                ' on and skips the backup step below.
                                 MsgBox(GetLang("UndoNotPossible", "Rückgängig nicht möglich!", "general"))
+                                EnableWatchers(clsUndo.OrigPath, True)
+                                Return
                             End Try
                         Else
                             ' Nothing at OrigPath was moved away; AddToRedoIfNoOrig records the
@@ -183,7 +188,7 @@ Partial Public Class frmMain
                                 CheckIfLVItemExists(clsUndo)
                                 AddToRedo(clsUndo.BakPath, clsUndo.OrigPath, clsUndo.Action, clsUndo.ActionType, clsUndo.SelLVItem, ListView.SelImagePath, Parent, Nothing, clsUndo.OldName)
                                 If clsUndo.SelLVItem IsNot Nothing AndAlso clsUndo.SelLVItem.Name = clsUndo.BakPath Then
-                                    If _frmViewer.PicPath = clsUndo.BakPath Then
+                                    If _frmViewer IsNot Nothing AndAlso _frmViewer.PicPath = clsUndo.BakPath Then
                                         _frmViewer.SetfrmCaption(clsUndo.OrigPath)
                                     End If
                                     If Listview.colUnsavedItems.Contains(clsUndo.BakPath) Then
@@ -216,6 +221,7 @@ Partial Public Class frmMain
                     If clsUndo.ActionType = clsUndo.EnumActionType.Delete Then
                         If String.IsNullOrEmpty(clsUndo.SelLVItem.Name) OrElse String.IsNullOrEmpty(clsUndo.SelLVItem.Text) Then
                             clsUndo.SelLVItem = ListView.Items.Add(clsUndo.OrigPath)
+                            clsUndo.SelLVItem.Name = clsUndo.OrigPath
                             SetLVItemProps(clsUndo.SelLVItem, Nothing, New Size(0, 0), 0, clsUndo.SelLVItem.Name, -1, False, False)
                         End If
                         ' In virtual mode the list shows myCache, not Items, so the item must be

@@ -188,6 +188,7 @@ Partial Public Class frmMain
                     If clsUndo.ActionType = LibBrabeTro.clsUndo.EnumActionType.Delete Then
                         If String.IsNullOrEmpty(clsUndo.SelLVItem.Name) OrElse String.IsNullOrEmpty(clsUndo.SelLVItem.Text) Then
                             clsUndo.SelLVItem = Listview.Items.Add(clsUndo.OrigPath)
+                            clsUndo.SelLVItem.Name = clsUndo.OrigPath
                             clsGrafics.SetLVItemProps(clsUndo.SelLVItem, Nothing, New Size(0, 0), 0, clsUndo.SelLVItem.Name, -1, False, False)
                         End If
                         If Listview.VirtualMode Then

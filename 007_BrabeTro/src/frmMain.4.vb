@@ -280,6 +280,7 @@ Partial Public Class frmMain
                         ' the UserName@FullUri key with empty size and no image.
                         If String.IsNullOrEmpty(clsUndo.SelLVItem.Name) OrElse String.IsNullOrEmpty(clsUndo.SelLVItem.Text) Then
                             clsUndo.SelLVItem = Listview.Items.Add(clsUndo.ftpPropsOrig.Credentials.UserName & "@" & clsUndo.ftpPropsOrig.FullUri.ToString)
+                            clsUndo.SelLVItem.Name = clsUndo.ftpPropsOrig.Credentials.UserName & "@" & clsUndo.ftpPropsOrig.FullUri.ToString
                             SetLVItemProps(clsUndo.SelLVItem, Nothing, New Size(0, 0), 0, clsUndo.SelLVItem.Name, -1, False, False)
                         End If
 
