@@ -159,12 +159,14 @@ Partial Public Class frmMain
             For Each tmpitem In Listview.ColSelected
                 ' An error on one picture is shown, and the loop goes on with the remaining
                 ' pictures.
-                Try
-                    ' Rotate90FlipNone turns the image 90 degrees clockwise, which is right.
-                    RotateFlipImage(tmpitem, RotateFlipType.Rotate90FlipNone, -1L, tmpUndo1)
-                Catch ex As Exception
-                    MsgBox(MakeErrText(ex, "", False))
-                End Try
+                If tmpitem.Selected Then
+                    Try
+                        ' Rotate90FlipNone turns the image 90 degrees clockwise, which is right.
+                        RotateFlipImage(tmpitem, RotateFlipType.Rotate90FlipNone, -1L, tmpUndo1)
+                    Catch ex As Exception
+                        MsgBox(MakeErrText(ex, "", False))
+                    End Try
+                End If
 
                 gStatusProgressbar.Visible = True
                 gStatusProgressbar.Maximum = Listview.ColSelected.Count

@@ -215,12 +215,14 @@ Partial Public Class frmMain
             For Each li In Listview.ColSelected
                 ' Per-item errors are shown and the loop goes on, so the remaining pictures still
                 ' rotate and the group can still be pushed below.
-                Try
-                    ' Rotate90FlipNone turns a quarter turn clockwise, to the right.
-                    RotateFlipImage(li, RotateFlipType.Rotate90FlipNone, -1, uparent)
-                Catch ex As Exception
-                    MsgBox(clsErrorHandling.MakeErrText(ex, "", False))
-                End Try
+                If li.Selected Then
+                    Try
+                        ' Rotate90FlipNone turns a quarter turn clockwise, to the right.
+                        RotateFlipImage(li, RotateFlipType.Rotate90FlipNone, -1, uparent)
+                    Catch ex As Exception
+                        MsgBox(clsErrorHandling.MakeErrText(ex, "", False))
+                    End Try
+                End If
                 gStatusProgressbar.Visible = True
                 gStatusProgressbar.Maximum = Listview.ColSelected.Count
                 i += 1
