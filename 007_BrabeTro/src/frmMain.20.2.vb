@@ -265,10 +265,10 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub mnuRemoveCameraHandler_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuRemoveCameraHandler.Click
-        ' OSVersion is a string, so this is a text comparison: "6.1.7601" passes and "5.1.2600"
+        ' OSVersion is parsed and its major number compared: "6.1.7601" and "10.0" pass and "5.1.2600"
         ' does not. Passing systems, and administrators, start the helper directly and ignore any
         ' start error.
-        If My.Computer.Info.OSVersion >= "6" OrElse My.User.IsInRole(ApplicationServices.BuiltInRole.Administrator) Then
+        If New Version(My.Computer.Info.OSVersion).Major >= 6 OrElse My.User.IsInRole(ApplicationServices.BuiltInRole.Administrator) Then
             Try
                 System.Diagnostics.Process.Start(IO.Path.Combine(My.Application.Info.DirectoryPath, "prjRemoveRegKeysKamera.exe"))
             Catch
@@ -297,13 +297,14 @@ Partial Public Class frmMain
                                 .UseShellExecute = False
                             End With
                             Try
-                                Dim pr As Process = Process.Start(prS)
-                                ' Waits at most 30000 ms, which is 30 seconds.
-                                If pr.WaitForExit(30000) Then
-                                    Exit Do
-                                Else
-                                    Throw New ApplicationException("RegisterApp failed!")
-                                End If
+                                Using pr As Process = Process.Start(prS)
+                                    ' Waits at most 30000 ms, which is 30 seconds.
+                                    If pr.WaitForExit(30000) Then
+                                        Exit Do
+                                    Else
+                                        Throw New ApplicationException("RegisterApp failed!")
+                                    End If
+                                End Using
                             Catch ex As Exception
                                 MsgBox(ex.Message)
                             End Try
