@@ -123,7 +123,7 @@ Partial Public Class frmMain
                 LangSettings = Nothing
 
             End Try
-            If blnLangSaveError Or _
+            If blnLangSaveError OrElse _
                 (File.GetAttributes(LangSettingsPath) And FileAttributes.ReadOnly) = FileAttributes.ReadOnly Then 'If the program folder is not accessible try the Personal Folder
                 Dim strOldFile As String = LangSettingsPath
                 LangSettingsPath = Path.Combine(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "BrabeTro"), _
