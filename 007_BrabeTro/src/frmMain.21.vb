@@ -364,14 +364,16 @@ Partial Public Class frmMain
                         ' Stepping back keeps the item that moved into slot i from being skipped.
                         i -= 1
                         If Listview.VirtualMode Then
-                            Listview.myCache.RemoveAt(lvI.lvItem.Index)
+                            If lvI.lvItem.Index >= 0 AndAlso lvI.lvItem.Index < Listview.myCache.Count AndAlso Listview.myCache(lvI.lvItem.Index) Is lvI.lvItem Then
+                                Listview.myCache.RemoveAt(lvI.lvItem.Index)
+                            End If
                             If Listview.ColSelected.Contains(lvI.lvItem.Name) Then
                                 Listview.ColSelected.Remove(lvI.lvItem.Name)
                             End If
                             ' VirtualListSize must follow the cache count after an entry is
                             ' removed.
                             Listview.VirtualListSize = Listview.myCache.Count
-                        Else
+                        ElseIf lvI.lvItem.ListView Is Listview Then
                             Listview.Items.RemoveAt(lvI.lvItem.Index)
                         End If
                     End If
