@@ -266,12 +266,13 @@ Partial Public Class frmMain
 
     Private Sub mnuRemoveCameraHandler_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuRemoveCameraHandler.Click
         ' OSVersion is parsed and its major number compared: "6.1.7601" and "10.0" pass and "5.1.2600"
-        ' does not. Passing systems, and administrators, start the helper directly and ignore any
+        ' does not. Passing systems, and administrators, start the helper directly and show any
         ' start error.
         If New Version(My.Computer.Info.OSVersion).Major >= 6 OrElse My.User.IsInRole(ApplicationServices.BuiltInRole.Administrator) Then
             Try
                 System.Diagnostics.Process.Start(IO.Path.Combine(My.Application.Info.DirectoryPath, "prjRemoveRegKeysKamera.exe"))
-            Catch
+            Catch ex As Exception
+                MsgBox(ex.Message)
             End Try
         Else
             If MessageBox.Show(GetLang("LoginAsAdminWiaUnregister", "Zum Entfernen des Kamera-Handlers sind Administratorrechte erforderlich!" & vbNewLine & "Möchten Sie sich als Administrator anmelden?", "general"), "Admin required!", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then

@@ -258,13 +258,13 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub mnuRemoveCameraHandler_Click(sender As Object, e As System.EventArgs) Handles mnuRemoveCameraHandler.Click
-        ' With Option Compare Text this is a string comparison. For example "6.1.7601" passes and
+        ' The major version is compared as a number. For example "6.1.7601" passes and
         ' "5.1.2600" fails unless the user is an administrator.
-        If My.Computer.Info.OSVersion >= "6" OrElse My.User.IsInRole(ApplicationServices.BuiltInRole.Administrator) Then
+        If New Version(My.Computer.Info.OSVersion).Major >= 6 OrElse My.User.IsInRole(ApplicationServices.BuiltInRole.Administrator) Then
             Try
                 Process.Start(IO.Path.Combine(My.Application.Info.DirectoryPath, "prjRemoveRegKeysKamera.exe"))
-            Catch
-
+            Catch ex As Exception
+                MsgBox(ex.Message, MsgBoxStyle.Exclamation, "mnuRemoveCameraHandler")
             End Try
         Else
             If MessageBox.Show(GetLang("LoginAsAdminWiaUnregister", "Zum Entfernen des Kamera-Handlers sind Administratorrechte erforderlich!" & vbCrLf & "Möchten Sie sich als Administrator anmelden?", "general"), "Admin required!", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
@@ -291,13 +291,14 @@ Partial Public Class frmMain
                         End With
 
                         Try
-                            Dim prc As Process = Process.Start(psi)
-                            ' Waits up to 30000 ms, that is 30 seconds.
-                            If prc.WaitForExit(30000) Then
-                                Exit Do
-                            Else
-                                Throw New ApplicationException("RegisterApp failed!")
-                            End If
+                            Using prc As Process = Process.Start(psi)
+                                ' Waits up to 30000 ms, that is 30 seconds.
+                                If prc.WaitForExit(30000) Then
+                                    Exit Do
+                                Else
+                                    Throw New ApplicationException("RegisterApp failed!")
+                                End If
+                            End Using
                         Catch ex As Exception
                             MsgBox(ex.Message)
                         End Try
