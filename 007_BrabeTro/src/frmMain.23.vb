@@ -291,9 +291,9 @@ Partial Public Class frmMain
 
             End If
             gStatus = "frmMain.LoadListView Listview.LoadListview"
-            ' This passes the caller's original argument, which may be empty, while path may have
-            ' been replaced by the stored folder.
-            listview.LoadListView(startpath, mnuVirtual.Checked, mnuShowSubfolders.Checked)
+            ' This passes path, which may have been replaced by the stored folder when the
+            ' caller's argument was empty.
+            listview.LoadListView(path, mnuVirtual.Checked, mnuShowSubfolders.Checked)
 
             _curPath = path
 
