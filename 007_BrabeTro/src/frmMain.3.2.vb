@@ -73,7 +73,7 @@ Partial Public Class frmMain
                         End If
                         ' The viewer's open stream on this file is closed before the rename, so
                         ' the viewer no longer reads from a file that is being renamed.
-                        If _frmViewer.PicPath = clsUndo.ftpPropsOrig.FullUri.ToString AndAlso Not _frmViewer.UcpB.Stream Is Nothing Then
+                        If Not _frmViewer Is Nothing AndAlso _frmViewer.PicPath = clsUndo.ftpPropsOrig.FullUri.ToString AndAlso Not _frmViewer.UcpB.Stream Is Nothing Then
                             _frmViewer.UcpB.Stream.Close()
                             _frmViewer.UcpB.Stream = Nothing
                         End If
@@ -283,15 +283,15 @@ Partial Public Class frmMain
             Dim img = If(Not clsUndo.SelLVItem Is Nothing, CType(clsUndo.SelLVItem.Tag, LVItemProps).Img, Nothing)
             If clsUndo.ActionType = clsUndo.EnumActionType.RenameFolder Then
                 If clsUndo.ftpProps Is Nothing Then
-                    AddToRedo(clsUndo.BakPath, clsUndo.OrigPath, clsUndo.Action, clsUndo.ActionType, Listview.SelLVItem, Listview.SelImagePath, Parent, img, clsUndo.OldName)
+                    AddToRedo(clsUndo.BakPath, clsUndo.OrigPath, clsUndo.Action, clsUndo.ActionType, clsUndo.SelLVItem, Listview.SelImagePath, Parent, img, clsUndo.OldName)
                 Else
-                    AddToRedo(clsUndo.ftpPropsBak, clsUndo.ftpPropsOrig, clsUndo.Action, clsUndo.ActionType, Listview.SelLVItem, Listview.SelImagePath, Parent, img, clsUndo.OldName)
+                    AddToRedo(clsUndo.ftpPropsBak, clsUndo.ftpPropsOrig, clsUndo.Action, clsUndo.ActionType, clsUndo.SelLVItem, Listview.SelImagePath, Parent, img, clsUndo.OldName)
                 End If
             ElseIf clsUndo.ftpProps Is Nothing Then
-                AddToRedo(clsUndo.OrigPath, "", clsUndo.Action, clsUndo.ActionType, Listview.SelLVItem, Listview.SelImagePath, Parent, img, clsUndo.OldName)
+                AddToRedo(clsUndo.OrigPath, "", clsUndo.Action, clsUndo.ActionType, clsUndo.SelLVItem, Listview.SelImagePath, Parent, img, clsUndo.OldName)
 
             Else
-                AddToRedo(clsUndo.ftpPropsOrig, Nothing, clsUndo.Action, clsUndo.ActionType, Listview.SelLVItem, Listview.SelImagePath, Parent, img, clsUndo.OldName)
+                AddToRedo(clsUndo.ftpPropsOrig, Nothing, clsUndo.Action, clsUndo.ActionType, clsUndo.SelLVItem, Listview.SelImagePath, Parent, img, clsUndo.OldName)
             End If
         End If
     End Sub

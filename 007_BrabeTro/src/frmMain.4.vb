@@ -339,15 +339,15 @@ Partial Public Class frmMain
             End If
             If clsUndo.ActionType = EnumActionType.Rename Then
                 If clsUndo.ftpProps Is Nothing Then
-                    AddToRedo(clsUndo.BakPath, clsUndo.OrigPath, clsUndo.Action, clsUndo.ActionType, Listview.SelLVItem, Listview.SelImagePath, Parent, LastImage, clsUndo.OldName)
+                    AddToRedo(clsUndo.BakPath, clsUndo.OrigPath, clsUndo.Action, clsUndo.ActionType, clsUndo.SelLVItem, Listview.SelImagePath, Parent, LastImage, clsUndo.OldName)
                 Else
-                    AddToRedo(clsUndo.ftpPropsBak, clsUndo.ftpPropsOrig, clsUndo.Action, clsUndo.ActionType, Listview.SelLVItem, Listview.SelImagePath, Parent, LastImage, clsUndo.OldName)
+                    AddToRedo(clsUndo.ftpPropsBak, clsUndo.ftpPropsOrig, clsUndo.Action, clsUndo.ActionType, clsUndo.SelLVItem, Listview.SelImagePath, Parent, LastImage, clsUndo.OldName)
                 End If
             Else
                 If clsUndo.ftpProps Is Nothing Then
-                    AddToRedo(clsUndo.OrigPath, "", clsUndo.Action, clsUndo.ActionType, Listview.SelLVItem, Listview.SelImagePath, Parent, LastImage, clsUndo.OldName)
+                    AddToRedo(clsUndo.OrigPath, "", clsUndo.Action, clsUndo.ActionType, clsUndo.SelLVItem, Listview.SelImagePath, Parent, LastImage, clsUndo.OldName)
                 Else
-                    AddToRedo(clsUndo.ftpPropsOrig, Nothing, clsUndo.Action, clsUndo.ActionType, Listview.SelLVItem, Listview.SelImagePath, Parent, LastImage, clsUndo.OldName)
+                    AddToRedo(clsUndo.ftpPropsOrig, Nothing, clsUndo.Action, clsUndo.ActionType, clsUndo.SelLVItem, Listview.SelImagePath, Parent, LastImage, clsUndo.OldName)
                 End If
             End If
         End If
