@@ -98,6 +98,7 @@ Partial Public Class frmMain
                             clsTV.RemoveNodeByKey(clsUndo.OrigPath, False)
                         Catch ex As Exception
                             MsgBox(GetLang("UndoNotPossible", "Rückgängig nicht möglich!", "general"))
+                            Return
                         End Try
                     Else
                         ' The original is missing, or this is a folder rename or a move. In these

@@ -73,9 +73,12 @@ Partial Public Class frmMain
                         ' FSWatcher_Renamed is then called by hand with the new name first and the
                         ' old name second, so the list updates exactly once.
                         ClsGlobal.DisableWatchers(IO.Path.GetDirectoryName(clsUndo.OrigPath), False)
-                        My.Computer.FileSystem.RenameFile(clsUndo.OrigPath, Path.GetFileName(tmpBackPath))
-                        FSWatcher_Renamed(Me, New System.IO.RenamedEventArgs(IO.WatcherChangeTypes.Renamed, Path.GetDirectoryName(clsUndo.OrigPath), Path.GetFileName(tmpBackPath), Path.GetFileName(clsUndo.OrigPath)))
-                        ClsGlobal.EnableWatchers(IO.Path.GetDirectoryName(clsUndo.OrigPath), False)
+                        Try
+                            My.Computer.FileSystem.RenameFile(clsUndo.OrigPath, Path.GetFileName(tmpBackPath))
+                            FSWatcher_Renamed(Me, New System.IO.RenamedEventArgs(IO.WatcherChangeTypes.Renamed, Path.GetDirectoryName(clsUndo.OrigPath), Path.GetFileName(tmpBackPath), Path.GetFileName(clsUndo.OrigPath)))
+                        Finally
+                            ClsGlobal.EnableWatchers(IO.Path.GetDirectoryName(clsUndo.OrigPath), False)
+                        End Try
                         ' tmpImage was read before the rename. The back path is stored so redo can
                         ' move the file back again.
                         ClsGlobal.AddToRedo(clsUndo.OrigPath, tmpBackPath, clsUndo.Action, clsUndo.ActionType, clsUndo.SelLVItem, Listview.SelImagePath, Parent, tmpImage, clsUndo.OldName)
@@ -97,6 +100,8 @@ Partial Public Class frmMain
                             ClsGlobal.UpdateWatchers(clsUndo.OrigPath, tmpBackPath)
                         Catch
                             MsgBox(ClsGlobal.GetLang("UndoNotPossible", "Rückgängig nicht möglich!", "general"))
+                            ClsGlobal.EnableWatchers(clsUndo.OrigPath, True)
+                            Return
                         End Try
                     Else
                         ' Nothing exists at OrigPath. AddToRedoIfNoOrig uses this flag when the

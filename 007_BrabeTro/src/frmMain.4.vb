@@ -101,8 +101,8 @@ Partial Public Class frmMain
 
                     Else
                         ' A result that is not a File is taken to be a directory. If the
-                        ' rename fails, a message is shown and the backup restore below still
-                        ' runs.
+                        ' rename fails, a message is shown and the backup restore below is
+                        ' skipped.
                         If fileinfo IsNot Nothing AndAlso clsUndo.ActionType <> EnumActionType.Rename AndAlso clsUndo.ActionType <> EnumActionType.Move Then
                             gStatus = ("frmMain.SubUndo2 directory.exists Origpath")
                             Try
@@ -114,6 +114,7 @@ Partial Public Class frmMain
                                 clsTV.RemoveNodeByKey(clsUndo.ftpPropsOrig.Credentials.UserName & "@" & clsUndo.ftpPropsOrig.FullUri.ToString, False)
                             Catch
                                 MsgBox(GetLang("UndoNotPossible", "Rückgängig nicht möglich!", "general"))
+                                Return
                             End Try
                         Else
                             ' Nothing was moved aside and no redo entry was written, so
