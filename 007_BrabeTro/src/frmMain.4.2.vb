@@ -136,9 +136,10 @@ Partial Public Class frmMain
             If clsRedo.Subitems IsNot Nothing AndAlso clsRedo.Subitems.Count > 0 Then
 
                 'Add To Undo
+                Dim blnTopLevel As Boolean = parent Is Nothing
                 parent = ClsGlobal.AddToUndo(clsRedo.OrigPath, "", clsRedo.Action, clsRedo.ActionType, Nothing, Nothing, parent, False, Nothing, "")
                 SubRedo(clsRedo.Subitems, parent)
-                If parent Is Nothing AndAlso Me._frmViewer IsNot Nothing AndAlso Not String.IsNullOrEmpty(clsRedo.SelPath) AndAlso IO.File.Exists(clsRedo.SelPath) Then
+                If blnTopLevel AndAlso Me._frmViewer IsNot Nothing AndAlso Not String.IsNullOrEmpty(clsRedo.SelPath) AndAlso IO.File.Exists(clsRedo.SelPath) Then
                     Me._frmViewer.GetImage(clsRedo.SelPath, Nothing, Nothing)
                 End If
                 ' A group has no file work of its own. Finally still runs here, but the "Finished"
@@ -171,17 +172,19 @@ Partial Public Class frmMain
                     End If
                     ' The viewer's open stream on this file is closed first, otherwise the rename
                     ' could fail on the held file.
-                    If Me._frmViewer.PicPath = clsRedo.OrigPath AndAlso Me._frmViewer.UcpB.Stream IsNot Nothing Then
+                    If Me._frmViewer IsNot Nothing AndAlso Me._frmViewer.PicPath = clsRedo.OrigPath AndAlso Me._frmViewer.UcpB.Stream IsNot Nothing Then
                         Me._frmViewer.UcpB.Stream.Close()
                         Me._frmViewer.UcpB.Stream = Nothing
                     End If
                     ' Watchers are off during our own rename, and FSWatcher_Renamed is called by
                     ' hand, so the list sees the change exactly once.
                     ClsGlobal.DisableWatchers(IO.Path.GetDirectoryName(clsRedo.OrigPath), False)
-
-                    My.Computer.FileSystem.RenameFile(clsRedo.OrigPath, IO.Path.GetFileName(strBackPath))
-                    FSWatcher_Renamed(Me, New IO.RenamedEventArgs(IO.WatcherChangeTypes.Renamed, IO.Path.GetDirectoryName(clsRedo.OrigPath), IO.Path.GetFileName(strBackPath), IO.Path.GetFileName(clsRedo.OrigPath)))
-                    ClsGlobal.EnableWatchers(IO.Path.GetDirectoryName(clsRedo.OrigPath), False)
+                    Try
+                        My.Computer.FileSystem.RenameFile(clsRedo.OrigPath, IO.Path.GetFileName(strBackPath))
+                        FSWatcher_Renamed(Me, New IO.RenamedEventArgs(IO.WatcherChangeTypes.Renamed, IO.Path.GetDirectoryName(clsRedo.OrigPath), IO.Path.GetFileName(strBackPath), IO.Path.GetFileName(clsRedo.OrigPath)))
+                    Finally
+                        ClsGlobal.EnableWatchers(IO.Path.GetDirectoryName(clsRedo.OrigPath), False)
+                    End Try
                     ' The undo record stores original and back path, so an undo can move the file
                     ' back.
                     ClsGlobal.AddToUndo(clsRedo.OrigPath, strBackPath, clsRedo.Action, clsRedo.ActionType, clsRedo.SelLVItem, Me.Listview.SelImagePath, parent, False, Image, clsRedo.OldName)
@@ -278,7 +281,7 @@ Partial Public Class frmMain
                     ClsGlobal.AddToUndo(clsRedo.BakPath, clsRedo.OrigPath, clsRedo.Action, clsRedo.ActionType, clsRedo.SelLVItem, Listview.SelImagePath, parent, False, Nothing, clsRedo.OldName)
                     If clsRedo.SelLVItem IsNot Nothing Then
                         If clsRedo.SelLVItem.Name = clsRedo.BakPath Then
-                            If Me._frmViewer.PicPath = clsRedo.BakPath Then
+                            If Me._frmViewer IsNot Nothing AndAlso Me._frmViewer.PicPath = clsRedo.BakPath Then
                                 Me._frmViewer.SetfrmCaption(clsRedo.OrigPath)
                             End If
 
@@ -297,7 +300,7 @@ Partial Public Class frmMain
                 ' Type 3 removes the list item; DeleteLVItemAndAddToUndo records the undo itself.
                 If clsRedo.ActionType = 3 Then
                     Me.Listview.DeleteLVItemAndAddToUndo(clsRedo.SelLVItem, parent)
-                    Me._frmViewer.Index = Me._frmViewer.Index
+                    If Me._frmViewer IsNot Nothing Then Me._frmViewer.Index = Me._frmViewer.Index
                 Else
                     Call CheckIfLVItemExists(clsRedo)
                     If clsRedo.SelLVItem IsNot Nothing Then
