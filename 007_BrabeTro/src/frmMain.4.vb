@@ -46,8 +46,8 @@ Partial Public Class frmMain
                 ' under it, so one redo replays the whole group.
                 Parent = AddToRedo(clsUndo.ftpPropsOrig, Nothing, clsUndo.Action, clsUndo.ActionType, clsUndo.SelLVItem, clsUndo.SelPath, Parent, (clsUndo.LastImage), "")
                 SubUndo(clsUndo.Subitems, Parent)
-                ' File.Exists tests a local path; when it is False the viewer is not reloaded.
-                If Not blnTop OrElse _frmViewer Is Nothing OrElse String.IsNullOrEmpty(clsUndo.SelPath) OrElse Not File.Exists(clsUndo.SelPath) Then Exit Try
+                ' SelPath is a UserName@FullUri key; when it is empty the viewer is not reloaded.
+                If Not blnTop OrElse _frmViewer Is Nothing OrElse String.IsNullOrEmpty(clsUndo.SelPath) Then Exit Try
                 _frmViewer.GetImage(clsUndo.SelPath, Nothing, clsUndo.ftpProps)
             Else
                 ' UserName@FullUri is the key format for list items, tree nodes and unsaved
@@ -79,7 +79,7 @@ Partial Public Class frmMain
 
                         ' Releases the viewer's stream on this file before the file is renamed
                         ' away.
-                        If _frmViewer IsNot Nothing AndAlso _frmViewer.PicPath = clsUndo.ftpPropsOrig.FullUri.ToString AndAlso _frmViewer.UcpB.Stream IsNot Nothing Then
+                        If _frmViewer IsNot Nothing AndAlso _frmViewer.PicPath = clsUndo.ftpPropsOrig.Credentials.UserName & "@" & clsUndo.ftpPropsOrig.FullUri.ToString AndAlso _frmViewer.UcpB.Stream IsNot Nothing Then
                             _frmViewer.UcpB.Stream.Close()
                             _frmViewer.UcpB.Stream = Nothing
                         End If
