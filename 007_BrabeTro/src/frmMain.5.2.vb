@@ -50,9 +50,8 @@ Partial Public Class frmMain
             ' it. The viewer reloads only at top level (parent Nothing), so nested calls do not
             ' reload it once per child.
             If clsRedo.Subitems IsNot Nothing AndAlso clsRedo.Subitems.Count > 0 Then
-                parent = ClsGlobal.AddToUndo(clsRedo.ftpPropsOrig, Nothing, clsRedo.Action, clsRedo.ActionType,
-                                       Nothing, Nothing, parent, False, Nothing, "")
-                SubRedo(clsRedo.Subitems, parent)
+                SubRedo(clsRedo.Subitems, ClsGlobal.AddToUndo(clsRedo.ftpPropsOrig, Nothing, clsRedo.Action, clsRedo.ActionType,
+                                       Nothing, Nothing, parent, False, Nothing, ""))
                 If parent Is Nothing AndAlso _frmViewer IsNot Nothing Then
                     If Not String.IsNullOrEmpty(clsRedo.SelPath) Then
                         If clsFTPWebDav.FileExists(ftpOrig, "") Then
@@ -213,7 +212,7 @@ Partial Public Class frmMain
                                                clsRedo.SelLVItem, Listview.SelImagePath, parent, False,
                                                Nothing, clsRedo.OldName)
                             If clsRedo.SelLVItem IsNot Nothing AndAlso clsRedo.SelLVItem.Name = clsRedo.BakPath Then
-                                If _frmViewer.PicPath = clsRedo.BakPath Then
+                                If _frmViewer IsNot Nothing AndAlso _frmViewer.PicPath = clsRedo.BakPath Then
                                     _frmViewer.SetfrmCaption(clsRedo.OrigPath)
                                 End If
                                 If Listview.colUnsavedItems.Contains(clsRedo.BakPath) Then
@@ -229,7 +228,7 @@ Partial Public Class frmMain
                 ClsGlobal.gStatus = "frmMain.SubRedo2 SetLVItemToLastImage"
                 If clsRedo.ActionType = clsUndo.EnumActionType.NewFile Then
                     Listview.DeleteLVItemAndAddToUndo(clsRedo.SelLVItem, parent)
-                    _frmViewer.Index = _frmViewer.Index
+                    If _frmViewer IsNot Nothing Then _frmViewer.Index = _frmViewer.Index
                 Else
                     ' The inverse entry is recorded with the item's current image before the last
                     ' image replaces it. Without a list item the redo stops with an exception,

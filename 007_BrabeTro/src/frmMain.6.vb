@@ -221,7 +221,7 @@ Partial Public Class frmMain
                                 CheckIfLVItemExists(clsRedo)
                                 AddToUndo(clsRedo.ftpPropsBak, clsRedo.ftpPropsOrig, clsRedo.Action, clsRedo.ActionType, clsRedo.SelLVItem, Listview.SelImagePath, parent, False, Nothing, clsRedo.OldName)
                                 If Not clsRedo.SelLVItem Is Nothing AndAlso clsRedo.SelLVItem.Name = clsRedo.ftpPropsBak.Credentials.UserName & "@" & clsRedo.ftpPropsBak.FullUri.ToString Then
-                                    If _frmViewer.PicPath = clsRedo.ftpPropsBak.Credentials.UserName & "@" & clsRedo.ftpPropsBak.FullUri.ToString Then
+                                    If Not _frmViewer Is Nothing AndAlso _frmViewer.PicPath = clsRedo.ftpPropsBak.Credentials.UserName & "@" & clsRedo.ftpPropsBak.FullUri.ToString Then
                                         _frmViewer.SetfrmCaption(clsRedo.ftpPropsOrig.Credentials.UserName & "@" & clsRedo.ftpPropsOrig.FullUri.ToString)
                                     End If
                                     If Listview.colUnsavedItems.Contains(clsRedo.ftpPropsBak.Credentials.UserName & "@" & clsRedo.ftpPropsBak.FullUri.ToString) Then
@@ -240,7 +240,7 @@ Partial Public Class frmMain
                     gStatus = "frmMain.SubRedo2 SetLVItemToLastImage"
                     If clsRedo.ActionType = clsUndo.EnumActionType.Create Then
                         Listview.DeleteLVItemAndAddToUndo(clsRedo.SelLVItem, parent)
-                        _frmViewer.Index = _frmViewer.Index
+                        If Not _frmViewer Is Nothing Then _frmViewer.Index = _frmViewer.Index
                     Else
                         CheckIfLVItemExists(clsRedo)
                         If Not clsRedo.SelLVItem Is Nothing Then
