@@ -152,8 +152,7 @@ Partial Public Class frmMain
             ' work, and the viewer reloads only at top level.
             If clsRedo.Subitems IsNot Nothing AndAlso clsRedo.Subitems.Count > 0 Then
                 'Undo für Modifizierungen keinesfals nach Redo aufnehmen!
-                parent = AddToUndo(clsRedo.OrigPath, "", clsRedo.Action, clsRedo.ActionType, Nothing, Nothing, parent, False, Nothing)
-                SubRedo(clsRedo.Subitems, parent)
+                SubRedo(clsRedo.Subitems, AddToUndo(clsRedo.OrigPath, "", clsRedo.Action, clsRedo.ActionType, Nothing, Nothing, parent, False, Nothing))
                 If parent Is Nothing AndAlso _frmViewer IsNot Nothing AndAlso Not String.IsNullOrEmpty(clsRedo.SelPath) AndAlso File.Exists(clsRedo.SelPath) Then
                     _frmViewer.GetImage(clsRedo.SelPath, Nothing)
                 End If
@@ -180,16 +179,19 @@ Partial Public Class frmMain
                     End If
                     ' The viewer's stream on this file is closed first, because a stream left
                     ' open on it can block the rename.
-                    If _frmViewer.PicPath = clsRedo.OrigPath AndAlso _frmViewer.UcpB.Stream IsNot Nothing Then
+                    If _frmViewer IsNot Nothing AndAlso _frmViewer.PicPath = clsRedo.OrigPath AndAlso _frmViewer.UcpB.Stream IsNot Nothing Then
                         _frmViewer.UcpB.Stream.Close()
                         _frmViewer.UcpB.Stream = Nothing
                     End If
                     ' Watchers are off during the rename, and the rename handler is called
                     ' directly instead. The event args give the new name before the old one.
                     DisableWatchers(Path.GetDirectoryName(clsRedo.OrigPath))
-                    My.Computer.FileSystem.RenameFile(clsRedo.OrigPath, Path.GetFileName(Stat))
-                    FSWatcher_Renamed(Me, New RenamedEventArgs(IO.WatcherChangeTypes.Renamed, Path.GetDirectoryName(clsRedo.OrigPath), Path.GetFileName(Stat), Path.GetFileName(clsRedo.OrigPath)))
-                    EnableWatchers(Path.GetDirectoryName(clsRedo.OrigPath))
+                    Try
+                        My.Computer.FileSystem.RenameFile(clsRedo.OrigPath, Path.GetFileName(Stat))
+                        FSWatcher_Renamed(Me, New RenamedEventArgs(IO.WatcherChangeTypes.Renamed, Path.GetDirectoryName(clsRedo.OrigPath), Path.GetFileName(Stat), Path.GetFileName(clsRedo.OrigPath)))
+                    Finally
+                        EnableWatchers(Path.GetDirectoryName(clsRedo.OrigPath))
+                    End Try
                     AddToUndo(clsRedo.OrigPath, Stat, clsRedo.Action, clsRedo.ActionType, clsRedo.SelLVItem, Listview.SelImagePath, parent, False, Pic, clsRedo.OldName)
                     If parent Is Nothing AndAlso _frmViewer IsNot Nothing AndAlso Not String.IsNullOrEmpty(clsRedo.SelPath) AndAlso clsRedo.BakPath = "" AndAlso File.Exists(clsRedo.SelPath) Then
                         _frmViewer.GetImage(clsRedo.SelPath, Nothing)
@@ -273,7 +275,7 @@ Partial Public Class frmMain
                         ' the picture.
                         If clsRedo.SelLVItem IsNot Nothing AndAlso clsRedo.SelLVItem.Name = clsRedo.BakPath Then
                             'list item has not changed icon yet, but name has changed.
-                            If _frmViewer.PicPath = clsRedo.BakPath Then _frmViewer.SetfrmCaption(clsRedo.OrigPath)
+                            If _frmViewer IsNot Nothing AndAlso _frmViewer.PicPath = clsRedo.BakPath Then _frmViewer.SetfrmCaption(clsRedo.OrigPath)
                             If Listview.colUnsavedItems.Contains(clsRedo.BakPath) = True Then Listview.colUnsavedItems(clsRedo.BakPath).FileName = clsRedo.OrigPath
                             clsRedo.SelLVItem.Name = clsRedo.OrigPath
                             clsRedo.SelLVItem.Text = Path.GetFileName(clsRedo.OrigPath)
@@ -289,7 +291,7 @@ Partial Public Class frmMain
                 ' loads the next picture.
                 If clsRedo.ActionType = clsUndo.EnumActionType.Delete Then
                     Listview.DeleteLVItemAndAddToUndo(clsRedo.SelLVItem, parent) 'don't draw preview
-                    _frmViewer.Index = _frmViewer.Index 'load next image
+                    If _frmViewer IsNot Nothing Then _frmViewer.Index = _frmViewer.Index 'load next image
                 Else
                     CheckIfLVItemExists(clsRedo)
                     If clsRedo.SelLVItem IsNot Nothing Then
