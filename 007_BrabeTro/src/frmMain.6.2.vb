@@ -171,6 +171,15 @@ Partial Public Class frmMain
                     FavRow = clsTVData.DBPP.Favorites.FindByID(.FavID)
                     .FavRow = FavRow
                 End If
+                If FavRow Is Nothing Then
+                    MessageBox.Show(LibBrabeTro.ClsGlobal.GetLang("FavoritesProps.FavRowNotFound",
+                                                                        "Der Favorit wurde nicht gefunden!" &
+                                                                             vbCrLf &
+                                                                             "Bitte aktualisieren Sie die Datenbank!",
+                                                                            Me),
+                                    "Favorite not found!", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    Exit Sub
+                End If
                 ' OwnerItem.OwnerItem is the favourites menu. The key must match the name the
                 ' entry was created with.
                 CType(MenuDelete.OwnerItem.OwnerItem, ToolStripMenuItem).DropDownItems.RemoveByKey("mnuFavItem" & FavRow.File)
@@ -211,6 +220,7 @@ Partial Public Class frmMain
                             sqlTrans.Commit()
                         Catch ex As Exception
                             sqlTrans.Rollback()
+                            MsgBox(LibBrabeTro.clsErrorHandling.MakeErrText(ex))
                         Finally
                             If WasClosed Then DBPP.ConPP.Close()
                         End Try
