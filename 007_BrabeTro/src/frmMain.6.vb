@@ -34,8 +34,8 @@ Partial Public Class frmMain
             If clsRedo.Subitems IsNot Nothing AndAlso clsRedo.Subitems.Count > 0 Then
                 ' A parent undo entry is recorded first, so the subitems redone next are filed
                 ' under it rather than as separate entries.
-                parent = AddToUndo(clsRedo.ftpPropsOrig, Nothing, clsRedo.Action, clsRedo.ActionType, Nothing, Nothing, parent, False, Nothing, "")
-                SubRedo(clsRedo.Subitems, parent)
+                Dim groupEntry As clsUndo = AddToUndo(clsRedo.ftpPropsOrig, Nothing, clsRedo.Action, clsRedo.ActionType, Nothing, Nothing, parent, False, Nothing, "")
+                SubRedo(clsRedo.Subitems, groupEntry)
                 If parent Is Nothing Then
                     If Not _frmViewer Is Nothing Then
                         If Not String.IsNullOrEmpty(clsRedo.SelPath) Then
