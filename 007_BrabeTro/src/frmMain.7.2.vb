@@ -243,10 +243,16 @@ Partial Public Class frmMain
         If proc.WaitForExit(60000) Then
 
             Me.Cursor = Cursors.Default
+            proc.Dispose()
             ConvertImageRaw = True
             ClsGlobal.DoEvents(0)
         Else
             Me.Cursor = Cursors.Default
+            Try
+                If Not proc.HasExited Then proc.Kill()
+            Finally
+                proc.Dispose()
+            End Try
             Throw New ApplicationException("Could Not Create Image for " & F)
 
 
