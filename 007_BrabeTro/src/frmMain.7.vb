@@ -219,6 +219,12 @@ Partial Public Class frmMain
                 FavRow = clsTVData.DBPP.Favorites.FindByID(FavProp.FavID)
                 FavProp.FavRow = FavRow
             End If
+            If FavRow Is Nothing Then
+                MessageBox.Show(GetLang("FavoritesProps.FavRowNotFound", "Der Favorit wurde nicht gefunden!" & vbCrLf & _
+                                "Bitte aktualisieren Sie die Datenbank!", Me), "Favorite not found!", MessageBoxButtons.OK, _
+                                MessageBoxIcon.Information)
+                Exit Sub
+            End If
             ' The menu key is "mnuFavItem" plus the file; it must match the key the favourite item
             ' was added under.
             CType(mnuItem.OwnerItem.OwnerItem, ToolStripMenuItem).DropDownItems.RemoveByKey("mnuFavItem" & FavRow.File)
@@ -264,6 +270,7 @@ Partial Public Class frmMain
                 TranPP.Commit()
             Catch ex As Exception
                 TranPP.Rollback()
+                MsgBox(MakeErrText(ex))
             Finally
                 If CloseDB Then
                     DBPP.ConPP.Close()
