@@ -219,14 +219,22 @@ Partial Public Class frmMain
         psi.WindowStyle = ProcessWindowStyle.Normal
         Me.Cursor = Cursors.WaitCursor
         p = Process.Start(psi)
-        If p.WaitForExit(60000) Then
-            Me.Cursor = Cursors.Default
-            ConvertImageRaw = True
-            DoEvents(0)
-        Else
-            Me.Cursor = Cursors.Default
-            Throw New ApplicationException("Could Not Create Image for " & F)
-        End If
+        Try
+            If p.WaitForExit(60000) Then
+                Me.Cursor = Cursors.Default
+                ConvertImageRaw = True
+                DoEvents(0)
+            Else
+                Me.Cursor = Cursors.Default
+                Try
+                    p.Kill()
+                Catch
+                End Try
+                Throw New ApplicationException("Could Not Create Image for " & F)
+            End If
+        Finally
+            p.Dispose()
+        End Try
 
     End Function
 
