@@ -126,7 +126,7 @@ Partial Public Class frmMain
             ' The "old" folder is created only when at least one setting entry exists. An
             ' empty array has upper bound -1.
             If Favs.GetUpperBound(0) > -1 Then
-                Dim RootRow As dsPP.FavFolderRow = CType(Me.mnuFavAddFolder.Tag, dsPP.FavFolderRow)
+                Dim RootRow As dsPP.FavFolderRow = If(TypeOf Me.mnuFavAddFolder.Tag Is FavFolderProps, CType(Me.mnuFavAddFolder.Tag, FavFolderProps).FavFolderRow, CType(Me.mnuFavAddFolder.Tag, dsPP.FavFolderRow))
                 fldrFavorites = Me.clsTVData.DBPP.FavFolder.AddFavFolderRow(Me.clsTVData.DBPP.getNextMaxFavFolderID(Nothing), GetLang("old", "Alt", "general"), RootRow)
                 mnuItem = AddFavFolder(fldrFavorites, Me.mnuFavorites)
                 ' The folder row is saved before any favourite refers to it.

@@ -90,7 +90,7 @@ Partial Public Class frmMain
             Dim nfav As dsPP.FavFolderRow
             ' The "old" folder is created only when at least one old setting exists.
             If SettingNames.GetUpperBound(0) > -1 Then
-                nfav = mnuFavAddFolder.Tag
+                nfav = If(TypeOf mnuFavAddFolder.Tag Is FavFolderProps, DirectCast(mnuFavAddFolder.Tag, FavFolderProps).FavFolderRow, mnuFavAddFolder.Tag)
                 nmfav = clsTVData.DBPP.FavFolder.AddFavFolderRow(clsTVData.DBPP.getNextMaxFavFolderID(Nothing), ClsGlobal.GetLang("old", "Alt", "general"), nfav)
                 ToolFolder = AddFavFolder(nmfav, mnuFavorites)
                 clsTVData.DBPP.UpdateDTFavFolder(Nothing, {nmfav}, True)
@@ -150,8 +150,7 @@ Partial Public Class frmMain
         If Favr Is Nothing OrElse Favr.IsPictureIDNull OrElse Favr.PictureID = -1 Then
             'Path
             clsTV.Select()
-            ' Nothing happens on this path when the list view is empty.
-            If Listview.Items.Count > 0 Then
+            ' The favourite's folder is selected or loaded even when the list view is empty.
                 If Listview.path <> Path.GetDirectoryName(fnm) Then
                     tns = clsTV.Nodes.Find(Path.GetDirectoryName(fnm), True)
                     If tns.GetUpperBound(0) > -1 Then
@@ -175,7 +174,6 @@ Partial Public Class frmMain
                     _frmViewer.GetImage(fnm, Listview.SelLVItem, Nothing)
                     _frmViewer.Show()
                 End If
-            End If
         Else
             'PictureID
             clsTVData.Select()
