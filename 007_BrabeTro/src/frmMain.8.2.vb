@@ -64,8 +64,7 @@ Partial Public Class frmMain
         ' Rectangle.ToString gives "{X=..,Y=..,Width=..,Height=..}"; the loader has to parse this
         ' form.
         SaveSetting("PhotoPrinter", "Settings", "Bounds", Me.Bounds.ToString)
-        ' Requires _frmViewer to be set; it is read here and for the viewer settings below.
-        SaveSetting("PhotoPrinter", "Settings", "frmViewer_Bounds", _frmViewer.Bounds.ToString)
+        If _frmViewer IsNot Nothing Then SaveSetting("PhotoPrinter", "Settings", "frmViewer_Bounds", _frmViewer.Bounds.ToString)
         SaveSetting("PhotoPrinter", "Settings", "Split", CStr(SplitContainer.SplitterDistance))
         SaveSetting("PhotoPrinter", "Settings", "Split2", CStr(SplitContainer1.SplitterDistance))
 
@@ -97,8 +96,8 @@ Partial Public Class frmMain
             SaveSetting("PhotoPrinter", "Settings", "FitToPrint", CStr(_frmViewer.mnuFitToPrint.Checked))
         End If
         SaveSetting("PhotoPrinter", "Settings", "OpenWithAutoMenuMain", _OpenWithAutoMenu)
-        SaveSetting("PhotoPrinter", "Settings", "OpenWithAutoMenuViewer", _frmViewer.OpenWithautoMenu)
-        SaveSetting("PhotoPrinter", "Settings", "SlideShowTimerMS", CStr(_frmViewer.SlideShowTimerMS))
+        If _frmViewer IsNot Nothing Then SaveSetting("PhotoPrinter", "Settings", "OpenWithAutoMenuViewer", _frmViewer.OpenWithautoMenu)
+        If _frmViewer IsNot Nothing Then SaveSetting("PhotoPrinter", "Settings", "SlideShowTimerMS", CStr(_frmViewer.SlideShowTimerMS))
         SaveSetting("PhotoPrinter", "Settings", "FileMulti", CStr(Listview.FileMulti))
         SaveSetting("PhotoPrinter", "Settings", "jpgCompression", CStr(clsGrafics.jpgCompression))
         SaveSetting("PhotoPrinter", "Settings", "Language", ClsGlobal.Language(True))
@@ -295,8 +294,10 @@ Test:
                 If File.Exists(Path.Combine(mystrPath, DBFile)) Then
                     ' Datenbank schon vorhanden
                     If MessageBox.Show(String.Format(ClsGlobal.GetLang("Overwrite", "Die Datei {0} existiert bereits! Überschreiben?", Me), DBFile), "Overwrite", System.Windows.Forms.MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.Yes Then
-                        File.Delete(Path.Combine(mystrPath, DBFile))
-                        File.Copy(strDB, Path.Combine(mystrPath, DBFile))
+                        If Path.GetFullPath(strDB) <> Path.GetFullPath(Path.Combine(mystrPath, DBFile)) Then
+                            File.Delete(Path.Combine(mystrPath, DBFile))
+                            File.Copy(strDB, Path.Combine(mystrPath, DBFile))
+                        End If
                         strDB = Path.Combine(mystrPath, DBFile)
                         ' Resets the copy's attributes to normal, so a read-only source does not
                         ' give a read-only database.

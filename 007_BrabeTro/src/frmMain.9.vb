@@ -70,7 +70,7 @@ Partial Public Class frmMain
         ' Rectangle.ToString text such as "{X=10,Y=20,Width=800,Height=600}". The reader must
         ' parse that format.
         ClsGlobal.SaveSetting("PhotoPrinter", "Settings", "Bounds", Me.Bounds.ToString)
-        ClsGlobal.SaveSetting("PhotoPrinter", "Settings", "frmViewer_Bounds", _frmViewer.Bounds.ToString)
+        If _frmViewer IsNot Nothing Then ClsGlobal.SaveSetting("PhotoPrinter", "Settings", "frmViewer_Bounds", _frmViewer.Bounds.ToString)
         ClsGlobal.SaveSetting("PhotoPrinter", "Settings", "Split", CInt(SplitContainer.SplitterDistance))
         ClsGlobal.SaveSetting("PhotoPrinter", "Settings", "Split2", CInt(SplitContainer1.SplitterDistance))
         ' Margins are only written once they have been set, so defaults never replace a stored
@@ -103,8 +103,8 @@ Partial Public Class frmMain
         If _frmViewer IsNot Nothing Then ClsGlobal.SaveSetting("PhotoPrinter", "Settings", "FitToPrint", _frmViewer.mnuFitToPrint.Checked)
 
         ClsGlobal.SaveSetting("PhotoPrinter", "Settings", "OpenWithAutoMenuMain", _OpenWithAutoMenu)
-        ClsGlobal.SaveSetting("PhotoPrinter", "Settings", "OpenWithAutoMenuViewer", _frmViewer.OpenWithautoMenu)
-        ClsGlobal.SaveSetting("PhotoPrinter", "Settings", "SlideShowTimerMS", _frmViewer.SlideShowTimerMS)
+        If _frmViewer IsNot Nothing Then ClsGlobal.SaveSetting("PhotoPrinter", "Settings", "OpenWithAutoMenuViewer", _frmViewer.OpenWithautoMenu)
+        If _frmViewer IsNot Nothing Then ClsGlobal.SaveSetting("PhotoPrinter", "Settings", "SlideShowTimerMS", _frmViewer.SlideShowTimerMS)
         ClsGlobal.SaveSetting("PhotoPrinter", "Settings", "FileMulti", Listview.FileMulti)
         ClsGlobal.SaveSetting("PhotoPrinter", "Settings", "jpgCompression", clsGrafics.jpgCompression)
         ClsGlobal.SaveSetting("PhotoPrinter", "Settings", "Language", ClsGlobal.Language)
@@ -267,8 +267,10 @@ Zweig:
             Try
                 If File.Exists(Combine(strNewPath, DBFile)) Then
                     If MessageBox.Show(String.Format(ClsGlobal.GetLang("Overwrite", "Die Datei {0} existiert bereits! Überschreiben?", Me), DBFile), "Overwrite", MessageBoxButtons.YesNo) = DialogResult.Yes Then
-                        File.Delete(Combine(strNewPath, DBFile))
-                        File.Copy(strOldPath, Combine(strNewPath, DBFile))
+                        If GetFullPath(strOldPath) <> GetFullPath(Combine(strNewPath, DBFile)) Then
+                            File.Delete(Combine(strNewPath, DBFile))
+                            File.Copy(strOldPath, Combine(strNewPath, DBFile))
+                        End If
 
                         strOldPath = Combine(strNewPath, DBFile)
 
