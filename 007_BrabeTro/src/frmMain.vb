@@ -326,7 +326,7 @@ Partial Public Class frmMain
                 End Try
             End If
             gStatus = "frmMain.LoadListView Listview.LoadListview"
-            Listview.LoadListView(tempPath, mnuVirtual.Checked, mnuShowSubfolders.Checked)
+            Listview.LoadListView(path, mnuVirtual.Checked, mnuShowSubfolders.Checked)
             _curPath = path
             clsTV.InitialDir = path
             lastLoadedPath = path
