@@ -93,7 +93,7 @@ Public Class frmPrintPreview
     End Sub
 
     Private Sub btnPgRight_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPgRight.Click
-        If frmMain.NumPages - 1 >= PPC.StartPage Then
+        If frmMain.NumPages - 1 > PPC.StartPage Then
             PPC.StartPage += 1
             btnPgLeft.Enabled = True
             SetPageCaption()
