@@ -43,9 +43,9 @@ Public Class frmResizePictures
                 ' Only preset buttons reach this line. Their Text must be a plain integer for
                 ' CInt, while rbCustom's Text is rewritten with the size and is excluded by name.
                 _size = CInt(rb.Text)
-                ' TrackBar.Value throws ArgumentOutOfRangeException outside Minimum..Maximum, so a
-                ' preset only works when it does not exceed the longer side of the first picture.
-                tbarPicSize.Value = _size
+                ' TrackBar.Value throws ArgumentOutOfRangeException outside Minimum..Maximum, so the
+                ' bar is moved only when the preset does not exceed the longer side of the first picture.
+                If _size <= tbarPicSize.Maximum Then tbarPicSize.Value = _size
             ElseIf rb.Name = rbOriginal.Name Then
                 tbarPicSize.Value = tbarPicSize.Maximum
                 ' _size is set to 0 only after the bar has moved, because moving the bar runs
@@ -130,6 +130,10 @@ Public Class frmResizePictures
 
                 ClsGlobal.gStatus = "frmResizePictures.ResizeImages Show Dialog"
 
+                ' Both results are cleared: a close by the window's button leaves the OK of an
+                ' earlier run in each of them (Mono's ShowDialog keeps the form's DialogResult).
+                _dlgRes = System.Windows.Forms.DialogResult.None
+                Me.DialogResult = System.Windows.Forms.DialogResult.None
                 frmRes = ShowDialog()
                 ClsGlobal.gStatus = "frmResizePictures.ResizeImages Dialogresult: " & System.Enum.GetName(frmRes.GetType, frmRes)
 
@@ -171,6 +175,7 @@ Public Class frmResizePictures
                         End If
                         For iCount As Integer = 0 To LVItems.Count() - 1
                             ClsGlobal.gStatus = "frmResizePictures.ResizeImages Resizing " & LVItems(iCount).Name
+                            ClsGlobal.gStatusProgressbar.Maximum = LVItems.Count() - 1
                             ClsGlobal.gStatusProgressbar.Value = iCount
                             stmp = System.IO.Path.GetExtension(LVItems(iCount).Name)
                             If File.Exists(LVItems(iCount).Name) Then
@@ -178,6 +183,7 @@ Public Class frmResizePictures
                                 If Not String.IsNullOrEmpty(stmp) AndAlso ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm.".IndexOf(stmp.ToLower & ".") <> -1 Then
                                     ClsGlobal.gStatus = "frmResizePictures.ResizeImages Loading ImageFromFile: " & LVItems(iCount).Name
                                     _LVProps = CType(LVItems(iCount).Tag, LVItemProps)
+                                    blnImageResized = False
                                     If _LVProps.Img IsNot Nothing Then
                                         _Bild = _LVProps.Img
                                     Else
@@ -525,7 +531,7 @@ Public Class frmResizePictures
         If Microsoft.VisualBasic.Right(RootDir, 1) = Path.DirectorySeparatorChar Then RootDir = Microsoft.VisualBasic.Left(RootDir, RootDir.Length - 1)
 
         ClsGlobal.gStatusProgressbar.Minimum = 0
-        ClsGlobal.gStatusProgressbar.Maximum = files.Length - 1
+        ClsGlobal.gStatusProgressbar.Maximum = Math.Max(files.Length - 1, 0)
         ClsGlobal.gStatusProgressbar.Visible = True
 
         For iCount As Integer = 0 To files.Length - 1
@@ -542,6 +548,11 @@ Public Class frmResizePictures
                     If blnKeepSize Then _size = If(img.Width > img.Height, img.Width, img.Height)
                     ClsGlobal.gStatus = "frmResizePictures.ResizeFolder Sizing Image"
                     Dim imgNew As Drawing.Image = clsGrafics.SizeImage(_size, img)
+                    ' SizeImage returns img itself when it is already _size square, so a copy is
+                    ' kept before img is disposed, which frees the file for the overwrite rename.
+                    If imgNew Is img Then imgNew = New Bitmap(img) : clsExif.Copy(img, imgNew)
+                    img.Dispose()
+                    img = Nothing
 
                     ClsGlobal.gStatus = "frmResizePictures.ResizeFolder Copy Exif"
                     OldName = ""
@@ -726,10 +737,10 @@ Public Class frmResizePictures
             If ClsGlobal.gBLNEsc Then
                 Exit For
             End If
-            ' This runs at the last file index of this folder only, so each folder call replaces
-            ' the clipboard. After recursion the clipboard holds the sheet of the last folder
-            ' processed.
-            If optClipboard.Checked AndAlso iCount = files.Length - 1 Then
+            ' This runs at the last file index of a folder with more than one file only, so each
+            ' folder call replaces the clipboard. After recursion the clipboard holds the sheet of
+            ' the last folder processed.
+            If optClipboard.Checked AndAlso iCount = files.Length - 1 AndAlso files.Length > 1 Then
                 Dim bmpAllPictures As Drawing.Image
                 Dim zRectCrop As New Bitmap(_size, _size)
                 bmpAllPictures = zRectCrop

@@ -42,7 +42,9 @@ Public Class frmResizePictures
             If rb.Name <> rbOriginal.Name AndAlso rb.Name <> rbCustom.Name Then
                 ' The Text is implicitly converted to Integer, so "640" becomes 640.
                 _size = rb.Text
-                tbarPicSize.Value = _size
+                ' A preset above Maximum, the longer side of the first picture, would make Value
+                ' throw, so the bar is moved only for a preset within its range.
+                If _size <= tbarPicSize.Maximum Then tbarPicSize.Value = _size
             ElseIf rb.Name = rbOriginal.Name Then
                 ' Order matters: setting Value raises tbarPicSize_ValueChanged, which sets _size
                 ' to Maximum. Only the assignment after it leaves _size at 0, the marker for
@@ -131,6 +133,9 @@ Public Class frmResizePictures
                 btnOK.Text = ClsGlobal.GetLang("Resizing", "Verkleinern", Me) & " " & LVItems.Count & " " & ClsGlobal.GetLang("Elements", "Elemente", Me)
                 Me.tbarPicSize_ValueChanged(Me, New System.EventArgs)
                 ClsGlobal.gStatus = "frmResizePictures.ResizeImages Show Dialog"
+                ' Both results are cleared: a close by the window's button leaves the OK of an
+                ' earlier run in each of them (Mono's ShowDialog keeps the form's DialogResult).
+                _dlgRes = DialogResult.None : Me.DialogResult = DialogResult.None
                 dlgRes = Me.ShowDialog()
                 ClsGlobal.gStatus = "frmResizePictures.ResizeImages Dialogresult: " & System.Enum.GetName((dlgRes).GetType, dlgRes)
                 ' OK counts if either ShowDialog returned it or btnOK_Click recorded it in
@@ -169,6 +174,7 @@ Public Class frmResizePictures
                         End If
                         For i As Integer = 0 To LVItems.Count - 1
                             ClsGlobal.gStatus = "frmResizePictures.ResizeImages Resizing " & LVItems.Item(i).Name
+                            ClsGlobal.gStatusProgressbar.Maximum = LVItems.Count - 1
                             ClsGlobal.gStatusProgressbar.Value = i
                             blnNoImgDispose = False : blnImageCreated = False
                             ext = Path.GetExtension(LVItems.Item(i).Name)
@@ -485,7 +491,7 @@ Public Class frmResizePictures
         ' separator. For example, RootDir "C:\" becomes "C:", and "C:\Pics\A" yields "Pics\A".
         If Strings.Right(RootDir, 1) = IO.Path.DirectorySeparatorChar Then RootDir = Strings.Left(RootDir, RootDir.Length - 1)
         ClsGlobal.gStatusProgressbar.Minimum = 0
-        ClsGlobal.gStatusProgressbar.Maximum = Files.Length - 1
+        ClsGlobal.gStatusProgressbar.Maximum = Math.Max(Files.Length - 1, 0)
         ClsGlobal.gStatusProgressbar.Visible = True
         For i As Integer = 0 To Files.Length - 1
             ' Value must not exceed Maximum, which the TrackBar-like progress bar would reject.
@@ -497,6 +503,10 @@ Public Class frmResizePictures
                     ClsGlobal.gStatus = "frmResizePictures.ResizeFolder Loading ImageFromFile: " & Files(i) : _img1 = Image.FromFile(Files(i))
                     If blnKeepSize Then _size = If(_img1.Width > _img1.Height, _img1.Width, _img1.Height)
                     ClsGlobal.gStatus = "frmResizePictures.ResizeFolder Sizing Image" : Dim _img As Image = clsGrafics.SizeImage(_size, _img1)
+                    ' The loaded picture locks its file until disposed, which would block the overwrite
+                    ' rename. SizeImage returns it itself when it is already _size square: a copy is kept.
+                    If _img Is _img1 Then _img = New Bitmap(_img1) : clsExif.Copy(_img1, _img)
+                    _img1.Dispose() : _img1 = Nothing
                     ClsGlobal.gStatus = "frmResizePictures.ResizeFolder Copy Exif"
                     BackPath = ""
                     If optNewName.Checked Then
@@ -664,8 +674,8 @@ Public Class frmResizePictures
             ClsGlobal.DoEvents()
             If ClsGlobal.gBLNEsc Then Exit For
             ' The canvas is built when the last index is reached, from whatever images Images
-            ' holds.
-            If optClipboard.Checked AndAlso i = Files.Length - 1 Then
+            ' holds. A single file went to the clipboard on its own above.
+            If optClipboard.Checked AndAlso i = Files.Length - 1 AndAlso Files.Length > 1 Then
                 Dim tmp As New Bitmap(_size, _size)
                 clsGrafics.DrawImagesToCanvas(Images, tmp)
                 Clipboard.SetImage(tmp)
