@@ -222,6 +222,7 @@ Public Class frmSendPictures
             ' preset case matches first and _size stays 800 instead of 0.
             Case tbarPicSize.Maximum
                 rbOriginal.Checked = True
+                _size = 0
             Case Else
                 rbCustom.Checked = True
                 ' The number is appended directly, e.g. "Custom" and 1500 give "Custom1500".

@@ -265,6 +265,7 @@ Public Class frmSendPictures
             ' over Original and _size stays positive.
             Case tbarPicSize.Maximum
                 rbOriginal.Checked = True
+                _size = 0
 
             Case Else
                 rbCustom.Checked = True
