@@ -45,7 +45,7 @@ Public Class frmSettings
         ' give "BrabeTro.English.chm".
         Help.HelpNamespace = "BrabeTro" & _
             If(LibBrabeTro.ClsGlobal.Language(True) = "Deutsch", ".", _
-                LibBrabeTro.ClsGlobal.Language(True) & ".") & "chm"
+                "." & LibBrabeTro.ClsGlobal.Language(True) & ".") & "chm"
     End Sub
     Private Sub Me_HelpRequested(ByVal sender As Object, ByVal hlpevent As System.Windows.Forms.HelpEventArgs) Handles Me.HelpRequested
 
@@ -136,12 +136,22 @@ Public Class frmSettings
         cbPrinterResolution.BeginUpdate()
         cbPrinterResolution.Items.Clear()
         Dim docPrinterResolution As Drawing.Printing.PrinterResolution
+        Dim curRes As Drawing.Printing.PrinterResolution = frmMain.PrintDocument1.DefaultPageSettings.PrinterResolution
+        Dim iRes As Integer = -1
         For Each docPrinterResolution In frmMain.PrintDocument1.PrinterSettings.PrinterResolutions
-            ' Several resolutions can share a Kind name (for example Custom). Setting Text then
-            ' matches the first of them, but the index still maps to the right collection entry.
+            ' Several resolutions can share a Kind name (for example Custom), so the current one
+            ' is selected by index, which maps to the right collection entry.
+            If iRes = -1 AndAlso docPrinterResolution.Kind = curRes.Kind AndAlso _
+                docPrinterResolution.X = curRes.X AndAlso docPrinterResolution.Y = curRes.Y Then
+                iRes = cbPrinterResolution.Items.Count
+            End If
             cbPrinterResolution.Items.Add(docPrinterResolution.Kind.ToString)
         Next docPrinterResolution
-        cbPrinterResolution.Text = frmMain.PrintDocument1.DefaultPageSettings.PrinterResolution.Kind.ToString
+        If iRes > -1 Then
+            cbPrinterResolution.SelectedIndex = iRes
+        Else
+            cbPrinterResolution.Text = curRes.Kind.ToString
+        End If
         cbPrinterResolution.EndUpdate()
 
         'populate papersources list
