@@ -15,7 +15,7 @@ Public Class frmSettings2
         clsglobal.InitLang(Me, 0, "")
         'Optionen wird als eigene Hilfedatei angezeigt
         Help.HelpNamespace = "BrabeTro" & _
-            If(clsglobal.Language(True) = "Deutsch", ".", clsglobal.Language(True) & ".") & "chm"
+            If(clsglobal.Language(True) = "Deutsch", ".", "." & clsglobal.Language(True) & ".") & "chm"
     End Sub
 
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
