@@ -110,7 +110,7 @@ Public Class frmViewer
             ' RelOffSet is the direction of travel (old index to new), used to skip items that
             ' cannot be shown. For example, going from 4 to 5 when item 5 is a folder steps on to
             ' 6.
-            Dim RelOffSet As Integer = value - _Index
+            Dim RelOffSet As Integer = Math.Sign(value - _Index)
             _Index = value
             If _Index = -1 Then
                 btnLeft.Enabled = False
@@ -225,6 +225,7 @@ Public Class frmViewer
         Me.enableCrop(False, False)
         Me.enableMenus()
         Me.UcpB.SizeMode = Me._SizeMode
+        Me.Show()
         Me.Index = Index 'this.index -> UCPBox via SetIndex -> GetImage(path,SelItem)
         Me.btnZoom_Click(Me, New EventArgs)
         Me.UndoToolStripMenuItem.Enabled = Me._frmMain.UndoToolStripMenuItem.Enabled
@@ -471,11 +472,9 @@ Public Class frmViewer
                         UcpB.Stream.Close()
                         UcpB.Stream = Nothing
                     End If
-                    ' RenameFile keeps the folder and takes only a new file name, so the backup
-                    ' copy gets the file name of the backup path but stays in the picture's own
-                    ' folder. The picture box stream is closed first because an open stream on the
-                    ' file would block the rename.
-                    My.Computer.FileSystem.RenameFile(pth, IO.Path.GetFileName(newPth))
+                    ' The file is moved to the backup path. The picture box stream is closed
+                    ' first because an open stream on the file would block the move.
+                    My.Computer.FileSystem.MoveFile(pth, newPth)
                     ' Recorded as a Rename, so undo renames the backup back to the original path.
                     ClsGlobal.AddToUndo(pth, newPth, GetLang("Delete", "Löschen"), clsUndo.EnumActionType.Rename, Me._SelLVItem, Me._SelLVItem.Name)
                     ClsGlobal.DoEvents() ' Otherwise no update of listview in refreshpics
@@ -1017,6 +1016,7 @@ Public Class frmViewer
     End Sub
 
     Private Sub btnSlideShow_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSlideShow.Click
+        Me._blnStopSlideShow = False
         Me.TimerSlideShow.Enabled = True
         SetFullScreenTimers()
     End Sub
@@ -1203,6 +1203,8 @@ Public Class frmViewer
     Private Sub mnuRename_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuRename.Click
         If Not _SelLVItem Is Nothing Then
             Dim newName As String = InputBox(GetLang("NewName", "Neuer Name?", Me), "New name", IO.Path.GetFileName(_SelLVItem.Name), -1, -1)
+            ' Cancel in the InputBox returns an empty string.
+            If String.IsNullOrEmpty(newName) Then Exit Sub
             ' Reuses the main list's label edit handler; CancelEdit set afterwards means the
             ' rename failed.
             Dim le As New LabelEditEventArgs(_SelLVItem.Index, newName)

@@ -100,10 +100,10 @@ Public Class frmViewer
             Me.Invoke(d, New Object() {value})
         Else
             Dim lv As ListViewItem
-            ' The step between old and new index sets both the skip direction and the skip size. A
-            ' jump from 2 to 7 that lands on a folder tries 12 next. A step of 0, as when the same
+            ' The step between old and new index sets the skip direction, one item at a time. A
+            ' jump from 2 to 7 that lands on a folder tries 8 next. A step of 0, as when the same
             ' index is assigned again, skips forward.
-            Dim Increment As Integer = value - _Index
+            Dim Increment As Integer = Math.Sign(value - _Index)
             _Index = value
             If _Index <> -1 Then
                 Me.btnLeft.Enabled = True
@@ -1032,6 +1032,7 @@ Public Class frmViewer
     End Sub
 
     Private Sub btnSlideShow_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSlideShow.Click
+        _blnStopSlideShow = False
         TimerSlideShow.Enabled = True
         SetFullScreenTimers()
     End Sub
@@ -1204,6 +1205,8 @@ Public Class frmViewer
             Dim newLabel As String
             Dim e2 As LabelEditEventArgs
             newLabel = InputBox(GetLang("NewName", "Neuer Name?", Me), "New name", System.IO.Path.GetFileName(_SelLVItem.Name))
+            ' Cancel in the InputBox returns an empty string.
+            If String.IsNullOrEmpty(newLabel) Then Exit Sub
             e2 = New LabelEditEventArgs(_SelLVItem.Index, newLabel)
             Me._frmMain.Listview.ucPictureListview_AfterLabelEdit(sender, e2)
             ' The list view's label-edit handler reports a failed rename through CancelEdit.
