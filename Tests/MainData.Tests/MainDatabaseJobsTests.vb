@@ -174,6 +174,63 @@ Partial Public Class MainDataTests
     End Sub
 
     <Fact>
+    Public Sub Favourites_OldFavouriteSettings_AreMovedIntoANewFolderOfTheMenu()
+        Dim frm = Main()
+        Run("mnuFavorites_DropDownOpening", frm.mnuFavorites, EventArgs.Empty)
+        Dim n As Integer = frm.mnuFavorites.DropDownItems.Count
+        SaveSetting("PhotoPrinter", "Favorites", "Fav1", Path.Combine(Pics, "a.jpg"))
+        Run("InitFav", New Object() {Nothing})
+        Assert.Equal(n + 1, frm.mnuFavorites.DropDownItems.Count)
+        Dim old As ToolStripMenuItem = frm.mnuFavorites.DropDownItems.OfType(Of ToolStripMenuItem).Last
+        Assert.Contains(old.DropDownItems.Cast(Of ToolStripItem), Function(i) i.Text = "a.jpg")
+        Assert.Null(EnumSetting("PhotoPrinter", "Favorites"))
+    End Sub
+
+    <Fact>
+    Public Sub Favourites_DeleteAFavouriteGoneFromTheReloadedTable_TellsTheUser()
+        Dim frm = Main()
+        Run("mnuFavorites_DropDownOpening", frm.mnuFavorites, EventArgs.Empty)
+        Run("LoadListView", Pics)
+        Pump(800)
+        LV.SelImagePath = Path.Combine(Pics, "a.jpg")
+        Run("mnuAddFav_Click", frm.mnuAddFav, EventArgs.Empty)
+        Dim fav As ToolStripMenuItem = frm.mnuFavorites.DropDownItems.OfType(Of ToolStripMenuItem).Last
+        Dim del As ToolStripItem = fav.DropDownItems.Cast(Of ToolStripItem).Single(Function(i) i.Name.StartsWith("FavDelete"))
+        ' A reload of the favourites table no longer holds the row: the cached row is detached and its ID is not found.
+        Dim row As clsPPData.dsPP.FavoritesRow = CType(Mb(fav.Tag, "FavRow"), clsPPData.dsPP.FavoritesRow)
+        frm.DBPP.Favorites.Rows.Remove(row)
+        Seen.Clear()
+        Run("FavDelete_Click", del, EventArgs.Empty)
+        Assert.Single(Seen)
+        Assert.Contains(fav, frm.mnuFavorites.DropDownItems.Cast(Of ToolStripItem))
+    End Sub
+
+    <Fact>
+    Public Sub Database_CopyToDocumentsWhereItAlreadyLies_OverwriteKeepsTheCatalogue()
+        Dim frm = Main()
+        Dim docs As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "BrabeTro")
+        Dim name As String = "test" & Guid.NewGuid.ToString("N") & ".sqlite"
+        Dim db As String = Path.Combine(docs, name)
+        Directory.CreateDirectory(docs)
+        File.Copy(Path.Combine(Path.GetDirectoryName(GetType(BrabeTro.frmMain).Assembly.Location), "Database", "PPSqliteEmpty.sqlite"), db)
+        Dim size As Long = New FileInfo(db).Length
+        Dim dbPath As String = GetSetting("PhotoPrinter", "Settings", "DBPath", "", "")
+        Dim copied As String = GetSetting("PhotoPrinter", "Settings", "DatabaseCopied", "", "")
+        Try
+            ' After an error with the catalogue, the copy to Documents is offered; the user overwrites the copy there.
+            Seen.Clear()
+            Assert.Equal(db, CStr(Run("CheckDBPath", docs, name, True)))
+            Assert.Single(Seen)
+            Assert.True(File.Exists(db))
+            Assert.Equal(size, New FileInfo(db).Length)
+        Finally
+            SaveSetting("PhotoPrinter", "Settings", "DBPath", dbPath)
+            SaveSetting("PhotoPrinter", "Settings", "DatabaseCopied", copied)
+            File.Delete(db)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Database_NewThenImport_WithACategorySelected_ShowsTheImportedCategory()
         Dim frm = Main()
         Dim before As String = CStr(Mb(frm, "WorkingDB"))
