@@ -107,6 +107,58 @@ Public Class MainPicturesTests
     End Sub
 
     <Fact>
+    Public Sub Resize_PresetAboveFirstPictureSize_ResizesTheLargerPicture()
+        MakeJpeg("a.jpg", 600, 400)
+        Dim b As String = MakeJpeg("b.jpg", 1280, 960)
+        Folder("a.jpg", "b.jpg")
+        Dim err As Exception = Nothing
+        Answer = Function(f As Form)
+                     If TypeOf f Is BrabeTro.frmResizePictures Then
+                         CType(Mb(f, "optNewName"), RadioButton).Checked = True
+                         ' The first picture's longer side (600) is the bar's Maximum; 640 lies above it.
+                         Try
+                             CType(Mb(f, "rb640"), RadioButton).Checked = True
+                         Catch ex As Exception
+                             err = ex
+                         End Try
+                     End If
+                     Return False
+                 End Function
+        Click(Main(), "mnuResize_Click")
+        Pump(500)
+        Assert.True(err Is Nothing, If(err Is Nothing, "", err.ToString))
+        Dim made As String() = Directory.GetFiles(Dir, "b*.jpg").Where(Function(x) x <> b).ToArray
+        Assert.True(made.Length = 1, String.Join("|", Shown))
+        Assert.Equal(New Size(640, 480), SizeOf(made(0)))
+    End Sub
+
+    <Fact>
+    Public Sub Resize_ClosedByWindowButtonAfterAnEarlierOk_ResizesNothing()
+        MakeJpeg("a.jpg", 1280, 960)
+        Folder("a.jpg")
+        Answer = Function(f As Form)
+                     If TypeOf f Is BrabeTro.frmResizePictures Then
+                         CType(Mb(f, "rb640"), RadioButton).Checked = True
+                         CType(Mb(f, "optNewName"), RadioButton).Checked = True
+                     End If
+                     Return False
+                 End Function
+        Click(Main(), "mnuResize_Click")
+        Pump(500)
+        Assert.Equal(2, Directory.GetFiles(Dir, "*.jpg").Length)
+        ' Closed as by the window's close button: no button of the dialog is pressed.
+        Answer = Function(f As Form)
+                     If TypeOf f IsNot BrabeTro.frmResizePictures Then Return False
+                     f.BeginInvoke(New MethodInvoker(AddressOf f.Close))
+                     Return True
+                 End Function
+        Click(Main(), "mnuResize_Click")
+        Pump(500)
+        Assert.True(Directory.GetFiles(Dir, "*.jpg").Length = 2, String.Join("|", Shown))
+        Assert.True(Main().Enabled)
+    End Sub
+
+    <Fact>
     Public Sub Properties_JpegWithExif_ShowsItsValuesAndTheCommentWithoutPrefix()
         File.Copy(Path.Combine(Path.GetDirectoryName(GetType(MainPicturesTests).Assembly.Location), "..", "..", "..", "Data", "exif.jpg"), Path.Combine(Dir, "exif.jpg"))
         Folder("exif.jpg")

@@ -148,6 +148,42 @@ Public Class MainViewerTests
         Assert.NotEqual("", CStr(Mb(v, "PicPath")))
     End Sub
 
+    <Fact>
+    Public Sub Viewer_SlideShow_StoppedThenStartedAgain_AdvancesAgain()
+        Dim v As Form = Viewer("a.jpg", "b.jpg", "c.jpg")
+        Answer = Typed((0.3).ToString)
+        Click(v, "mnuSlideShowSecsFree_Click")
+        Click(v, "btnSlideShow_Click")
+        Dim t As Date = Now.AddSeconds(10)
+        Do Until CStr(Mb(v, "PicPath")) <> Path.Combine(Dir, "a.jpg") OrElse Now > t
+            Pump(100)
+        Loop
+        Click(v, "btnSlideShowStop_Click")
+        Dim stopped As String = CStr(Mb(v, "PicPath"))
+        Click(v, "btnSlideShow_Click")
+        t = Now.AddSeconds(10)
+        Do Until CStr(Mb(v, "PicPath")) <> stopped OrElse Now > t
+            Pump(100)
+        Loop
+        Click(v, "btnSlideShowStop_Click")
+        Assert.NotEqual(stopped, CStr(Mb(v, "PicPath")))
+    End Sub
+
+    <Fact>
+    Public Sub Viewer_Rename_Cancelled_KeepsFileAndShowsNoError()
+        Dim v As Form = Viewer("a.jpg")
+        Answer = Function(f As Form)
+                     Dim cancel As Button = FindButton(f, DialogResult.Cancel)
+                     If cancel Is Nothing OrElse Not All(f).Any(Function(c) TypeOf c Is TextBox) Then Return False
+                     f.BeginInvoke(New MethodInvoker(AddressOf cancel.PerformClick))
+                     Return True
+                 End Function
+        Click(v, "mnuRename_Click")
+        Assert.True(File.Exists(Path.Combine(Dir, "a.jpg")))
+        Assert.NotEmpty(Shown)
+        Assert.False(Shown.Any(Function(s) s.EndsWith(":Error")), String.Join("|", Shown))
+    End Sub
+
     <Theory>
     <InlineData("abc")>
     <InlineData("101")>
