@@ -305,11 +305,11 @@ Partial Public Class clsPictureFTPListview
         Dim strPath As String
         Dim strarr() As String
         ' Item keys have the form "UserName@Uri" (see GetInsertPathFTP), so the segment after
-        ' the last "@" is parsed as the URI. Local items with a file scheme go to the base
-        ' class loader.
+        ' the last "@" is parsed as the URI; a rooted local path, whose file name may hold an
+        ' "@", is parsed whole. Local items with a file scheme go to the base class loader.
         strarr = LVItem.Name.Split(New Char() {CChar("@")})
         strPath = strarr(strarr.GetUpperBound(0))
-        Dim itemUri As New Uri(strPath)
+        Dim itemUri As Uri = If(IO.Path.IsPathRooted(LVItem.Name), New Uri(LVItem.Name), New Uri(strPath))
         If itemUri.Scheme = Uri.UriSchemeFile Then
             MyBase.GetPicsForLVItem(LVItem, refresh)
         Else

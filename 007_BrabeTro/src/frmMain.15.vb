@@ -173,7 +173,7 @@ Partial Public Class frmMain
 
                 gStatus = "frmMain.CutToolStripMenuItem_Click SetFileDropList"
                 Dim strings() As String = scCut(0).Split("@"c)
-                Dim u As New Uri(strings(strings.GetUpperBound(0)))
+                Dim u As Uri = If(IO.Path.IsPathRooted(scCut(0)), New Uri(scCut(0)), New Uri(strings(strings.GetUpperBound(0))))
                 If u.Scheme = Uri.UriSchemeFile Then
                     System.Windows.Forms.Clipboard.SetFileDropList(scCut)
                 Else
