@@ -184,9 +184,11 @@ Partial Public Class frmMain
                                         End Try
                                     Else
                                         MsgBox(_ex.Message)
+                                        Continue For
                                     End If
                                 Catch _ex2 As Exception
                                     MsgBox(_ex2.Message)
+                                    Continue For
                                 End Try
                             End Try
                         Else

@@ -279,7 +279,8 @@ Partial Public Class frmMain
                         Catch webEx As WebException
                             ' If the download fails, the cached picture is inserted instead when
                             ' the item has one. Otherwise, or when this fallback fails, the error
-                            ' is shown and the loop goes on with the next item.
+                            ' is shown and the loop goes on with the next item, which keeps the
+                            ' remote item.
                             Try
                                 Dim lvprops As LVItemProps = ftpLVItem.Tag
                                 If Not lvprops.Img Is Nothing Then
@@ -304,9 +305,11 @@ Partial Public Class frmMain
                                     End Try
                                 Else
                                     MsgBox(webEx.Message)
+                                    Continue For
                                 End If
                             Catch ex As Exception
                                 MsgBox(ex.Message)
+                                Continue For
                             End Try
                         End Try
                     Else
