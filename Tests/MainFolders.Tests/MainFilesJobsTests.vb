@@ -130,6 +130,28 @@ Partial Public Class MainFoldersTests
         Assert.False(File.Exists(pasted))
     End Sub
 
+    <Fact>
+    Public Sub CutAndPaste_PictureWithAnAtSignInItsName_MovesIt()
+        LoadFiles()
+        Dim at As String = Path.Combine(Files, "me@home.jpg"), pasted As String = Path.Combine(Files, "to", "me@home.jpg")
+        File.Copy(Path.Combine(Files, "x.jpg"), at)
+        Load(Path.Combine(Files, "to"))
+        Load(Files)
+        ' Its thumbnail is drawn: the local path is not taken for a server address.
+        Dim t As Date = Now.AddSeconds(10)
+        While Lv.Items(at).ImageIndex <= 2 AndAlso Now < t
+            Pump(100)
+        End While
+        Assert.True(Lv.Items(at).ImageIndex > 2, "no thumbnail")
+        SelectOnly(at)
+        Click("CutToolStripMenuItem_Click")
+        Load(Path.Combine(Files, "to"))
+        GetType(Control).GetMethod("OnEnter", Flags).Invoke(Lv, New Object() {EventArgs.Empty})
+        Click("PasteToolStripMenuItem_Click")
+        Assert.True(File.Exists(pasted))
+        Assert.False(File.Exists(at))
+    End Sub
+
     ''' <summary>Renames as the list's label edit ends with Return, whose line break Mono's ListView hands over in the
     ''' label (the viewer joins its rename the same way).</summary>
     <Fact>

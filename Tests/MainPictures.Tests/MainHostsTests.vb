@@ -43,6 +43,25 @@ Partial Public Class MainPicturesTests
         Loop
     End Sub
 
+    <Fact>
+    Public Sub Start_RelativePictureOnCommandLine_ShowsItsFolderWithThePictureSelected()
+        ShowDir()
+        Dim sub1 As String = Path.Combine(Dir, "sub")
+        Directory.CreateDirectory(sub1)
+        Dim a As String = Path.Combine(sub1, "rel.jpg")
+        File.Move(MakeJpeg("rel.jpg", 40, 30), a)
+        Dim cwd As String = Environment.CurrentDirectory
+        Environment.CurrentDirectory = Dir
+        Try
+            StartWith(Path.Combine("sub", "rel.jpg"))
+        Finally
+            Environment.CurrentDirectory = cwd
+        End Try
+        Dim lv As Object = Mb(Main(), "Listview")
+        Assert.True(sub1 = CStr(lv.path).TrimEnd("/"c), String.Join("|", Shown))
+        Assert.Equal(a, CStr(lv.SelImagePath))
+    End Sub
+
 #Region "Camera import"
     <Fact>
     Public Sub Start_ImportOption_CopiesTheCardsCheckedPicturesIntoADatedFolder()

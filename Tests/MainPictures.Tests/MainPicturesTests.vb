@@ -182,6 +182,20 @@ Public Class MainPicturesTests
     End Sub
 
     <Fact>
+    Public Sub Properties_ClosedWithoutChange_LeavesThePictureWritable()
+        Dim a As String = MakeJpeg("p.jpg", 60, 40)
+        Folder("p.jpg")
+        Answer = Function(f As Form)
+                     If TypeOf f IsNot BrabeTro.frmImgProp Then Return False
+                     f.BeginInvoke(New MethodInvoker(AddressOf f.Close))
+                     Return True
+                 End Function
+        Click(Main(), "mnuProperties_Click")
+        Using s As New FileStream(a, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ConvertRaw_RawProgramSetThroughSettingsForm_WritesJpeg()
         Dim stubs As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(MainPicturesTests).Assembly.Location), "..", "..", "..", "..", ".."))
         Dim raw As String = Path.Combine(Dir, "rb.dng")
