@@ -328,6 +328,14 @@ Public Class MainViewerTests
         Click(Main(), "mnuNumber_Click")
         Assert.False(CBool(lv.Number))
     End Sub
+
+    <Fact>
+    Public Sub List_Numbering_TextThatIsNoNumber_SwitchesOff()
+        Dim lv As Object = Folder()
+        Answer = Typed("abc")
+        Click(Main(), "mnuNumber_Click")
+        Assert.False(CBool(lv.Number))
+    End Sub
 #End Region
 
 #Region "Print preview, page setup"
