@@ -40,6 +40,15 @@ Partial Public Class MainFoldersTests
         Pump(300)
     End Sub
 
+    ''' <summary>Cuts the file alone, and pastes it into the folder "to" as the list gets the focus there.</summary>
+    Private Shared Sub CutAndPasteIntoTo(ByVal file As String)
+        SelectOnly(file)
+        Click("CutToolStripMenuItem_Click")
+        Load(Path.Combine(Files, "to"))
+        GetType(Control).GetMethod("OnEnter", Flags).Invoke(Lv, New Object() {EventArgs.Empty})
+        Click("PasteToolStripMenuItem_Click")
+    End Sub
+
     Private Shared Sub UndoRedo(ByVal name As String)
         _main.GetType.GetMethod(name, Flags).Invoke(_main, New Object() {_main, EventArgs.Empty})
         Pump(800)
@@ -118,11 +127,7 @@ Partial Public Class MainFoldersTests
     Public Sub CutAndPaste_MovesThePictureOutOfItsFolder_UndoMovesItBack()
         LoadFiles()
         Dim x As String = Path.Combine(Files, "x.jpg"), pasted As String = Path.Combine(Files, "to", "x.jpg")
-        SelectOnly(x)
-        Click("CutToolStripMenuItem_Click")
-        Load(Path.Combine(Files, "to"))
-        GetType(Control).GetMethod("OnEnter", Flags).Invoke(Lv, New Object() {EventArgs.Empty})
-        Click("PasteToolStripMenuItem_Click")
+        CutAndPasteIntoTo(x)
         Assert.True(File.Exists(pasted))
         Assert.False(File.Exists(x))
         UndoRedo("UndoToolStripMenuItem_Click")
@@ -138,16 +143,9 @@ Partial Public Class MainFoldersTests
         Load(Path.Combine(Files, "to"))
         Load(Files)
         ' Its thumbnail is drawn: the local path is not taken for a server address.
-        Dim t As Date = Now.AddSeconds(10)
-        While Lv.Items(at).ImageIndex <= 2 AndAlso Now < t
-            Pump(100)
-        End While
+        WaitIdle(Now.AddSeconds(10))
         Assert.True(Lv.Items(at).ImageIndex > 2, "no thumbnail")
-        SelectOnly(at)
-        Click("CutToolStripMenuItem_Click")
-        Load(Path.Combine(Files, "to"))
-        GetType(Control).GetMethod("OnEnter", Flags).Invoke(Lv, New Object() {EventArgs.Empty})
-        Click("PasteToolStripMenuItem_Click")
+        CutAndPasteIntoTo(at)
         Assert.True(File.Exists(pasted))
         Assert.False(File.Exists(at))
     End Sub

@@ -80,15 +80,7 @@ Public Class MainPicturesTests
     Public Sub Resize_SelectedPicture_To640_WritesNewFile_MainWindowEnabledAfterOkAndCancel()
         Dim a As String = MakeJpeg("a.jpg", 1280, 960)
         Folder("a.jpg")
-        Answer = Function(f As Form)
-                     If TypeOf f Is BrabeTro.frmResizePictures Then
-                         CType(Mb(f, "rb640"), RadioButton).Checked = True
-                         CType(Mb(f, "optNewName"), RadioButton).Checked = True
-                     End If
-                     Return False
-                 End Function
-        Click(Main(), "mnuResize_Click")
-        Pump(500)
+        ResizeTo640IntoNewFile()
         Dim made As String() = Directory.GetFiles(Dir, "*.jpg").Where(Function(x) x <> a).ToArray
         Assert.True(made.Length = 1, String.Join("|", Shown))
         Assert.Equal(New Size(640, 480), SizeOf(made(0)))
@@ -136,15 +128,7 @@ Public Class MainPicturesTests
     Public Sub Resize_ClosedByWindowButtonAfterAnEarlierOk_ResizesNothing()
         MakeJpeg("a.jpg", 1280, 960)
         Folder("a.jpg")
-        Answer = Function(f As Form)
-                     If TypeOf f Is BrabeTro.frmResizePictures Then
-                         CType(Mb(f, "rb640"), RadioButton).Checked = True
-                         CType(Mb(f, "optNewName"), RadioButton).Checked = True
-                     End If
-                     Return False
-                 End Function
-        Click(Main(), "mnuResize_Click")
-        Pump(500)
+        ResizeTo640IntoNewFile()
         Assert.Equal(2, Directory.GetFiles(Dir, "*.jpg").Length)
         ' Closed as by the window's close button: no button of the dialog is pressed.
         Answer = Function(f As Form)
@@ -217,6 +201,19 @@ Public Class MainPicturesTests
 
 #Region "Print"
     ''' <summary>Shows a folder of four pictures, a.jpg to d.jpg, all checked for printing.</summary>
+    ''' <summary>Resizes the selected pictures to 640 into new files, OK pressed by the dialog's own run.</summary>
+    Private Sub ResizeTo640IntoNewFile()
+        Answer = Function(f As Form)
+                     If TypeOf f Is BrabeTro.frmResizePictures Then
+                         CType(Mb(f, "rb640"), RadioButton).Checked = True
+                         CType(Mb(f, "optNewName"), RadioButton).Checked = True
+                     End If
+                     Return False
+                 End Function
+        Click(Main(), "mnuResize_Click")
+        Pump(500)
+    End Sub
+
     Private Function FourCheckedPictures() As ListView
         For Each n As String In {"a", "b", "c", "d"}
             MakeJpeg(n & ".jpg", 80, 60)

@@ -74,6 +74,14 @@ Public Class MainViewerTests
         Return v
     End Function
 
+    ''' <summary>Waits, as a user would and for up to 10 seconds, until the viewer shows a picture other than the one given.</summary>
+    Private Shared Sub WaitPast(ByVal v As Form, ByVal shown As String)
+        Dim t As Date = Now.AddSeconds(10)
+        Do Until CStr(Mb(v, "PicPath")) <> shown OrElse Now > t
+            Pump(100)
+        Loop
+    End Sub
+
     Private Shared Function Box(ByVal v As Form) As clsZoomPictureBox.UCPBox
         Return CType(Mb(v, "UcpB"), clsZoomPictureBox.UCPBox)
     End Function
@@ -154,17 +162,11 @@ Public Class MainViewerTests
         Answer = Typed((0.3).ToString)
         Click(v, "mnuSlideShowSecsFree_Click")
         Click(v, "btnSlideShow_Click")
-        Dim t As Date = Now.AddSeconds(10)
-        Do Until CStr(Mb(v, "PicPath")) <> Path.Combine(Dir, "a.jpg") OrElse Now > t
-            Pump(100)
-        Loop
+        WaitPast(v, Path.Combine(Dir, "a.jpg"))
         Click(v, "btnSlideShowStop_Click")
         Dim stopped As String = CStr(Mb(v, "PicPath"))
         Click(v, "btnSlideShow_Click")
-        t = Now.AddSeconds(10)
-        Do Until CStr(Mb(v, "PicPath")) <> stopped OrElse Now > t
-            Pump(100)
-        Loop
+        WaitPast(v, stopped)
         Click(v, "btnSlideShowStop_Click")
         Assert.NotEqual(stopped, CStr(Mb(v, "PicPath")))
     End Sub
