@@ -1,5 +1,5 @@
 ''' <summary>
-''' The forms of 004 with their resources: search and rename, language editor, logon.
+''' The forms of LibBrabeTro with their resources: search and rename, language editor, logon.
 ''' </summary>
 Public Class FormsTests
     Shared Sub New()

@@ -1,7 +1,7 @@
 ' Reader and writer of the Windows shortcut file format (.lnk, "Shell Link Binary File Format"),
 ' in place of the Windows shell's IShellLink COM object, which Mono does not have. Written from its
-' callers: 007 frmMain.RegisterSendTO and clsCreateDesktopLink write a link (Path, IconPath,
-' WorkingDirectory, Save); 003 ucPictureListview reads a link's target (IsShellLink).
+' callers: BrabeTro frmMain.RegisterSendTO and clsCreateDesktopLink write a link (Path, IconPath,
+' WorkingDirectory, Save); PictureListView ucPictureListview reads a link's target (IsShellLink).
 ' A written link holds the header, a LinkInfo block with the target as local base path (ANSI and
 ' Unicode) and the working folder and icon location as Unicode strings; it carries no item ID list.
 ' Reading takes the target from the LinkInfo block, or else from the relative path string.

@@ -1,4 +1,4 @@
-' Stand-in for the third-party TWAIN wrapper TWAIN.TwainLib that 007's frmMain uses (Twain with a
+' Stand-in for the third-party TWAIN wrapper TWAIN.TwainLib that BrabeTro's frmMain uses (Twain with a
 ' WinFormsWindowMessageHook, SelectSource, Acquire, the events ImgScanned and EndingScan). Written from those
 ' callers only. It is a plain stand-in for a scanner: its pages are the pictures of the folder in the
 ' environment variable BRABETRO_TWAIN_SCANNER. SelectSource and Acquire show small modal lists over the

@@ -1,4 +1,4 @@
-' Stand-in for Windows Image Acquisition (WIA), the COM device library that LibBrabeTro.clsWIA and 007's
+' Stand-in for Windows Image Acquisition (WIA), the COM device library that LibBrabeTro.clsWIA and BrabeTro's
 ' frmMain use. Written from those callers only. It is a plain stand-in for the devices:
 ' - a camera whose pictures are the files of the folder in the environment variable BRABETRO_WIA_CAMERA;
 ' - a scanner whose scan is the first picture of the folder in BRABETRO_WIA_SCANNER.

@@ -1,5 +1,5 @@
 ' Stand-in for the third-party WebDAV client library (class WebDAVClient) that LibBrabeTro's clsFTPWebDav
-' and its callers in 001 and 007 use. Written from those callers only: it does the real HTTP work with
+' and its callers in prjFTP and BrabeTro use. Written from those callers only: it does the real HTTP work with
 ' HttpWebRequest (PROPFIND, GET, PUT, DELETE, MKCOL, MOVE, COPY) against the server in Server + BasePath,
 ' with Basic authentication from User and Pass.
 ' Return format, as the callers test it:

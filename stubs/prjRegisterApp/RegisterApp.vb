@@ -1,5 +1,5 @@
 ' Stand-in for prjRegisterApp.exe, a helper program that is not in the repo. ClsGlobal.AutoPlayHandler
-' (004 clsGlobal.vb) starts it from the program folder under the administrator account entered in frmLogon
+' (LibBrabeTro clsGlobal.vb) starts it from the program folder under the administrator account entered in frmLogon
 ' when registering the AutoPlay handler needs administrator rights, with the arguments
 ' "Name" "path" "True|False" (the remove flag). It does that registration with those rights: it calls
 ' AutoPlayHandler with blnExternal True, the flag that keeps it from starting this helper again.

@@ -1,6 +1,6 @@
 Imports Microsoft.Win32
 
-' Stand-in for prjRemoveRegKeysKamera.exe, a helper program that is not in the repo. 007 frmMain
+' Stand-in for prjRemoveRegKeysKamera.exe, a helper program that is not in the repo. BrabeTro frmMain
 ' (mnuRemoveCameraHandler) starts it from the program folder without arguments, under an administrator
 ' account where needed, to remove the registry keys that make BrabeTro the camera handler. Those are the
 ' persistent WIA event registrations that clsWIA.RegisterWiaCamera makes under the name "BrabeTro"; the WIA

@@ -1,5 +1,5 @@
 -- Schema of the empty picture catalogue PPSqliteEmpty.sqlite (the tables of the typed DataSet dsPP).
--- PPSqliteEmpty.sqlite is made from this file (sqlite3 PPSqliteEmpty.sqlite < PPSqliteEmpty.sql); 007 copies it to PPSqlite.sqlite.
+-- PPSqliteEmpty.sqlite is made from this file (sqlite3 PPSqliteEmpty.sqlite < PPSqliteEmpty.sql); BrabeTro copies it to PPSqlite.sqlite.
 -- IDs are given by the program (MAX(ID)+1). The tree's root node is keyed "Node0", the link row of the
 -- root category ROOT (ID 0) to itself, so that row is shipped with ID 0.
 CREATE TABLE Pictures (
