@@ -132,10 +132,9 @@ Public Class clsGrafics
 
             ' Lock the image
 
-            Dim bm As Bitmap = b
             ' In a 24bpp lock the bytes of each pixel are in blue, green, red order, which is
             ' why offset + 2 is red. Changes reach the bitmap only at UnlockBits.
-            Dim bmd As BitmapData = bm.LockBits(New Rectangle(0, 0, b.Width, b.Height), ImageLockMode.ReadWrite, PixelFormat.Format24bppRgb)
+            Dim bmd As BitmapData = b.LockBits(New Rectangle(0, 0, b.Width, b.Height), ImageLockMode.ReadWrite, PixelFormat.Format24bppRgb)
             Dim pixelSize As Integer = 3
 
             Dim Pixel1, Pixel2 As Byte
@@ -689,8 +688,7 @@ Public Class clsGrafics
                 Shift(I) = CByte(Col)
             Next I
 
-            Dim bm As Bitmap = b
-            Dim bmd As BitmapData = bm.LockBits(New Rectangle(0, 0, b.Width, b.Height), ImageLockMode.ReadWrite, PixelFormat.Format24bppRgb)
+            Dim bmd As BitmapData = b.LockBits(New Rectangle(0, 0, b.Width, b.Height), ImageLockMode.ReadWrite, PixelFormat.Format24bppRgb)
 
             Dim Pixel1, Pixel2, Pixel3 As Byte
             Dim offsetAdd As Integer = bmd.Stride - b.Width * 3
@@ -745,8 +743,7 @@ Public Class clsGrafics
                 End If
 
             Next I
-            Dim bm As Bitmap = b
-            Dim bmd As BitmapData = bm.LockBits(New Rectangle(0, 0, b.Width, b.Height), ImageLockMode.ReadWrite, PixelFormat.Format24bppRgb)
+            Dim bmd As BitmapData = b.LockBits(New Rectangle(0, 0, b.Width, b.Height), ImageLockMode.ReadWrite, PixelFormat.Format24bppRgb)
             Dim Pixel1, Pixel2, Pixel3 As Byte
             Dim offsetAdd As Integer = bmd.Stride - b.Width * 3
             Dim scan0 As IntPtr = bmd.Scan0
@@ -803,8 +800,7 @@ Public Class clsGrafics
             Next i
 
             ' Lock the image
-            Dim bm As Bitmap = b
-            Dim bmd As BitmapData = bm.LockBits(New Rectangle(0, 0, b.Width, b.Height), ImageLockMode.ReadWrite, PixelFormat.Format24bppRgb)
+            Dim bmd As BitmapData = b.LockBits(New Rectangle(0, 0, b.Width, b.Height), ImageLockMode.ReadWrite, PixelFormat.Format24bppRgb)
             Dim Pixel1, Pixel2, Pixel3 As Byte
             Dim offsetAdd As Integer = bmd.Stride - b.Width * 3
             Dim scan0 As IntPtr = bmd.Scan0
@@ -850,9 +846,7 @@ Public Class clsGrafics
                 HistGamma(i) = CByte(GammaTmp)
             Next i
 
-            Dim bm As Bitmap = b
-
-            Dim bmd As BitmapData = bm.LockBits(New Rectangle(0, 0, b.Width, b.Height), ImageLockMode.ReadWrite, PixelFormat.Format24bppRgb)
+            Dim bmd As BitmapData = b.LockBits(New Rectangle(0, 0, b.Width, b.Height), ImageLockMode.ReadWrite, PixelFormat.Format24bppRgb)
 
             Dim Pixel1, Pixel2, Pixel3 As Byte
             Dim offsetAdd As Integer = bmd.Stride - b.Width * 3
@@ -1991,13 +1985,11 @@ Public Class clsGrafics
         End Try
     End Function
     Public Shared Function ImageFROMByte(ByVal byteArray As Byte()) As Drawing.Image
-        Dim image__1 As Drawing.Image
         ' The stream stays open, because the image reads from it while it is used.
         Dim ms As New MemoryStream(byteArray.Length)
         ms.Write(byteArray, 0, byteArray.Length)
         ms.Position = 0
-        image__1 = Drawing.Image.FromStream(ms, UseEmbeddedColorProfile)
-        Return image__1
+        Return Drawing.Image.FromStream(ms, UseEmbeddedColorProfile)
     End Function
 
 
