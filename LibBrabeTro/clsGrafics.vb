@@ -1224,7 +1224,7 @@ Public Class clsGrafics
                         SaveFile = ClsGlobal.getTmpFile(Filename, ".temp", "", False)
 
 
-                        myEncoderParameter = New EncoderParameter(myColorDepth, 13L)
+                        myEncoderParameter = New EncoderParameter(myColorDepth, EncoderValue.TransformRotate90)
                         myEncoderParameters.Param(0) = myEncoderParameter
 
                         pic.Save(SaveFile, myjpegEncoder, myEncoderParameters)
@@ -1248,7 +1248,7 @@ Public Class clsGrafics
                         ' usable after f is closed in the Finally and the temp file is deleted.
                         pic = Drawing.Image.FromStream(New MemoryStream(picBytes))
 
-                        myEncoderParameter = New EncoderParameter(myColorDepth, 15L)
+                        myEncoderParameter = New EncoderParameter(myColorDepth, EncoderValue.TransformRotate270)
                         myEncoderParameters.Param(0) = myEncoderParameter
                         Try
                             pic.Save(Filename, myjpegEncoder, myEncoderParameters)
