@@ -1197,7 +1197,7 @@ Public Class clsGrafics
 
             Dim myEncoderParameters As New EncoderParameters(1)
 
-            Dim myColorDepth As Encoder = Encoder.Transformation
+            Dim myTransformation As Encoder = Encoder.Transformation
             Dim myjpegEncoder As ImageCodecInfo
 
             myjpegEncoder = GetEncoderInfo("image/jpeg")
@@ -1224,7 +1224,7 @@ Public Class clsGrafics
                         SaveFile = ClsGlobal.getTmpFile(Filename, ".temp", "", False)
 
 
-                        myEncoderParameter = New EncoderParameter(myColorDepth, EncoderValue.TransformRotate90)
+                        myEncoderParameter = New EncoderParameter(myTransformation, EncoderValue.TransformRotate90)
                         myEncoderParameters.Param(0) = myEncoderParameter
 
                         pic.Save(SaveFile, myjpegEncoder, myEncoderParameters)
@@ -1248,7 +1248,7 @@ Public Class clsGrafics
                         ' usable after f is closed in the Finally and the temp file is deleted.
                         pic = Drawing.Image.FromStream(New MemoryStream(picBytes))
 
-                        myEncoderParameter = New EncoderParameter(myColorDepth, EncoderValue.TransformRotate270)
+                        myEncoderParameter = New EncoderParameter(myTransformation, EncoderValue.TransformRotate270)
                         myEncoderParameters.Param(0) = myEncoderParameter
                         Try
                             pic.Save(Filename, myjpegEncoder, myEncoderParameters)
@@ -1314,7 +1314,7 @@ Public Class clsGrafics
         Dim ext As String = System.IO.Path.GetExtension(FileName).ToLower
         Dim myjpegEncoder As System.Drawing.Imaging.ImageCodecInfo = Nothing
         Dim myEncoderParameters As System.Drawing.Imaging.EncoderParameters = Nothing
-        Dim myColorDepth As System.Drawing.Imaging.Encoder
+        Dim myQuality As System.Drawing.Imaging.Encoder
         Dim myEncoderParameter As System.Drawing.Imaging.EncoderParameter
         Dim imgFormat As ImageFormat
         Dim blnSaveCompression As Boolean
@@ -1348,9 +1348,9 @@ Public Class clsGrafics
             ' the default encoder for imgFormat is used.
             myjpegEncoder = GetEncoderByExt(ext)
             If myjpegEncoder Is Nothing Then Throw New ApplicationException("Unknown Image Format!")
-            myColorDepth = Encoder.Quality
+            myQuality = Encoder.Quality
             myEncoderParameters = New EncoderParameters(1)
-            myEncoderParameter = New EncoderParameter(myColorDepth, pjpgCompression)
+            myEncoderParameter = New EncoderParameter(myQuality, pjpgCompression)
             myEncoderParameters.Param(0) = myEncoderParameter
             blnSaveCompression = True
 
@@ -1903,10 +1903,10 @@ Public Class clsGrafics
     Public Shared Sub RotateJPG(ByRef pic As Image, ByVal FileName As String, ByVal Value As EncoderValue, Optional ByVal BakUpFileName As String = "", Optional ByRef p As PropertyItem = Nothing)
 
 
-        Dim myColorDepth As Encoder
+        Dim myTransformation As Encoder
         Dim myjpegEncoder As ImageCodecInfo
 
-        myColorDepth = Encoder.Transformation
+        myTransformation = Encoder.Transformation
 
 
         Dim myEncoderParameter As EncoderParameter
@@ -1915,7 +1915,7 @@ Public Class clsGrafics
 
 
         myjpegEncoder = GetEncoderInfo("image/jpeg")
-        myEncoderParameter = New EncoderParameter(myColorDepth, Value)
+        myEncoderParameter = New EncoderParameter(myTransformation, Value)
         myEncoderParameters.Param(0) = myEncoderParameter
         If p IsNot Nothing Then
             Try
@@ -1934,10 +1934,10 @@ Public Class clsGrafics
     End Sub
     Public Shared Sub RotateImg(ByRef pic As Image, ByVal FileName As String, ByVal Value As EncoderValue, Optional ByVal BakUpFileName As String = "", Optional ByRef RotationProp As PropertyItem = Nothing)
         ClsGlobal.gStatus = "clsGrafics.RotateImg Start"
-        Dim myColorDepth As Encoder
+        Dim myTransformation As Encoder
         Dim myjpegEncoder As ImageCodecInfo
 
-        myColorDepth = Encoder.Transformation
+        myTransformation = Encoder.Transformation
 
 
         Dim myEncoderParameter As EncoderParameter
@@ -1947,7 +1947,7 @@ Public Class clsGrafics
         ' The encoder is chosen by FileName's extension, so the output format follows the
         ' extension and not pic.
         myjpegEncoder = GetEncoderByExt(System.IO.Path.GetExtension(FileName))
-        myEncoderParameter = New EncoderParameter(myColorDepth, Value)
+        myEncoderParameter = New EncoderParameter(myTransformation, Value)
         myEncoderParameters.Param(0) = myEncoderParameter
         If RotationProp IsNot Nothing Then
             RotationProp.Value = BitConverter.GetBytes(CType(1, Short))
