@@ -1321,11 +1321,11 @@ Public Class clsFTPWebDav
                         ' a temporary file to extract their thumbnail, and imgWidth and imgHeight
                         ' stay unset on this path.
                         If ThumbLarge Is Nothing AndAlso Path.GetExtension(tmpFile).ToLower = clsGrafics.RawExtension Then
-                            Dim imageOrientation3 As String = ""
+                            Dim tmpThumbPath As String = ""
                             Dim tmp As String = getTmpFile(tmpFile, ".jpg", "", False)
                             Try
                                 Download(tmp, tmpFile, FTPProps.ServerUri, FTPProps.Folder, FTPProps.Credentials, FTPProps.Passive)
-                                ThumbLarge = clsGrafics.GetImageRawThumb(tmp, imageOrientation3, clsGrafics.ThumbSize)
+                                ThumbLarge = clsGrafics.GetImageRawThumb(tmp, tmpThumbPath, clsGrafics.ThumbSize)
                                 File.Delete(tmp)
                             Catch ex As Exception
                                 gLog.WriteException(ex, TraceEventType.Error, clsErrorHandling.MakeErrText(ex, "", False))

@@ -2061,8 +2061,8 @@ Public Class clsGrafics
                 ' The extension is lowercased before an exact comparison, so RawExtension must
                 ' be lowercase and begin with a dot.
                 If IO.Path.GetExtension(FoundImage).ToLower = clsGrafics.RawExtension Then
-                    Dim tmpnull As String = ""
-                    PicBackPic(Count) = clsGrafics.GetImageRawThumb(FoundImage, tmpnull, PicWidth)
+                    Dim tmpThumbPath As String = ""
+                    PicBackPic(Count) = clsGrafics.GetImageRawThumb(FoundImage, tmpThumbPath, PicWidth)
                     Count += 1
                 ElseIf ThumbsFast Then
                     PicBackPic(Count) = clsGrafics.GetThumbnailFast(PicWidth, FoundImage, , True)
