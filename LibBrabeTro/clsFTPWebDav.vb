@@ -1465,7 +1465,7 @@ Public Class clsFTPWebDav
 
         Dim DirList As String() = ListDirectory(FTPProps)
 
-        Dim blnSelected() As Integer
+        Dim iFound() As Integer
         Dim pfiles As Collections.Specialized.StringCollection = clsGrafics.GetPictureFiles(DirList, Extensions)
         ' When there are no picture files the result is Nothing, not a blank image.
         If pfiles Is Nothing OrElse pfiles.Count <= 0 Then Return Nothing
@@ -1480,7 +1480,7 @@ Public Class clsFTPWebDav
         ' Number becomes the full cell count of the square grid (width 3 gives 9), so thumbImages
         ' has one slot per cell. The While loop below still stops at pfiles.Count.
         Number = CInt(Math.Pow(GridW, 2))
-        ReDim blnSelected(Number)
+        ReDim iFound(Number)
         ReDim thumbImages(Number - 1)
 
         ' Cell edge length with a share of the border taken off. Size 300, GridW 3, Border 5 and
@@ -1500,12 +1500,12 @@ Public Class clsFTPWebDav
             gStatus = "clsFTPWebDav.GetPictureFolderImage RANDOMIZING iRND = " & iRND
 
             Dim File As String = pfiles(iRND - 1)
-            If Array.IndexOf(blnSelected, iRND) = -1 Then
+            If Array.IndexOf(iFound, iRND) = -1 Then
                 gStatus = "clsFTPWebDav.GetPictureFolderImage Found Picture " & File
-                ' Indices are stored 1-based, so the zeros that fill a fresh blnSelected never
+                ' Indices are stored 1-based, so the zeros that fill a fresh iFound never
                 ' match a drawn index. Storing iRND - 1 instead would make the first file look
                 ' taken from the start.
-                blnSelected(i) = iRND
+                iFound(i) = iRND
                 Dim tmpImg As Image = Nothing
                 tmpImage = Nothing
                 Dim tmpFtpProp As FTPProps = FTPProps.Clone
