@@ -1596,7 +1596,7 @@ Public Class clsFTPWebDav
         ''' form. A line with neither leaves every field at its default, with FileType undefined.
         ''' </summary>
         Public Sub New(ByVal ExtFileInfo As String)
-            Dim m As Regex = New Regex("\b\d+\b")
+            Dim regNumber As Regex = New Regex("\b\d+\b")
             Dim intDay As Integer
             Dim strMonth As String
             Dim strTime As String = Nothing
@@ -1615,7 +1615,7 @@ Public Class clsFTPWebDav
                 ExtFileInfo = ExtFileInfo.Substring(iLs + 1)
 
 
-                Dim eM As System.Text.RegularExpressions.Match = m.Match(ExtFileInfo)
+                Dim eM As System.Text.RegularExpressions.Match = regNumber.Match(ExtFileInfo)
                 If eM.Success Then
                     ' The first number after the permissions is the link count. A permission
                     ' starting with "d" gives Directory and one starting with "-" gives Normal;
@@ -1630,7 +1630,7 @@ Public Class clsFTPWebDav
                     Throw New ApplicationException("FileType not found2!")
 
                 End If
-                eM = m.Match(ExtFileInfo)
+                eM = regNumber.Match(ExtFileInfo)
                 If eM.Success Then
                     Me.Size = CLng(eM.Value)
                     ' The size digits and one following character are cut out, so the owner and
@@ -1661,8 +1661,8 @@ Public Class clsFTPWebDav
 
                 End Try
                 ExtFileInfo = ExtFileInfo.Substring(iLs + 1)
-                Dim m4 As Regex = New Regex("\b\D{3}\b")
-                eM = m4.Match(ExtFileInfo)
+                Dim regMonth As Regex = New Regex("\b\D{3}\b")
+                eM = regMonth.Match(ExtFileInfo)
 
                 If eM.Success Then
                     strMonth = eM.Value
@@ -1672,8 +1672,8 @@ Public Class clsFTPWebDav
 
                 End If
 
-                Dim m2 As Regex = New Regex("\b\d{1,2}\b")
-                eM = m2.Match(ExtFileInfo)
+                Dim regDay As Regex = New Regex("\b\d{1,2}\b")
+                eM = regDay.Match(ExtFileInfo)
                 If eM.Success Then
                     intDay = CInt(eM.Value)
                     ExtFileInfo = ExtFileInfo.Substring(eM.Index + eM.Length + 1)
@@ -1682,8 +1682,8 @@ Public Class clsFTPWebDav
                     Throw New ApplicationException(" Day not found2!")
 
                 End If
-                Dim m3 As Regex = New Regex("\b\d{4}\b")
-                eM = m3.Match(ExtFileInfo)
+                Dim regYear As Regex = New Regex("\b\d{4}\b")
+                eM = regYear.Match(ExtFileInfo)
 
                 If eM.Success Then
                     intYear = CInt(eM.Value)
@@ -1692,8 +1692,8 @@ Public Class clsFTPWebDav
                     ExtFileInfo = ExtFileInfo.Substring(0 + eM.Length + 1)
 
                 Else
-                    Dim m5 As Regex = New Regex("\b\d\d\:\d\d\b")
-                    eM = m5.Match(ExtFileInfo)
+                    Dim regTime As Regex = New Regex("\b\d\d\:\d\d\b")
+                    eM = regTime.Match(ExtFileInfo)
                     If eM.Success Then
                         strTime = eM.Value
                         ' A time instead of a year means the current year.
