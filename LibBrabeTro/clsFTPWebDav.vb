@@ -732,7 +732,7 @@ Public Class clsFTPWebDav
                     ' The listing is expected to end with a line break. Only the last break is
                     ' removed before splitting, so "a.jpg CR LF b.jpg CR LF" becomes "a.jpg CR LF
                     ' b.jpg".
-                    i = CInt(strDir.LastIndexOf(crlf))
+                    i = strDir.LastIndexOf(crlf)
                     Dim ArrayDir As String()
                     If i > 0 Then
                         strDir = strDir.Remove(i, 2)
@@ -743,12 +743,12 @@ Public Class clsFTPWebDav
 
                     Else
                         crlf = Chr(10)
-                        i = CInt(strDir.LastIndexOf(crlf))
+                        i = strDir.LastIndexOf(crlf)
                         If i > 0 Then
                             strDir = strDir.Remove(i, 1)
                         Else
                             crlf = Chr(13)
-                            i = CInt(strDir.LastIndexOf(crlf))
+                            i = strDir.LastIndexOf(crlf)
                             If i > 0 Then
                                 strDir = strDir.Remove(i, 1)
                             Else
@@ -833,18 +833,18 @@ Public Class clsFTPWebDav
                         Dim crlf As String
                         crlf = (ChrW(13) & ChrW(10))
                         Dim i As Integer
-                        i = CInt(strDetails.LastIndexOf(crlf))
+                        i = strDetails.LastIndexOf(crlf)
                         Dim ArrayDetails As String()
                         If i > 0 Then
                             strDetails = strDetails.Remove(i, 2)
                         Else
                             crlf = (ChrW(10))
-                            i = CInt(strDetails.LastIndexOf(crlf))
+                            i = strDetails.LastIndexOf(crlf)
                             If i > 0 Then
                                 strDetails = strDetails.Remove(i, 1)
                             Else
                                 crlf = (ChrW(13))
-                                i = CInt(strDetails.LastIndexOf(crlf))
+                                i = strDetails.LastIndexOf(crlf)
 
                                 If i > 0 Then
                                     strDetails = strDetails.Remove(i, 1)
