@@ -46,9 +46,9 @@ Public Class clsEditPictureBase
                 b = Marshal.ReadByte(ptr, Offset + 2)
 
                 '== berehcne die Werte
-                Marshal.WriteByte(ptr, Offset, CByte(ar(r)))
-                Marshal.WriteByte(ptr, Offset + 1, CByte(ar(g)))
-                Marshal.WriteByte(ptr, Offset + 2, CByte(ar(b)))
+                Marshal.WriteByte(ptr, Offset, ar(r))
+                Marshal.WriteByte(ptr, Offset + 1, ar(g))
+                Marshal.WriteByte(ptr, Offset + 2, ar(b))
                 Offset = Offset + 3
             Next
             ' Skips row padding to the next row's first pixel; Offset is advanced in place, so
