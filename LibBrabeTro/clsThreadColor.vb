@@ -91,7 +91,7 @@ Public Class clsThreadColor
     Public Function Start(ThreadCount As Integer, b As Bitmap, red As Integer, green As Integer, blue As Integer) As Boolean
         Dim arEvts As New AutoResetEvent(False)
         Dim bmpData As BitmapData
-        Dim mxc As clsEditColor = Nothing
+        Dim ec As clsEditColor = Nothing
         Dim threadHeight As Integer
         Dim Height As Integer = b.Height
         Dim ThreadScanLines As Integer
@@ -114,15 +114,15 @@ Public Class clsThreadColor
 
             ' A finished worker from an earlier run is taken out of the collection and reused.
             ' Otherwise a new worker is created below.
-            For Each mxc In Me.colEditColor
-                If mxc.Finished Then
-                    Me.colEditColor.Remove(mxc)
+            For Each ec In Me.colEditColor
+                If ec.Finished Then
+                    Me.colEditColor.Remove(ec)
                     Exit For
                 End If
             Next
 
-            If mxc Is Nothing OrElse Not mxc.Finished Then
-                mxc = New clsEditColor
+            If ec Is Nothing OrElse Not ec.Finished Then
+                ec = New clsEditColor
             End If
 
             If ThreadCount > 1 Then
@@ -147,7 +147,7 @@ Public Class clsThreadColor
                 OffsetLast = ScanLinesLast * Width * 3 + LineOffs * ScanLinesLast
             End If
 
-            With mxc
+            With ec
                 .Finished = False
                 .ar = Me.ar
                 .Width = b.Width
@@ -158,10 +158,10 @@ Public Class clsThreadColor
                 .LineOffs = LineOffs
             End With
 
-            Me.colEditColor.Add(mxc)
+            Me.colEditColor.Add(ec)
             ' A thread of its own, not the thread pool: watcher events can keep every pool thread
             ' waiting on the UI thread, which waits below for the workers.
-            Call New Thread(AddressOf mxc.EditColorStart).Start(arEvts)
+            Call New Thread(AddressOf ec.EditColorStart).Start(arEvts)
         Next i
 
         ' Every worker writes through ptr, so UnlockBits has to wait until all of them report
