@@ -428,9 +428,8 @@ Friend Class frmSRLang
 	End Sub
 
 	Private Sub mnuReplaceOff_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuReplaceOff.CheckedChanged
-		Dim blnFalse As Boolean = True 'nicht functional parameter
 		' X Xor True is Not X, so On always becomes the inverse of Off.
-		mnuReplaceOn.Checked = mnuReplaceOff.Checked Xor blnFalse
+		mnuReplaceOn.Checked = mnuReplaceOff.Checked Xor True
 	End Sub
 
 	Private Sub btnSR_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSR.Click
