@@ -15,7 +15,6 @@ Public Class frmEdit
         Dim DoNochmal As Boolean = False
         Dim Ret As String
         Dim Ret2 As MsgBoxResult
-        Dim sEdited As String
         txtEdit.Text = sText
         Ret = ""
         Me.Text = Caption
@@ -30,8 +29,7 @@ Public Class frmEdit
                 Ret2 = MsgBox(ClsGlobal.GetLang("SaveChanges", "Änderungen speichern?", Me), MsgBoxStyle.YesNoCancel)
                 If Ret2 = MsgBoxResult.Yes Then
                     'Änderungen übernehmen
-                    sEdited = txtEdit.Text
-                    Ret = sEdited
+                    Ret = txtEdit.Text
                     Changed = True
                 ElseIf Ret2 = MsgBoxResult.No Then
                     'Keine Änderungen übernehmen, alten Text zurueckgeben
