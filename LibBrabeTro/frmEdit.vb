@@ -14,7 +14,7 @@ Public Class frmEdit
     Friend Function Edit(ByVal sText As String, Optional ByVal Caption As String = "frmEdit", Optional ByRef Changed As Boolean = False) As String
         Dim DoNochmal As Boolean = False
         Dim Ret As String
-        Dim Ret2 As MsgBoxResult
+        Dim mbResult As MsgBoxResult
         txtEdit.Text = sText
         Ret = ""
         Me.Text = Caption
@@ -26,16 +26,16 @@ Public Class frmEdit
             ' sText must not be Nothing. The ordinal, case-sensitive comparison prompts on any
             ' difference, even whitespace.
             If sText.Equals(txtEdit.Text) = False Then
-                Ret2 = MsgBox(ClsGlobal.GetLang("SaveChanges", "Änderungen speichern?", Me), MsgBoxStyle.YesNoCancel)
-                If Ret2 = MsgBoxResult.Yes Then
+                mbResult = MsgBox(ClsGlobal.GetLang("SaveChanges", "Änderungen speichern?", Me), MsgBoxStyle.YesNoCancel)
+                If mbResult = MsgBoxResult.Yes Then
                     'Änderungen übernehmen
                     Ret = txtEdit.Text
                     Changed = True
-                ElseIf Ret2 = MsgBoxResult.No Then
+                ElseIf mbResult = MsgBoxResult.No Then
                     'Keine Änderungen übernehmen, alten Text zurueckgeben
                     Ret = sText
                     Changed = False
-                ElseIf Ret2 = MsgBoxResult.Cancel Then
+                ElseIf mbResult = MsgBoxResult.Cancel Then
                     DoNochmal = True
                 End If
             Else
