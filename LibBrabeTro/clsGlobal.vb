@@ -1629,17 +1629,17 @@ Partial Public Class ClsGlobal
         ' stripped when blnRemove is set; a name without one gets it added in front. 7 and
         ' Urlaub.jpg give _00007_Urlaub.jpg, and 12 and _00007_Urlaub.jpg give
         ' _00012_Urlaub.jpg.
-        Dim regBak As New Regex("^_\d{5}_")
-        Dim MBak As Match = regBak.Match(Text)
-        If MBak.Success Then
+        Dim regNumber As New Regex("^_\d{5}_")
+        Dim MNumber As Match = regNumber.Match(Text)
+        If MNumber.Success Then
             If Not blnRemove Then
-                If MBak.Value <> Count.ToString("_00000_") Then
-                    s = regBak.Replace(Text, Count.ToString("_00000_"))
+                If MNumber.Value <> Count.ToString("_00000_") Then
+                    s = regNumber.Replace(Text, Count.ToString("_00000_"))
                 Else
                     s = Text
                 End If
             Else
-                s = regBak.Replace(Text, "")
+                s = regNumber.Replace(Text, "")
             End If
         Else
             If Not blnRemove Then
