@@ -720,8 +720,8 @@ Partial Public Class ClsGlobal
                 If RootElement Is Nothing Then Throw New ApplicationException("RootElement is nothing")
 
             Catch
-                Dim CommentElement As XmlDeclaration = LangSettings.CreateXmlDeclaration("1.0", Nothing, "yes")
-                LangSettings.InsertBefore(CommentElement, LangSettings.DocumentElement)
+                Dim declaration As XmlDeclaration = LangSettings.CreateXmlDeclaration("1.0", Nothing, "yes")
+                LangSettings.InsertBefore(declaration, LangSettings.DocumentElement)
                 RootElement = LangSettings.CreateElement("root")
                 LangSettings.AppendChild(RootElement)
             End Try
@@ -1299,7 +1299,7 @@ Partial Public Class ClsGlobal
         Dim xmlRoot As XmlElement
         Dim keyElement As XmlElement
         Dim RootElement As XmlElement
-        Dim CommentElement As XmlDeclaration
+        Dim declaration As XmlDeclaration
         Dim oldKey As XmlNode = Nothing
         Try
             Try
@@ -1315,8 +1315,8 @@ Partial Public Class ClsGlobal
                 ' An unreadable or missing file starts a new document with a declaration and a
                 ' root. The file is written only at the end, after the value is set.
                 gStatus = "ClsGlobal.SaveSetting Create New Settings"
-                CommentElement = MyDoc.CreateXmlDeclaration("1.0", Nothing, "yes")
-                MyDoc.InsertBefore(CommentElement, MyDoc.DocumentElement)
+                declaration = MyDoc.CreateXmlDeclaration("1.0", Nothing, "yes")
+                MyDoc.InsertBefore(declaration, MyDoc.DocumentElement)
                 xmlRoot = MyDoc.CreateElement("root")
 
                 MyDoc.AppendChild(xmlRoot)
