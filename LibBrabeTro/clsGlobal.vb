@@ -503,13 +503,11 @@ Partial Public Class ClsGlobal
         Return System.IO.Path.Combine(path, If(AddCopy, String.Format(GetLang("CopyOf", "Kopie {0} von {1}"), i, Filename), System.IO.Path.GetFileNameWithoutExtension(Filename) & i & System.IO.Path.GetExtension(Filename)))
     End Function
     Public Shared Function GetcopyDir(ByVal Path As String, ByVal FileName As String) As String
-        Dim sFile As String
         Dim i As Integer
         While DirectoryExists(System.IO.Path.Combine(Path, String.Format(GetLang("CopyOf", "Kopie {0} von {1}"), i, FileName)))
             i = i + 1
         End While
-        sFile = System.IO.Path.Combine(Path, String.Format(GetLang("CopyOf", "Kopie {0} von {1}"), i, FileName))
-        Return sFile
+        Return System.IO.Path.Combine(Path, String.Format(GetLang("CopyOf", "Kopie {0} von {1}"), i, FileName))
     End Function
     Public Shared Function getTmpFile(ByVal f As String, Optional ByVal Ext As String = "", Optional ByVal Folder As String = "", Optional ByVal blnHomeTmp As Boolean = False) As String
 
