@@ -133,10 +133,9 @@ Public Class clsExif
 
         Try
             For Each Prop As Imaging.PropertyItem In sourceImage.PropertyItems
-                ' Skips items of type 1 (UnsignedByte) and ids 513/514, which are ThumbnailFormat
-                ' and ThumbnailLength in ExifTag. Any exception ends the loop silently, and items
-                ' copied before it stay on the target.
-                If Prop.Type <> Convert.ToDouble(1) AndAlso Prop.Id <> Convert.ToDouble(513) AndAlso Prop.Id <> Convert.ToDouble(514) Then
+                ' Skips items of type UnsignedByte and the thumbnail format and length tags. Any
+                ' exception ends the loop silently, and items copied before it stay on the target.
+                If Prop.Type <> ExifDataType.UnsignedByte AndAlso Prop.Id <> ExifTag.ThumbnailFormat AndAlso Prop.Id <> ExifTag.ThumbnailLength Then
                     clsGrafics.SetImgPropertyItem(targetImage, Prop)
                 End If
             Next
@@ -190,37 +189,37 @@ Public Class clsExif
 
             For Each pImageProperty As Imaging.PropertyItem In image.PropertyItems
                 Select Case pImageProperty.Id
-                    Case 271
+                    Case ExifTag.Make
                         _make = GetAscii(pImageProperty.Value)
-                    Case 272
+                    Case ExifTag.Model
                         _model = GetAscii(pImageProperty.Value)
-                    Case 37510
+                    Case ExifTag.UserComment
                         ' A camera's comment (type Undefined) starts with an 8-byte character code (e.g. "ASCII" and three
                         ' NULs) and has no NUL at its end; the program writes its own as an ASCII string.
                         _userComment = If(pImageProperty.Type = ExifDataType.Undefined, Encoding.UTF8.GetString(pImageProperty.Value.Skip(8).ToArray()).Trim(ChrW(0), " "c), GetAscii(pImageProperty.Value))
-                    Case 33434
-                        ' Tags 33434 and 37377 both set the exposure time, and tags 33437 and
-                        ' 37378 both set the aperture. Whichever comes later in PropertyItems
+                    Case ExifTag.ExposureTime
+                        ' ExposureTime and ExposureTimeApex both set the exposure time, and Aperture
+                        ' and ApertureApex both set the aperture. Whichever comes later in PropertyItems
                         ' wins.
                         _exposureTime = GetRational(pImageProperty.Value)
-                    Case 37377
+                    Case ExifTag.ExposureTimeApex
                         Dim ss As Double = GetRational(pImageProperty.Value)
                         ' APEX shutter value: time = 1 / 2^Tv. Example: Tv 6 gives 1/64 s.
                         _exposureTime = Convert.ToSingle((1 / ((2) ^ ss)))
-                    Case 33437
+                    Case ExifTag.Aperture
                         _aperture = GetRational(pImageProperty.Value)
-                    Case 37378
+                    Case ExifTag.ApertureApex
                         Dim av As Double = GetRational(pImageProperty.Value)
                         ' APEX aperture value: f-number = 2^(Av/2). Example: Av 5 gives about
                         ' 5.66, shown as 5.7.
                         _aperture = Convert.ToSingle(Math.Pow(2, av / 2))
-                    Case 36867
+                    Case ExifTag.ExifIDDateTimeTaken
                         _DateTimeTaken = GetAscii(pImageProperty.Value)
-                    Case 34855
+                    Case ExifTag.Iso
                         _iso = GetShort(pImageProperty.Value)
-                    Case 270
+                    Case ExifTag.ImageDescription
                         _ImageDescription = GetAscii(pImageProperty.Value)
-                    Case 37386
+                    Case ExifTag.FocalLength
                         _FocalLength = GetRational(pImageProperty.Value)
                     Case Else
                         If _ExifProperties Is Nothing Then _ExifProperties = New clsCol.clsColExif
@@ -368,8 +367,8 @@ Public Class clsExif
                     .Add(ClsGlobal.GetLang("DateTimeTaken", "Aufnahmedatum", "general"), DateTimeTaken, -1, clsExif.ExifDataType.Undefined)
                     .Add(ClsGlobal.GetLang("Make", "Hersteller", "general"), Make, -1, clsExif.ExifDataType.Undefined)
                     .Add(ClsGlobal.GetLang("Model", "Modell", "general"), Model, -1, clsExif.ExifDataType.Undefined)
-                    .Add(ClsGlobal.GetLang("UserComment", "Kommentar", "general"), UserComment, 37510, clsExif.ExifDataType.AsciiString)
-                    .Add(ClsGlobal.GetLang("Description", "Beschreibung", "general"), ImageDescription, 270, clsExif.ExifDataType.AsciiString)
+                    .Add(ClsGlobal.GetLang("UserComment", "Kommentar", "general"), UserComment, ExifTag.UserComment, clsExif.ExifDataType.AsciiString)
+                    .Add(ClsGlobal.GetLang("Description", "Beschreibung", "general"), ImageDescription, ExifTag.ImageDescription, clsExif.ExifDataType.AsciiString)
 
                     Dim strDiv As String
                     Dim intDiv As Integer
@@ -481,7 +480,7 @@ Public Class clsExif
     End Enum
 
     ''' <summary>
-    ''' These hex values equal the decimal Ids matched in Read, e.g. &amp;H10F = 271.
+    ''' The tag ids that Read and Copy match.
     ''' </summary>
     Public Enum ExifTag As Integer
         Make = &H10F
