@@ -270,9 +270,9 @@ Public Class frmImportLang
     ''' </summary>
     Private Sub mnuImport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuImport.Click
         Dim d As Xml.XmlElement
-        Dim xn1 As XmlNode
-        Dim xn2 As XmlNode
-        Dim xn3 As XmlNode
+        Dim xnForm As XmlNode
+        Dim xnKey As XmlNode
+        Dim xnLanguage As XmlNode
         Dim cÜ As Integer
         d = Me._langSettings.Item("root")
 
@@ -283,26 +283,26 @@ Public Class frmImportLang
             ' Progress counts first-level sections only. For example, 40 sections give Maximum 40
             ' and values 1 to 40, however many entries each section holds.
             Me.tspb1.Maximum = d.ChildNodes.Count
-            For Each xn1 In d.ChildNodes
+            For Each xnForm In d.ChildNodes
                 cÜ += 1
                 Me.tspb1.Value = cÜ
                 ClsGlobal.DoEvents(0)
-                For Each xn2 In xn1.ChildNodes
-                    For Each xn3 In xn2.ChildNodes
-                        Me.tslbl1.Text = xn1.Name & " " & xn2.Name & " " & xn3.Name & " " & xn3.InnerText
-                        ClsGlobal.SaveLangSetting(xn2.Name, xn3.InnerText, xn1.Name, xn3.Name, True)
+                For Each xnKey In xnForm.ChildNodes
+                    For Each xnLanguage In xnKey.ChildNodes
+                        Me.tslbl1.Text = xnForm.Name & " " & xnKey.Name & " " & xnLanguage.Name & " " & xnLanguage.InnerText
+                        ClsGlobal.SaveLangSetting(xnKey.Name, xnLanguage.InnerText, xnForm.Name, xnLanguage.Name, True)
                         If ClsGlobal.LangYesNoAlw = dlgYesNoAlways.enumYesNoAlways.Cancel Then
                             Exit For
                         End If
-                    Next xn3
+                    Next xnLanguage
                     If ClsGlobal.LangYesNoAlw = dlgYesNoAlways.enumYesNoAlways.Cancel Then
                         Exit For
                     End If
-                Next xn2
+                Next xnKey
                 If ClsGlobal.LangYesNoAlw = dlgYesNoAlways.enumYesNoAlways.Cancel Then
                     Exit For
                 End If
-            Next xn1
+            Next xnForm
             Me._Changed = True
             If ClsGlobal.LangYesNoAlw = dlgYesNoAlways.enumYesNoAlways.Cancel Then
                 Me.tslbl1.Text = ClsGlobal.GetLang("ImportCancelled", "Import abgebrochen!", Me)
