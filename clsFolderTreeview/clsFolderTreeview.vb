@@ -1103,9 +1103,9 @@ addDummy:
         If m_iScrollDir = -1 Then
             ' Sends one scroll message per tick in the direction set by clsTVDragOver; with
             ' m_iScrollDir 0, nothing is sent.
-            clsApi.SendMessage(Me.Handle, &H115, 0, 1)
+            clsApi.SendMessage(Me.Handle, clsApi.WM_VSCROLL, clsApi.SB_LINEUP, 1)
         ElseIf m_iScrollDir = 1 Then
-            clsApi.SendMessage(Me.Handle, &H115, 1, 1)
+            clsApi.SendMessage(Me.Handle, clsApi.WM_VSCROLL, clsApi.SB_LINEDOWN, 1)
         End If
     End Sub
 
