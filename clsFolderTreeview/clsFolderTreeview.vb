@@ -1012,18 +1012,18 @@ addDummy:
     ''' occurrence of OldPath in the string.
     ''' </summary>
     Private Sub UpdateNodes(ByVal n As TreeNode, ByVal OldPath As String, ByVal NewPath As String)
-        Dim i As String
+        Dim strPath As String
         Dim ChildNode As TreeNode
         For Each ChildNode In n.Nodes
-            i = DirectCast(ChildNode.Tag, String)
-            i = i.Replace(OldPath, NewPath)
-            ChildNode.Tag = i
-            i = ChildNode.Name
+            strPath = DirectCast(ChildNode.Tag, String)
+            strPath = strPath.Replace(OldPath, NewPath)
+            ChildNode.Tag = strPath
+            strPath = ChildNode.Name
             ChildNode.Name = ChildNode.Name.Replace(OldPath, NewPath)
-            UpdateWatcher(i, ChildNode.Name)
+            UpdateWatcher(strPath, ChildNode.Name)
             UpdateNodes(ChildNode, OldPath, NewPath)
             ' PathChanged is raised for a descendant that was the initial folder.
-            If i = _InitialDir Then
+            If strPath = _InitialDir Then
                 RaiseEvent PathChanged(ChildNode, New FolderSelectedEventArgs(ChildNode.Name))
             End If
         Next
@@ -1217,7 +1217,7 @@ addDummy:
         Dim n As TreeNode
         Dim StartTime As Double
         Dim e_img_args As ImgDroppedEventArgs
-        Dim i As Image
+        Dim img As Image
 
         Dim CopySuccessful As Boolean
         gStatus = "clsFolderTreeview.clsTVDragDrop Start"
@@ -1282,8 +1282,8 @@ addDummy:
                 ' A bitmap is offered only when no file copy succeeded.
                 If Not CopySuccessful Then
                     If e.Data.GetDataPresent(DataFormats.Bitmap) Then
-                        i = CType(e.Data.GetData(DataFormats.Bitmap, True), Image)
-                        If i IsNot Nothing AndAlso i.Width > 0 AndAlso i.Height > 0 Then
+                        img = CType(e.Data.GetData(DataFormats.Bitmap, True), Image)
+                        If img IsNot Nothing AndAlso img.Width > 0 AndAlso img.Height > 0 Then
                             DestPath = n.Name
 
                             CopyMove = enumCopyMove.undefined
@@ -1297,7 +1297,7 @@ addDummy:
                                     Exit While
                                 End If
                             End While
-                            e_img_args = New ImgDroppedEventArgs(i, CopyMove, DestPath)
+                            e_img_args = New ImgDroppedEventArgs(img, CopyMove, DestPath)
 
                             Select Case CopyMove
                                 Case enumCopyMove.Copy
