@@ -405,7 +405,7 @@ Public Class clsFTPFolderTreeview
     ''' <remarks></remarks>
     Public Overrides Sub LoadTree()
         gStatus = "clsFTPFolderTreeview.LoadTree Start"
-        Dim BO As Boolean = _blnDontRaiseEvents
+        Dim blnOldDontRaiseEvents As Boolean = _blnDontRaiseEvents
         Dim FtpServerAdress As String
         Dim td As Long = Now.Ticks
         Dim ts As New TimeSpan
@@ -414,7 +414,7 @@ Public Class clsFTPFolderTreeview
         Dim strServerName As String
         Dim Pwd As String
         Dim Passive As Boolean
-        Dim ReadOnly_Renamed As Boolean
+        Dim blnReadOnly As Boolean
         Dim ftp As FTPProps
         Dim serverNode As TreeNode
         Dim ServerAdress As String
@@ -444,7 +444,7 @@ Public Class clsFTPFolderTreeview
                         strUser = ClsGlobal.GetSetting("PhotoPrinter", strServerName, "UserName", "", "")
                         Pwd = DecryptString(ClsGlobal.GetSetting("PhotoPrinter", strServerName, "Password", "", ""))
                         Passive = CBool(ClsGlobal.GetSetting("PhotoPrinter", strServerName, "Passive", CStr(False), ""))
-                        ReadOnly_Renamed = CBool(ClsGlobal.GetSetting("PhotoPrinter", strServerName, "ReadOnly", CStr(False), ""))
+                        blnReadOnly = CBool(ClsGlobal.GetSetting("PhotoPrinter", strServerName, "ReadOnly", CStr(False), ""))
                         If Not String.IsNullOrEmpty(ServerAdress) Then
                             ServerAdress = clsFTPWebDav.RemoveLastSlash(ServerAdress)
                             serverNode = _tvFTP.Nodes.Add(strUser & "@" & ServerAdress, strUser & "@" & ServerAdress)
@@ -455,7 +455,7 @@ Public Class clsFTPFolderTreeview
                             Else
                                 FtpAdress = ServerAdress
                             End If
-                            ftp = New FTPProps(New Uri(FtpAdress), "", "", New NetworkCredential(strUser, Pwd), Passive, ReadOnly_Renamed, Nothing)
+                            ftp = New FTPProps(New Uri(FtpAdress), "", "", New NetworkCredential(strUser, Pwd), Passive, blnReadOnly, Nothing)
 
                             serverNode.Tag = ftp
                             serverNode.Name = strUser & "@" & ServerAdress
@@ -493,7 +493,7 @@ Public Class clsFTPFolderTreeview
             clsErrorHandling.HandleError(ex, "")
         Finally
             Me.EndUpdate()
-            _blnDontRaiseEvents = BO
+            _blnDontRaiseEvents = blnOldDontRaiseEvents
             gblnDontSelectFocus = False
             Cursor = Cursors.Default
         End Try
@@ -531,25 +531,25 @@ Public Class clsFTPFolderTreeview
             Dim nodeUri As Uri = Nothing
             Dim ok As Boolean
             Dim FTPServerEntry As String
-            Dim axFTP As FTPProps
+            Dim ftp As FTPProps
             strFTP = "ftp://"
-            axFTP = New FTPProps
+            ftp = New FTPProps
 
             If e.Node.Nodes.Count = 0 OrElse (_lastExpandedNode IsNot e.Node AndAlso e.Node.IsExpanded) Then
                 Using dlg As New frmLogonFTP
-                    ok = dlg.Login(axFTP) = DialogResult.OK
-                    If ok Then strFTP = axFTP.FullUri.Scheme & System.Uri.SchemeDelimiter
+                    ok = dlg.Login(ftp) = DialogResult.OK
+                    If ok Then strFTP = ftp.FullUri.Scheme & System.Uri.SchemeDelimiter
                 End Using
                 If ok Then
-                    Dim User = axFTP.Credentials.UserName
-                    FTPServerEntry = User & "_" & axFTP.ServerUri.ToString.Replace(strFTP, "").Replace("/", "")
-                    strFTP = axFTP.FullUri.ToString()
+                    Dim User = ftp.Credentials.UserName
+                    FTPServerEntry = User & "_" & ftp.ServerUri.ToString.Replace(strFTP, "").Replace("/", "")
+                    strFTP = ftp.FullUri.ToString()
                     FTPServerEntry = "Server" & clsXML.CreateXMLKey(FTPServerEntry)
 
-                    Dim strBORG As String = FTPServerEntry
+                    Dim strBaseEntry As String = FTPServerEntry
                     Dim Counter As Integer = 2
                     Do While ClsGlobal.GetSetting("PhotoPrinter", FTPServerEntry, "Address", "", "") <> ""
-                        FTPServerEntry = strBORG & "_number" & Counter
+                        FTPServerEntry = strBaseEntry & "_number" & Counter
                         Counter += 1
                     Loop
                     If Counter > 2 Then
@@ -557,21 +557,21 @@ Public Class clsFTPFolderTreeview
                     End If
                     If FTPServerEntry <> "" Then
                         ClsGlobal.SaveSetting("PhotoPrinter", FTPServerEntry, "Address", strFTP)
-                        ClsGlobal.SaveSetting("PhotoPrinter", FTPServerEntry, "UserName", axFTP.Credentials.UserName)
-                        ClsGlobal.SaveSetting("PhotoPrinter", FTPServerEntry, "Password", EncryptString(axFTP.Credentials.Password))
-                        ClsGlobal.SaveSetting("PhotoPrinter", FTPServerEntry, "Passive", CStr(axFTP.Passive))
-                        ClsGlobal.SaveSetting("PhotoPrinter", FTPServerEntry, "ReadOnly", CStr(axFTP.ReadOnly))
+                        ClsGlobal.SaveSetting("PhotoPrinter", FTPServerEntry, "UserName", ftp.Credentials.UserName)
+                        ClsGlobal.SaveSetting("PhotoPrinter", FTPServerEntry, "Password", EncryptString(ftp.Credentials.Password))
+                        ClsGlobal.SaveSetting("PhotoPrinter", FTPServerEntry, "Passive", CStr(ftp.Passive))
+                        ClsGlobal.SaveSetting("PhotoPrinter", FTPServerEntry, "ReadOnly", CStr(ftp.ReadOnly))
                         ClsGlobal.SaveSetting("PhotoPrinter", "FTPServer", FTPServerEntry, FTPServerEntry)
                         Try
-                            tnFTP = _tvFTP.Nodes.Item(axFTP.Credentials.UserName & "@" & strFTP)
+                            tnFTP = _tvFTP.Nodes.Item(ftp.Credentials.UserName & "@" & strFTP)
                         Catch ex As Exception
-                            tnFTP = _tvFTP.Nodes.Add(axFTP.Credentials.UserName & "@" & strFTP, axFTP.Credentials.UserName & "@" & strFTP)
+                            tnFTP = _tvFTP.Nodes.Add(ftp.Credentials.UserName & "@" & strFTP, ftp.Credentials.UserName & "@" & strFTP)
                         End Try
                         If tnFTP Is Nothing Then
-                            tnFTP = _tvFTP.Nodes.Add(axFTP.Credentials.UserName & "@" & strFTP, axFTP.Credentials.UserName & "@" & strFTP)
+                            tnFTP = _tvFTP.Nodes.Add(ftp.Credentials.UserName & "@" & strFTP, ftp.Credentials.UserName & "@" & strFTP)
                         End If
-                        tnFTP.Tag = New FTPProps(axFTP.FullUri, "", "", axFTP.Credentials, axFTP.Passive, axFTP.ReadOnly, Nothing)
-                        tnFTP.Name = axFTP.Credentials.UserName & "@" & strFTP
+                        tnFTP.Tag = New FTPProps(ftp.FullUri, "", "", ftp.Credentials, ftp.Passive, ftp.ReadOnly, Nothing)
+                        tnFTP.Name = ftp.Credentials.UserName & "@" & strFTP
                         tnFTP.ImageKey = "INTERNET"
                         tnFTP.SelectedImageKey = "INTERNET"
 
@@ -598,7 +598,7 @@ Public Class clsFTPFolderTreeview
         Dim ftp As FTPProps
         Dim strPwd As String
         Dim Passive As Boolean
-        Dim ReadOnly_Renamed As Boolean
+        Dim blnReadOnly As Boolean
         Dim strServerEntry As String
         strServerEntry = Uri.Host
         strServerEntry = "Server" & UserName & "_" & strServerEntry.Replace(".", "_")
@@ -607,7 +607,7 @@ Public Class clsFTPFolderTreeview
         UserName = ClsGlobal.GetSetting("PhotoPrinter", strServerEntry, "UserName", "", "")
         strPwd = DecryptString(ClsGlobal.GetSetting("PhotoPrinter", strServerEntry, "Password", "", ""))
         Passive = CBool(ClsGlobal.GetSetting("PhotoPrinter", strServerEntry, "Passive", CStr(False), ""))
-        ReadOnly_Renamed = CBool(ClsGlobal.GetSetting("PhotoPrinter", strServerEntry, "ReadOnly", CStr(False), ""))
+        blnReadOnly = CBool(ClsGlobal.GetSetting("PhotoPrinter", strServerEntry, "ReadOnly", CStr(False), ""))
         If Not String.IsNullOrEmpty(ServerAdress) Then
             If ServerAdress.Substring(ServerAdress.Length - 1, 1) = "/" Then
                 ServerAdress = ServerAdress.Substring(0, ServerAdress.Length - 1)
@@ -616,7 +616,7 @@ Public Class clsFTPFolderTreeview
             'get inputed complete Uri
             Dim ftpTmp As FTPProps = New FTPProps(Uri, "", "", Nothing, False, False, Nothing)
 
-            ftp = New FTPProps(New Uri(ServerAdress), ftpTmp.GetFile, New Uri(ftpTmp.GetDirectory).LocalPath, New NetworkCredential(UserName, strPwd), Passive, ReadOnly_Renamed, Nothing)
+            ftp = New FTPProps(New Uri(ServerAdress), ftpTmp.GetFile, New Uri(ftpTmp.GetDirectory).LocalPath, New NetworkCredential(UserName, strPwd), Passive, blnReadOnly, Nothing)
             ftp.extFileInfo = clsFTPWebDav.FileExistsExt(ftp, "")
             Return ftp
         End If
@@ -751,14 +751,14 @@ Public Class clsFTPFolderTreeview
 
     Private Sub InitFTPSubDir(ByRef n As System.Windows.Forms.TreeNode, ByRef rootNode As System.Windows.Forms.TreeNode, Optional ByVal GetAll As Boolean = False, Optional ByVal InitDir As String = "", Optional ByVal FirstOnly As Boolean = False)
         Const ModuleName As String = "clsFTPFolderTreeview.InitFTPSubDir"
-        Dim axFTP As FTPProps = Nothing
+        Dim ftp As FTPProps = Nothing
         If n Is Nothing Then Exit Sub
         gStatus = ModuleName & " getServerPath"
         Dim blnKeepAlive As Boolean = clsFTPWebDav.KeepAlive
-        axFTP = n.Tag
+        ftp = n.Tag
         Dim initUri As Uri
-        Dim firstPath As String = axFTP.FullUri.ToString
-        If axFTP.ServerUri.Scheme = Uri.UriSchemeFtp Then
+        Dim firstPath As String = ftp.FullUri.ToString
+        If ftp.ServerUri.Scheme = Uri.UriSchemeFtp Then
             clsFTPWebDav.KeepAlive = True
         End If
         gStatus = ModuleName & " TestPath " & firstPath
@@ -767,9 +767,9 @@ Public Class clsFTPFolderTreeview
         Dim DirsCount As Integer
         Dim a As Integer
         Dim searchDir As String
-        Dim WISSubDir As TreeNode
-        Dim disElaborate As Boolean
-        Dim IsElaborateDir As Boolean
+        Dim CurNode As TreeNode
+        Dim ExpandNode As Boolean
+        Dim SkipDir As Boolean
         If String.IsNullOrEmpty(firstPath) Then Exit Sub
         Dim p() As String
         p = _InitialDir.Split("@"c)
@@ -785,7 +785,7 @@ Public Class clsFTPFolderTreeview
 
             End If
             If p.Length = 1 Then
-                _InitialDir = axFTP.Credentials.UserName & "@" & _InitialDir
+                _InitialDir = ftp.Credentials.UserName & "@" & _InitialDir
             End If
             If String.IsNullOrEmpty(InitDir) Then
                 InitDir = ""
@@ -804,7 +804,7 @@ Public Class clsFTPFolderTreeview
 
             Try
                 gStatus = ModuleName & " Get Directories"
-                SearchDirInfo = clsFTPWebDav.ListDirectoryDetails(axFTP)
+                SearchDirInfo = clsFTPWebDav.ListDirectoryDetails(ftp)
 
             Catch ex As Exception
                 gStatus = ModuleName & "" & ex.Message
@@ -835,35 +835,35 @@ Public Class clsFTPFolderTreeview
 
                             Dim extInfo As New clsFTPWebDav.ExtFileInfo(searchDir)
                             If extInfo.Name.Substring(0, 1) = "." OrElse extInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.Normal Then
-                                IsElaborateDir = True
-                                disElaborate = True
+                                SkipDir = True
+                                ExpandNode = True
                             Else
-                                IsElaborateDir = False
-                                disElaborate = False
+                                SkipDir = False
+                                ExpandNode = False
                             End If
 
                             gStatus = ModuleName & " Add Directory " & searchDir
 
-                            Dim p1 As String = axFTP.FullUri.ToString()
-                            Dim strn2 = axFTP.Credentials.UserName & "@" & p1 & If(p1.Substring(p1.Length - 1) = "/", "", "/") & extInfo.Name
-                            If strn2 <> n.Name AndAlso Not RegExBak.IsMatch(strn2) AndAlso Not IsElaborateDir Then
+                            Dim p1 As String = ftp.FullUri.ToString()
+                            Dim strNodeKey = ftp.Credentials.UserName & "@" & p1 & If(p1.Substring(p1.Length - 1) = "/", "", "/") & extInfo.Name
+                            If strNodeKey <> n.Name AndAlso Not RegExBak.IsMatch(strNodeKey) AndAlso Not SkipDir Then
                                 gStatus = ModuleName & " Get Subnode " & searchDir
-                                WISSubDir = n.Nodes.Item(strn2)
-                                If WISSubDir Is Nothing Then
-                                    gStatus = ModuleName & " Create Subnode " & strn2
-                                    WISSubDir = n.Nodes.Add(strn2, extInfo.Name)
-                                    WISSubDir.Tag = New FTPProps(CreateNewURI(axFTP.ServerUri, If(String.IsNullOrEmpty(axFTP.Folder), "", "/") & axFTP.Folder), "", extInfo.Name, axFTP.Credentials, axFTP.Passive, axFTP.ReadOnly, extInfo)
+                                CurNode = n.Nodes.Item(strNodeKey)
+                                If CurNode Is Nothing Then
+                                    gStatus = ModuleName & " Create Subnode " & strNodeKey
+                                    CurNode = n.Nodes.Add(strNodeKey, extInfo.Name)
+                                    CurNode.Tag = New FTPProps(CreateNewURI(ftp.ServerUri, If(String.IsNullOrEmpty(ftp.Folder), "", "/") & ftp.Folder), "", extInfo.Name, ftp.Credentials, ftp.Passive, ftp.ReadOnly, extInfo)
                                 End If
-                                If String.Equals(strn2, InitDir, StringComparison.InvariantCultureIgnoreCase) Then
-                                    _SelNode = WISSubDir
+                                If String.Equals(strNodeKey, InitDir, StringComparison.InvariantCultureIgnoreCase) Then
+                                    _SelNode = CurNode
                                     gStatus = ModuleName & " SelNode found: " & _SelNode.Name
-                                    disElaborate = True
-                                ElseIf InitDir.IndexOf(strn2) <> -1 Then
-                                    disElaborate = True
+                                    ExpandNode = True
+                                ElseIf InitDir.IndexOf(strNodeKey) <> -1 Then
+                                    ExpandNode = True
                                 ElseIf InitDir.IndexOf(n.Name) <> -1 Then
-                                    disElaborate = True
+                                    ExpandNode = True
                                 Else
-                                    disElaborate = False
+                                    ExpandNode = False
                                 End If
 
                                 gStatus = ModuleName & " GetAll or not " & searchDir
@@ -874,16 +874,16 @@ Public Class clsFTPFolderTreeview
                                     End If
 
                                     If GetAll OrElse
-                                        InitDir.IndexOf(strn2) <> -1 Then
-                                        InitSubDir(WISSubDir, rootNode, , GetAll, InitDir, FirstOnly)
+                                        InitDir.IndexOf(strNodeKey) <> -1 Then
+                                        InitSubDir(CurNode, rootNode, , GetAll, InitDir, FirstOnly)
                                     End If
                                 Catch ex As Exception
                                     clsErrorHandling.HandleError(ex, "")
                                 End Try
                             Else
-                                disElaborate = True
+                                ExpandNode = True
                             End If
-                            If FirstOnly AndAlso Not GetAll AndAlso Not disElaborate Then
+                            If FirstOnly AndAlso Not GetAll AndAlso Not ExpandNode Then
                                 Exit For
                             End If
 
@@ -903,11 +903,11 @@ Public Class clsFTPFolderTreeview
             If gStatusProgressbar IsNot Nothing Then
                 gStatusProgressbar.Visible = False
             End If
-            If Not blnKeepAlive AndAlso axFTP.ServerUri.Scheme = Uri.UriSchemeFtp Then
+            If Not blnKeepAlive AndAlso ftp.ServerUri.Scheme = Uri.UriSchemeFtp Then
                 clsFTPWebDav.KeepAlive = False
-                clsFTPWebDav.FileExists(axFTP, "")
+                clsFTPWebDav.FileExists(ftp, "")
             End If
-            axFTP.isInitialized = True
+            ftp.isInitialized = True
         End Try
     End Sub
 #Region "Event Handlers"
@@ -918,18 +918,18 @@ Public Class clsFTPFolderTreeview
     Public Sub CMnuAddFolder_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CMnuAddFolder.Click
         Dim current As FTPProps
         Dim strDir As String
-        Dim DC As FTPProps
+        Dim ftpNewFolder As FTPProps
         strDir = InputBox(GetLang("NewFolder", "Neuer Ordner", Me))
         current = SelectedNode.Tag
         If Not String.IsNullOrEmpty(strDir) AndAlso Not clsFTPWebDav.FileExists(current, strDir) Then
             Try
-                DC = New FTPProps(current.FullUri, "", strDir, current.Credentials, current.Passive, current.ReadOnly, Nothing)
-                If Not clsFTPWebDav.FileExists(DC, "") Then
+                ftpNewFolder = New FTPProps(current.FullUri, "", strDir, current.Credentials, current.Passive, current.ReadOnly, Nothing)
+                If Not clsFTPWebDav.FileExists(ftpNewFolder, "") Then
                     If clsFTPWebDav.MakeDir(current.FullUri, strDir, current.Credentials, current.Passive) Then
                         InitFTPSubDir(SelectedNode, Nothing)
-                        DC.extFileInfo = clsFTPWebDav.FileExistsExt(DC, "")
-                        lvFTP.InsertLVItem(DC, False, True, False, Nothing, Nothing, True, False)
-                        ClsGlobal.AddToUndo(DC, Nothing, ClsGlobal.GetLang("Create", "Erstellen", "general"), clsUndo.EnumActionType.Create, Nothing, Nothing, Nothing, False, Nothing, "")
+                        ftpNewFolder.extFileInfo = clsFTPWebDav.FileExistsExt(ftpNewFolder, "")
+                        lvFTP.InsertLVItem(ftpNewFolder, False, True, False, Nothing, Nothing, True, False)
+                        ClsGlobal.AddToUndo(ftpNewFolder, Nothing, ClsGlobal.GetLang("Create", "Erstellen", "general"), clsUndo.EnumActionType.Create, Nothing, Nothing, Nothing, False, Nothing, "")
                     End If
                 Else
                     MessageBox.Show(ClsGlobal.GetLang("DirExists", "Verzeichnis existiert schon!", "general"), "DirExists", MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -987,10 +987,10 @@ Public Class clsFTPFolderTreeview
                 FTPServerEntry = User & "_" & ftp.FullUri.ToString.Replace(FtpServerAdress, "").Replace("/", "")
                 FtpServerAdress = ftp.FullUri.ToString()
                 FTPServerEntry = "Server" & clsXML.CreateXMLKey(FTPServerEntry)
-                Dim strBORG As String = FTPServerEntry
+                Dim strBaseEntry As String = FTPServerEntry
                 Dim Counter As Integer = 2
                 Do While FTPServerEntry <> strOwnEntry AndAlso ClsGlobal.GetSetting("PhotoPrinter", FTPServerEntry, "Address", "", "") <> ""
-                    FTPServerEntry = strBORG & "_number" & Counter
+                    FTPServerEntry = strBaseEntry & "_number" & Counter
                     Counter += 1
                 Loop
                 If Counter > 2 Then
@@ -1206,7 +1206,7 @@ Public Class clsFTPFolderTreeview
         End If
     End Sub
 
-    Private Sub cmnuCopy_Click1(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmnuCut.Click, cmnuCopy.Click
+    Private Sub cmnuCopyCut_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmnuCut.Click, cmnuCopy.Click
 
         ' The clipboard gets the node's name under the FTPProps type, and _CopiedFTPProps keeps the
         ' props for paste: Mono serializes clipboard data even within the program.
