@@ -56,7 +56,7 @@ Partial Public Class clsPictureFTPListview
         End If
         Return nearestitem
     End Function
-    Private Sub clsPictureDataListview_Enter(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Enter
+    Private Sub clsPictureFTPListview_Enter(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Enter
         ' The previously selected context menu is passed to InitCMenu before this control's
         ' menu becomes SelectedContextMenu.
         If _EditMenu IsNot Nothing Then
@@ -67,7 +67,7 @@ Partial Public Class clsPictureFTPListview
         End If
     End Sub
 
-    Private Sub clsPictureDataListview_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+    Private Sub clsPictureFTPListview_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         ' Delete acts only while this control's FTP context menu is the active one.
         If Me.ContextMenuStrip Is CMnuPPFTPListview AndAlso e.KeyCode = Keys.Delete Then
             cMnuDelete_Click(sender, e)

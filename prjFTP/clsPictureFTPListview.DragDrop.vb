@@ -317,7 +317,7 @@ Partial Public Class clsPictureFTPListview
 
 
             ElseIf e.Data.GetDataPresent(GetType(FTPProps)) Then
-                Dim dragFtpProps As FTPProps = If(droppeditem Is Nothing, _FTPProps, droppeditem.FTPProps)
+                Dim DestFTPProps As FTPProps = If(droppeditem Is Nothing, _FTPProps, droppeditem.FTPProps)
 
                 Dim DroppedList As List(Of FTPProps) = CType(e.Data.GetData(GetType(FTPProps)), List(Of FTPProps))
 
@@ -343,9 +343,9 @@ Partial Public Class clsPictureFTPListview
                         For Each dFTP As FTPProps In DroppedList
                             Try
                                 If dFTP.File <> "" Then
-                                    Copy(dFTP, dragFtpProps, True, Nothing, False, False)
+                                    Copy(dFTP, DestFTPProps, True, Nothing, False, False)
                                 Else
-                                    CopyDir(dFTP, dragFtpProps, True, Nothing, False, False)
+                                    CopyDir(dFTP, DestFTPProps, True, Nothing, False, False)
                                 End If
 
                                 If CopyMove = enumCopyMove.Move Then
@@ -367,9 +367,9 @@ Partial Public Class clsPictureFTPListview
 
                                     If DeleteAlways = dlgYesNoAlways.enumYesNoAlways.alwaysyes OrElse DeleteAlways = dlgYesNoAlways.enumYesNoAlways.yes Then
                                         If dFTP.File <> "" Then
-                                            Move(dFTP, dragFtpProps, True, Nothing, False, False)
+                                            Move(dFTP, DestFTPProps, True, Nothing, False, False)
                                         Else
-                                            MoveDir(dFTP, dragFtpProps, True, Nothing, False, False)
+                                            MoveDir(dFTP, DestFTPProps, True, Nothing, False, False)
                                         End If
                                     End If
                                 End If
@@ -406,23 +406,23 @@ Partial Public Class clsPictureFTPListview
                         If Not droppeditem Is Nothing Then
                             If Not droppeditem Is Nothing AndAlso droppeditem.Name.IndexOf(path) <> -1 AndAlso ClsGlobal.DirectoryExists(droppeditem.Name) Then path = droppeditem.Name
                         End If
-                        ' This local clone shadows the field, so the list's own FTPProps stay
+                        ' The new file name goes on a clone, so LVItemFTPProps stays
                         ' unchanged.
-                        Dim _FTPProps As FTPProps = LVItemFTPProps.Clone
+                        Dim ftpCopy As FTPProps = LVItemFTPProps.Clone
                         Select Case CopyMove
                             Case enumCopyMove.Copy
-                                _FTPProps.File = GetInsertPathFTP(LVItemFTPProps, "NewDragedImage.jpg", True, True)
+                                ftpCopy.File = GetInsertPathFTP(LVItemFTPProps, "NewDragedImage.jpg", True, True)
 
-                                clsFTPWebDav.UploadImage(bmp, _FTPProps)
-                                InsertLVItem(_FTPProps, False, True, False, Nothing, Nothing, False, False)
+                                clsFTPWebDav.UploadImage(bmp, ftpCopy)
+                                InsertLVItem(ftpCopy, False, True, False, Nothing, Nothing, False, False)
                                 e.Effect = DragDropEffects.Copy
                             ' Move uploads the bitmap in the same way as Copy. Only the reported
                             ' effect differs.
                             Case enumCopyMove.Move
-                                _FTPProps.File = GetInsertPathFTP(LVItemFTPProps, "NewDragedImage.jpg", True, True)
+                                ftpCopy.File = GetInsertPathFTP(LVItemFTPProps, "NewDragedImage.jpg", True, True)
 
-                                clsFTPWebDav.UploadImage(bmp, _FTPProps)
-                                InsertLVItem(_FTPProps, False, True, False, Nothing, Nothing, False, False)
+                                clsFTPWebDav.UploadImage(bmp, ftpCopy)
+                                InsertLVItem(ftpCopy, False, True, False, Nothing, Nothing, False, False)
                                 e.Effect = DragDropEffects.Move
                             Case Else
                                 e.Effect = DragDropEffects.None
@@ -440,17 +440,17 @@ Partial Public Class clsPictureFTPListview
         If SelLVItem Is Nothing Then Exit Sub
 
         If TypeOf SelLVItem Is FTPLVItem Then
-            Dim FTPLVItem As FTPProps = CType(SelLVItem, FTPLVItem).FTPProps
+            Dim SelFTPProps As FTPProps = CType(SelLVItem, FTPLVItem).FTPProps
             'Mach es gleich rückgangig:
             SelLVItem.Checked = _SelLVItemChecked
             ' An item opens the viewer only when its image index is neither 0 nor 1, and it is
             ' either a JPEG by its extended info or already has a loaded image. Anything else is
             ' treated as a folder.
-            If SelLVItem.ImageIndex <> 0 AndAlso SelLVItem.ImageIndex <> 1 AndAlso ((Not FTPLVItem.extFileInfo Is Nothing AndAlso FTPLVItem.extFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.Normal) OrElse CType(SelLVItem.Tag, LVItemProps).Img IsNot Nothing) Then
+            If SelLVItem.ImageIndex <> 0 AndAlso SelLVItem.ImageIndex <> 1 AndAlso ((Not SelFTPProps.extFileInfo Is Nothing AndAlso SelFTPProps.extFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.Normal) OrElse CType(SelLVItem.Tag, LVItemProps).Img IsNot Nothing) Then
                 raiseStartViewer(Me, New StartViewerEventArgs(Items, _SelLVItem))
             Else
                 'Folder selected
-                Dim FTPFolderSelectedEventArgs As New clsFTPFolderTreeview.FTPFolderSelectedEventArgs(FTPLVItem)
+                Dim FTPFolderSelectedEventArgs As New clsFTPFolderTreeview.FTPFolderSelectedEventArgs(SelFTPProps)
                 tvFTP.RaiseFTPFolderSelected(sender, FTPFolderSelectedEventArgs)
                 ' A cancelled folder selection also clears the list selection, so SelLVItem is
                 ' Nothing afterwards.

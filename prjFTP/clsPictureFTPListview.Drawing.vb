@@ -169,7 +169,7 @@ Inherits ucPictureListview
 
         ' Extensions are dot-delimited with a trailing dot, so searching Ext & "." matches whole
         ' entries only. ".png." is found, but ".jp." is not.
-        Dim FileType As String = ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm" & If(_ShowRaw, _RawExtension, "") & "."
+        Dim ImageExtensions As String = ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm" & If(_ShowRaw, _RawExtension, "") & "."
 
         Dim i As Integer
         Dim LVItem As System.Windows.Forms.ListViewItem = Nothing
@@ -201,7 +201,7 @@ Inherits ucPictureListview
             ' The raw extension counts only while raw files are shown. Anything else not in the
             ' list is handled as a non-picture.
             If _ShowRaw AndAlso Ext = _RawExtension Then
-            ElseIf FileType.IndexOf(Ext & ".") = -1 Then
+            ElseIf ImageExtensions.IndexOf(Ext & ".") = -1 Then
                 GoTo CheckFolder
             End If
 

@@ -273,7 +273,7 @@ Endeloop:
             ' Drag coordinates arrive in screen space and must be converted before hit-testing
             ' items.
             p = PointToClient(p)
-            Dim afoSelected As FTPLVItem = TryCast(GetItemAt(p.X, p.Y), FTPLVItem)
+            Dim ftpItem As FTPLVItem = TryCast(GetItemAt(p.X, p.Y), FTPLVItem)
             If e.Data.GetDataPresent(DataFormats.FileDrop, True) OrElse e.Data.GetDataPresent(DataFormats.Bitmap, True) OrElse e.Data.GetDataPresent(GetType(clsFTPWebDav.FTPProps)) Then
                 If e.Data.GetDataPresent(GetType(clsFTPWebDav.FTPProps)) Then
                     e.Effect = DragDropEffects.Copy Or DragDropEffects.Move
@@ -302,7 +302,7 @@ Endeloop:
                         'at least one new item -> we can add it
                         e.Effect = DragDropEffects.Copy Or DragDropEffects.Move
                     Else
-                        If afoSelected Is Nothing OrElse clsFTPWebDav.FileExists(afoSelected.FTPProps, "") = False Then
+                        If ftpItem Is Nothing OrElse clsFTPWebDav.FileExists(ftpItem.FTPProps, "") = False Then
                             e.Effect = DragDropEffects.None
                         Else
                             e.Effect = DragDropEffects.Copy Or DragDropEffects.Move
@@ -314,12 +314,12 @@ Endeloop:
                 End If
                 ' Highlighting and auto-scroll are recomputed only when the hovered item differs
                 ' from the one seen in the last event.
-                If afoSelected Is mDragOverLVItem = False Then
+                If ftpItem Is mDragOverLVItem = False Then
                     If Not _HighlightedLVItem Is Nothing Then
                         _HighlightedLVItem.BackColor = Color.White
                     End If
-                    If Not afoSelected Is Nothing Then
-                        With afoSelected.FTPProps
+                    If Not ftpItem Is Nothing Then
+                        With ftpItem.FTPProps
                             Dim tmpValid As Boolean
                             ' Only folder-like entries (any type but Normal, or an empty File
                             ' when there is no file info) are highlighted as drop targets.
@@ -329,8 +329,8 @@ Endeloop:
                                 tmpValid = String.IsNullOrEmpty(.File)
                             End If
                             If tmpValid = True Then
-                                afoSelected.BackColor = Color.Red
-                                _HighlightedLVItem = afoSelected
+                                ftpItem.BackColor = Color.Red
+                                _HighlightedLVItem = ftpItem
                             End If
                         End With
                     End If
@@ -354,7 +354,7 @@ Endeloop:
                         End If
                     End If
                     ClsGlobal.gStatus = "clsPictureFTPListview.Listview_Dragover GetNodeAt"
-                    mDragOverLVItem = afoSelected
+                    mDragOverLVItem = ftpItem
                 End If
             End If
         Else

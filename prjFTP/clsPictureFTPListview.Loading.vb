@@ -18,7 +18,7 @@ Partial Public Class clsPictureFTPListview
         ' Every extension is followed by a dot so the IndexOf lookup below matches whole
         ' extensions only. For example, ".jpg" is looked up as ".jpg." and is found, while ".jp"
         ' is looked up as ".jp." and is not.
-        Dim RegExImageExtensions As String = ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm" & If(_ShowRaw, _RawExtension, "") & "."
+        Dim ImageExtensions As String = ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm" & If(_ShowRaw, _RawExtension, "") & "."
 
         myItem = Nothing
         lvItem = Nothing
@@ -60,7 +60,7 @@ Partial Public Class clsPictureFTPListview
                         '--------------Pictures------------------------
                         '   .jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm
                         If RegExThumb.IsMatch(FullFilePath) OrElse String.IsNullOrEmpty(strExtension) OrElse
-                            RegExImageExtensions.IndexOf(strExtension & ".") = -1 OrElse Size <= 0 Then
+                            ImageExtensions.IndexOf(strExtension & ".") = -1 OrElse Size <= 0 Then
 
                         Else
                             ' Items that are already shown are not added again. Checked items are

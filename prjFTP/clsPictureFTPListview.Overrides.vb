@@ -29,7 +29,7 @@ Partial Public Class clsPictureFTPListview
 
         If TypeOf LVItem Is FTPLVItem Then
             Dim LVFtpItem As FTPLVItem = LVItem
-            Dim OldFTPProps As FTPProps = Nothing
+            Dim TargetFTPProps As FTPProps = Nothing
             Dim strFileName As String = ""
             Dim blnError As Boolean
             Dim bakpath As FTPProps = Nothing
@@ -93,10 +93,10 @@ retry:
                                     GoTo retry
                                 End If
                                 strFileName = FTPUril.ToString
-                                ' Despite its name, OldFTPProps is the save target. It takes
+                                ' The save target takes
                                 ' credentials, passive mode and read-only from the source
                                 ' item.
-                                OldFTPProps = New FTPProps(PathUril, IO.Path.GetFileName(strFileName), "", LVFtpItem.FTPProps.Credentials, LVFtpItem.FTPProps.Passive, LVFtpItem.FTPProps.ReadOnly, Nothing)
+                                TargetFTPProps = New FTPProps(PathUril, IO.Path.GetFileName(strFileName), "", LVFtpItem.FTPProps.Credentials, LVFtpItem.FTPProps.Passive, LVFtpItem.FTPProps.ReadOnly, Nothing)
                             Catch ex As Exception
                                 MsgBox(ex.Message)
                                 strFileName = ""
@@ -129,20 +129,20 @@ FTPUril.Scheme <> Uri.UriSchemeHttps Then
                 End If
 
                 strFileName = FTPUril.ToString
-                OldFTPProps = New FTPProps(PathUril, IO.Path.GetFileName(strFileName), "", LVFtpItem.FTPProps.Credentials, LVFtpItem.FTPProps.Passive, LVFtpItem.FTPProps.ReadOnly, Nothing)
+                TargetFTPProps = New FTPProps(PathUril, IO.Path.GetFileName(strFileName), "", LVFtpItem.FTPProps.Credentials, LVFtpItem.FTPProps.Passive, LVFtpItem.FTPProps.ReadOnly, Nothing)
 
 
             End If
 
 
             If String.IsNullOrEmpty(Path) Then
-                Path = OldFTPProps.GetDirectory
+                Path = TargetFTPProps.GetDirectory
             End If
 
 
             If strFileName <> "" Then
                 Try
-                    If FileExists(OldFTPProps, "") Then
+                    If FileExists(TargetFTPProps, "") Then
                         gStatus = "clsPictureFTPListview.SaveLVItem File exists"
                         Dim reto As DialogResult
                         If Not blnOverWrite Then
@@ -161,60 +161,60 @@ FTPUril.Scheme <> Uri.UriSchemeHttps Then
 
                             ' The backup location is fixed before anything is overwritten.
                             ' Undo and the rollback in the Catch both rely on it.
-                            bakpath = GetFTPBackPath(OldFTPProps)
+                            bakpath = GetFTPBackPath(TargetFTPProps)
 
                             If LVitemTagProps.Img IsNot Nothing Then
                                 ' The existing file is moved to the backup before the upload,
                                 ' so it survives a failed upload.
-                                RenameFile(OldFTPProps, bakpath)
+                                RenameFile(TargetFTPProps, bakpath)
                                 Try
                                     ' Thumbnail removal errors are ignored so that a missing
                                     ' thumbnail does not stop the save.
-                                    DeleteFile(GetThumbFileName(OldFTPProps), OldFTPProps.ServerUri, OldFTPProps.Folder, OldFTPProps.Credentials, OldFTPProps.Passive)
+                                    DeleteFile(GetThumbFileName(TargetFTPProps), TargetFTPProps.ServerUri, TargetFTPProps.Folder, TargetFTPProps.Credentials, TargetFTPProps.Passive)
                                 Catch
                                 End Try
                                 gStatus = "clsPictureFTPListview.SaveLVItem clsGrafics.SaveImg"
-                                UploadImage(LVitemTagProps.Img, OldFTPProps)
-                                OldFTPProps.extFileInfo = FileExistsExt(OldFTPProps)
+                                UploadImage(LVitemTagProps.Img, TargetFTPProps)
+                                TargetFTPProps.extFileInfo = FileExistsExt(TargetFTPProps)
                                 blnSaved = True
                                 strRet = strFileName
-                                If _colUnsavedItems.Contains(OldFTPProps.Credentials.UserName & "@" & strFileName) Then
+                                If _colUnsavedItems.Contains(TargetFTPProps.Credentials.UserName & "@" & strFileName) Then
                                     gStatus = "clsPictureFTPListview.SaveLVItem Remove OldName From Unsaved " & strFileName
-                                    _colUnsavedItems.Remove(OldFTPProps.Credentials.UserName & "@" & strFileName)
+                                    _colUnsavedItems.Remove(TargetFTPProps.Credentials.UserName & "@" & strFileName)
                                     LVItem.BackColor = Drawing.Color.White
-                                    RemoveByKey(OldFTPProps.Credentials.UserName & "@" & strFileName)
+                                    RemoveByKey(TargetFTPProps.Credentials.UserName & "@" & strFileName)
                                 Else : gStatus = "clsPictureFTPListview.SaveLVItemUnsavedItem " & strFileName & " not found!"
                                     gLog.WriteEntry(gStatus)
                                 End If
 
                                 ' The list is refreshed only when the target is the folder
                                 ' currently shown.
-                                If OldFTPProps.Credentials.UserName & "@" & Path = Me.path Then
-                                    InsertLVItem(OldFTPProps, False, True, True, Nothing, Nothing, False, True)
+                                If TargetFTPProps.Credentials.UserName & "@" & Path = Me.path Then
+                                    InsertLVItem(TargetFTPProps, False, True, True, Nothing, Nothing, False, True)
                                 End If
-                                AddToUndo(OldFTPProps, bakpath, GetLang("Change", "Ändern"), clsUndo.EnumActionType.Change, LVItem, Path, , , LVitemTagProps.Img)
+                                AddToUndo(TargetFTPProps, bakpath, GetLang("Change", "Ändern"), clsUndo.EnumActionType.Change, LVItem, Path, , , LVitemTagProps.Img)
                                 ' The in-memory image is dropped only when it was saved under
                                 ' the item's own name. Saved under another name, the item
                                 ' keeps its unsaved image.
-                                If LVItem.Name = OldFTPProps.Credentials.UserName & "@" & strFileName Then
+                                If LVItem.Name = TargetFTPProps.Credentials.UserName & "@" & strFileName Then
                                     LVitemTagProps.Img = Nothing
                                 End If
                             ElseIf strFileName <> LVItem.Name Then 'file
-                                RenameFile(OldFTPProps, bakpath.File)
+                                RenameFile(TargetFTPProps, bakpath.File)
                                 Try
-                                    DeleteFile(GetThumbFileName(OldFTPProps), OldFTPProps.ServerUri, OldFTPProps.Folder, OldFTPProps.Credentials, OldFTPProps.Passive)
+                                    DeleteFile(GetThumbFileName(TargetFTPProps), TargetFTPProps.ServerUri, TargetFTPProps.Folder, TargetFTPProps.Credentials, TargetFTPProps.Passive)
                                 Catch
                                 End Try
                                 gStatus = "clsPictureFTPListview.SaveLVItem Copy File " & strFileName
                                 ' Overwrite is passed because the old target was moved to the
                                 ' backup just before.
-                                LibBrabeTro.clsFTPWebDav.Copy(LVFtpItem.FTPProps, OldFTPProps, True)
+                                LibBrabeTro.clsFTPWebDav.Copy(LVFtpItem.FTPProps, TargetFTPProps, True)
                                 blnSaved = True
-                                AddToUndo(OldFTPProps, bakpath, GetLang("Change", "Ändern"), clsUndo.EnumActionType.Copy, LVItem, Path)
+                                AddToUndo(TargetFTPProps, bakpath, GetLang("Change", "Ändern"), clsUndo.EnumActionType.Copy, LVItem, Path)
                                 strRet = strFileName
 
-                                OldFTPProps.extFileInfo = FileExistsExt(OldFTPProps)
-                                InsertLVItem(OldFTPProps, False, True, True, Nothing, Nothing, False, True)
+                                TargetFTPProps.extFileInfo = FileExistsExt(TargetFTPProps)
+                                InsertLVItem(TargetFTPProps, False, True, True, Nothing, Nothing, False, True)
                             End If
                         End If
                     Else 'file not exists
@@ -228,9 +228,9 @@ FTPUril.Scheme <> Uri.UriSchemeHttps Then
                             ' the target folder. If it does not, the item takes the target
                             ' name as "user@uri" and is removed from the unsaved list. If it
                             ' does, the item keeps its name and stays unsaved.
-                            If Not FileExists(OldFTPProps, IO.Path.GetFileName(LVItemName(LVItemName.GetUpperBound(0)))) Then
+                            If Not FileExists(TargetFTPProps, IO.Path.GetFileName(LVItemName(LVItemName.GetUpperBound(0)))) Then
                                 gStatus = "clsPictureFTPListview.SaveLVItem Change LVItem.Name: " & strFileName
-                                LVItem.Name = OldFTPProps.Credentials.UserName & "@" & strFileName
+                                LVItem.Name = TargetFTPProps.Credentials.UserName & "@" & strFileName
                                 LVItem.Text = IO.Path.GetFileName(strFileName)
                                 blnMovedFile = False
 
@@ -241,15 +241,15 @@ FTPUril.Scheme <> Uri.UriSchemeHttps Then
 
                             gStatus = "clsPictureFTPListview.SaveLVItem clsgrafics.saveImg: " & strFileName
                             Try
-                                DeleteFile(GetThumbFileName(OldFTPProps), OldFTPProps.ServerUri, OldFTPProps.Folder, OldFTPProps.Credentials, OldFTPProps.Passive)
+                                DeleteFile(GetThumbFileName(TargetFTPProps), TargetFTPProps.ServerUri, TargetFTPProps.Folder, TargetFTPProps.Credentials, TargetFTPProps.Passive)
                             Catch
                             End Try
-                            UploadImage(LVitemTagProps.Img, OldFTPProps)
-                            OldFTPProps.extFileInfo = FileExistsExt(OldFTPProps)
+                            UploadImage(LVitemTagProps.Img, TargetFTPProps)
+                            TargetFTPProps.extFileInfo = FileExistsExt(TargetFTPProps)
                             blnSaved = True
                             ' The undo step carries the image only when the item itself was
                             ' renamed to the target.
-                            AddToUndo(OldFTPProps, Nothing, GetLang("Create", "Erstellen"), clsUndo.EnumActionType.Create, LVItem, Path, , , _
+                            AddToUndo(TargetFTPProps, Nothing, GetLang("Create", "Erstellen"), clsUndo.EnumActionType.Create, LVItem, Path, , , _
                                       If(blnMovedFile, Nothing, LVitemTagProps.Img), tLVItemName)
                             strRet = strFileName
 
@@ -271,12 +271,12 @@ FTPUril.Scheme <> Uri.UriSchemeHttps Then
 
                             ' Me.path carries the "user@" prefix, so the prefixed path is
                             ' compared here.
-                            If OldFTPProps.Credentials.UserName & "@" & Path = Me.path Then
-                                InsertLVItem(OldFTPProps, False, True, True, Nothing, Nothing, False, True)
+                            If TargetFTPProps.Credentials.UserName & "@" & Path = Me.path Then
+                                InsertLVItem(TargetFTPProps, False, True, True, Nothing, Nothing, False, True)
                             End If
                         Else 'only file
                             gStatus = "clsPictureFTPListview.SaveLVItem CopyFile LVitem.Name " & LVItem.Name & " FileName " & strFileName
-                            Copy(LVFtpItem.FTPProps, OldFTPProps, True, Nothing, False, False)
+                            Copy(LVFtpItem.FTPProps, TargetFTPProps, True, Nothing, False, False)
                             blnSaved = True
                             strRet = strFileName
                         End If
