@@ -541,8 +541,7 @@ Public Class clsFTPFolderTreeview
                     If ok Then strFTP = ftp.FullUri.Scheme & System.Uri.SchemeDelimiter
                 End Using
                 If ok Then
-                    Dim User = ftp.Credentials.UserName
-                    FTPServerEntry = User & "_" & ftp.ServerUri.ToString.Replace(strFTP, "").Replace("/", "")
+                    FTPServerEntry = ftp.Credentials.UserName & "_" & ftp.ServerUri.ToString.Replace(strFTP, "").Replace("/", "")
                     strFTP = ftp.FullUri.ToString()
                     FTPServerEntry = "Server" & clsXML.CreateXMLKey(FTPServerEntry)
 
@@ -983,8 +982,7 @@ Public Class clsFTPFolderTreeview
                 If ok Then FtpServerAdress = ftp.FullUri.Scheme & System.Uri.SchemeDelimiter
             End Using
             If ok Then
-                Dim User = ftp.Credentials.UserName
-                FTPServerEntry = User & "_" & ftp.FullUri.ToString.Replace(FtpServerAdress, "").Replace("/", "")
+                FTPServerEntry = ftp.Credentials.UserName & "_" & ftp.FullUri.ToString.Replace(FtpServerAdress, "").Replace("/", "")
                 FtpServerAdress = ftp.FullUri.ToString()
                 FTPServerEntry = "Server" & clsXML.CreateXMLKey(FTPServerEntry)
                 Dim strBaseEntry As String = FTPServerEntry

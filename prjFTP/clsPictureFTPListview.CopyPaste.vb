@@ -203,9 +203,7 @@ Partial Public Class clsPictureFTPListview
 
 
                     Else
-                        Dim Msg As String = "CantPasteFTPLVItemInSAMEFolder"
-                        Dim msgDefault As String = "Die Daten können nicht nochmals in denselben Ordner eingefügt werden!"
-                        MsgBox(GetLang(Msg, msgDefault, Me))
+                        MsgBox(GetLang("CantPasteFTPLVItemInSAMEFolder", "Die Daten können nicht nochmals in denselben Ordner eingefügt werden!", Me))
                         ' Exit Sub ends the whole paste. Items not yet processed are skipped
                         ' and OnScrollFinished is not called.
                         Exit Sub

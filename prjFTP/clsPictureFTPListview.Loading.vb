@@ -263,7 +263,7 @@ Partial Public Class clsPictureFTPListview
                     If _maxCreateDate = Nothing OrElse
                         ftpItem.FTPProps.extFileInfo.Date > _maxCreateDate Then _maxCreateDate = ftpItem.FTPProps.extFileInfo.Date
                     mySubItem = LVItem.SubItems.Add(ftpItem.FTPProps.extFileInfo.Date.ToString)
-                    mySubItem.Tag = CDate(ftpItem.FTPProps.extFileInfo.Date)
+                    mySubItem.Tag = ftpItem.FTPProps.extFileInfo.Date
 
                     mySubItem = LVItem.SubItems.Add("")
                     mySubItem.Tag = 0

@@ -267,8 +267,7 @@ Partial Public Class clsPictureFTPListview
           ' 1,048,576 bytes shows "1,024.0KB", and 0 shows ".0KB", because "#,###" drops a leading
           ' zero.
           If _size > 1048576.0 Then
-            Dim _sz As Double = _size / 1048576.0  'MB
-            .Text = _sz.ToString("#,###.0\M\B")
+            .Text = (_size / 1048576.0).ToString("#,###.0\M\B")
           Else
             .Text = (_size / 1024).ToString("#,###.0\K\B")
           End If
