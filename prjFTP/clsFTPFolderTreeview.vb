@@ -1134,9 +1134,9 @@ Public Class clsFTPFolderTreeview
 
                 Dim strTemp As String
                 Dim c As Collections.Specialized.StringCollection
-                Dim yna As Boolean
+                Dim blnIsCutted As Boolean
                 c = Clipboard.GetFileDropList
-                yna = lvFTP.blnCut AndAlso ClsGlobal.StringCollectionEquals(c, lvFTP.cutFileList)
+                blnIsCutted = lvFTP.blnCut AndAlso ClsGlobal.StringCollectionEquals(c, lvFTP.cutFileList)
                 If c.Count > 0 Then
                     Try
                         For Each strTemp In c
