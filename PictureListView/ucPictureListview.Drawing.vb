@@ -7,7 +7,7 @@ Imports LibBrabeTro.clsCol
 Imports LibBrabeTro.clsErrorHandling
 Imports LibBrabeTro.clsGrafics
 
-''' <summary>  Part 3 of ucPictureListview. Contains methods for drawing an listviewitem and
+''' <summary>  Part of ucPictureListview. Contains methods for drawing an listviewitem and
 ''' getting a thumb for the listviewitem, updating of listviewitems with given FileNames
 ''' showing tooltips and some methods concerning scrolling and checked items es well as
 ''' global variables
