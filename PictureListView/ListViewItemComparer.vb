@@ -86,7 +86,7 @@ Public Class ListViewItemComparer
     ''' </summary>
     Private Function compareLVSpecial(ByVal LVitem1 As System.Windows.Forms.ListViewItem, ByVal LVitem2 As System.Windows.Forms.ListViewItem) As Integer
         'this function handles general (buisness rule) sorting
-        Dim lvi As ucPictureListview = CType(LVitem1.ListView, ucPictureListview)
+        Dim ucLV As ucPictureListview = CType(LVitem1.ListView, ucPictureListview)
 
         ' Image indexes 0 and 1 mark folders and busy pictures. When both items are pictures
         ' already in the list, this block decides the order by itself, except in folder
@@ -97,7 +97,7 @@ Public Class ListViewItemComparer
            LVitem2.ImageIndex <> 1 AndAlso _
            LVitem1.Index >= 0 AndAlso LVitem2.Index >= 0 Then
             'these are both pictures:
-            If lvi.ShowSubFolders AndAlso lvi.FolderPreview AndAlso _
+            If ucLV.ShowSubFolders AndAlso ucLV.FolderPreview AndAlso _
                (CType(LVitem1.Tag, LVItemProps).isFolder OrElse CType(LVitem2.Tag, LVItemProps).isFolder) Then
                 'don't sort folders against pictures when in folder file view mode
             Else
@@ -108,10 +108,10 @@ Public Class ListViewItemComparer
                     Return 1
                 End If
                 ' Unsaved items are matched by item Name, not by Index.
-                If lvi.colUnsavedItems.Count > 0 Then
-                    If lvi.colUnsavedItems.Contains(LVitem1.Name) AndAlso Not (lvi.colUnsavedItems.Contains(LVitem2.Name)) Then
+                If ucLV.colUnsavedItems.Count > 0 Then
+                    If ucLV.colUnsavedItems.Contains(LVitem1.Name) AndAlso Not (ucLV.colUnsavedItems.Contains(LVitem2.Name)) Then
                         Return -1
-                    ElseIf Not (lvi.colUnsavedItems.Contains(LVitem1.Name)) AndAlso lvi.colUnsavedItems.Contains(LVitem2.Name) Then
+                    ElseIf Not (ucLV.colUnsavedItems.Contains(LVitem1.Name)) AndAlso ucLV.colUnsavedItems.Contains(LVitem2.Name) Then
                         Return 1
                     Else
                         Return 0

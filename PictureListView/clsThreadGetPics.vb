@@ -527,7 +527,7 @@ CheckIsDir:
   Public Function GetPictureFolderImage(Size As Integer, F As String, BackImage As Image, Number As Integer, Border As Integer) As Image
     gStatus = ClassName & ".GetPictureFolderImage Start"
     Dim cnt As Integer
-    Dim s(Number - 1) As Image
+    Dim tiles(Number - 1) As Image
     ' RawExt is appended straight after ".ppm" and matched against a lowercased extension, so it
     ' has to be lowercase and begin with a dot.
     Dim PicExt As String = ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm" & If(ShowRaw, RawExt, "")
@@ -571,14 +571,14 @@ CheckIsDir:
         RNDNR(NewPicIdx) = iRND
         Ext = System.IO.Path.GetExtension(FN).ToLower
         If Ext = RawExt Then
-          s(NewPicIdx) = GetImageRawThumb(FN, "", SizeNew)
+          tiles(NewPicIdx) = GetImageRawThumb(FN, "", SizeNew)
           NewPicIdx += 1
         Else
           If ThumbsFast Then
-            s(NewPicIdx) = GetThumbnailFast(SizeNew, FN, Nothing, True)
+            tiles(NewPicIdx) = GetThumbnailFast(SizeNew, FN, Nothing, True)
             NewPicIdx += 1
           Else
-            s(NewPicIdx) = GetThumb(SizeNew, FN, True)
+            tiles(NewPicIdx) = GetThumb(SizeNew, FN, True)
             NewPicIdx += 1
           End If
         End If
@@ -594,11 +594,11 @@ CheckIsDir:
       For x = 0 To x1
         For y = 0 To y1
           NewPicIdx = x * (Number \ 2) + y
-          If s(NewPicIdx) IsNot Nothing AndAlso NewPicIdx < Number Then
-            g.DrawImage(s(NewPicIdx), x * SizeNew + Border, y * SizeNew + Border, SizeNew, SizeNew)
+          If tiles(NewPicIdx) IsNot Nothing AndAlso NewPicIdx < Number Then
+            g.DrawImage(tiles(NewPicIdx), x * SizeNew + Border, y * SizeNew + Border, SizeNew, SizeNew)
             ' Each tile is disposed as soon as it has been drawn.
-            s(NewPicIdx).Dispose()
-            s(NewPicIdx) = Nothing
+            tiles(NewPicIdx).Dispose()
+            tiles(NewPicIdx) = Nothing
           End If
         Next
       Next

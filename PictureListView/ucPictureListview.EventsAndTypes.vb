@@ -43,7 +43,7 @@ Partial Public Class ucPictureListview
         End If
         LibBrabeTro.ClsGlobal.gstatus = "ucPictureListview.ucPictureListview_ItemCheck Start e.Index=" & CStr(e.Index) & " e.Current=" & CInt(e.CurrentValue) & " e.NewValue=" & CInt(e.NewValue)
         Dim LVI As ListViewItem
-        Dim col As LibBrabeTro.clsCol.CheckedItem
+        Dim citem As LibBrabeTro.clsCol.CheckedItem
         If Me.isLoading Then
             Exit Sub
         End If
@@ -53,13 +53,13 @@ Partial Public Class ucPictureListview
         Else
             LVI = Me.Items(e.Index)
         End If
-        Dim _LVItemProps As LibBrabeTro.LVItemProps = CType(LVI.Tag, LibBrabeTro.LVItemProps)
+        Dim Props As LibBrabeTro.LVItemProps = CType(LVI.Tag, LibBrabeTro.LVItemProps)
         With LVI
             ' An item can be checked only if it has a thumbnail (image index 0 is refused), is
             ' not a folder, and has a listed image extension or, when raw checking is on, the
             ' raw extension. The extension gets a trailing "." before the search, so ".jp"
             ' becomes ".jp." and does not match inside ".jpg.".
-            If .ImageIndex = 0 OrElse ((Not _LVItemProps.isFile) AndAlso ((_LVItemProps.isFolder = True) OrElse (LibBrabeTro.ClsGlobal.DirectoryExists((_LVItemProps.Path)) = True))) OrElse Not ((IO.Path.GetExtension(_LVItemProps.Path) <> "" AndAlso ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm.".IndexOf(IO.Path.GetExtension(_LVItemProps.Path).ToLower & ".") <> -1) OrElse ((Me._blnCheckRawItems = True) AndAlso (IO.Path.GetExtension(_LVItemProps.Path).ToLower = Me._RawExtension))) Then
+            If .ImageIndex = 0 OrElse ((Not Props.isFile) AndAlso ((Props.isFolder = True) OrElse (LibBrabeTro.ClsGlobal.DirectoryExists((Props.Path)) = True))) OrElse Not ((IO.Path.GetExtension(Props.Path) <> "" AndAlso ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm.".IndexOf(IO.Path.GetExtension(Props.Path).ToLower & ".") <> -1) OrElse ((Me._blnCheckRawItems = True) AndAlso (IO.Path.GetExtension(Props.Path).ToLower = Me._RawExtension))) Then
                 LibBrabeTro.ClsGlobal.gstatus = "ucPictureListview.ucPictureListview_ItemCheck SetValue to Current"
                 ' Setting the new value back to the current value cancels the check change, so
                 ' refused items never enter the checked collection.
@@ -69,26 +69,26 @@ Partial Public Class ucPictureListview
         End With
         If e.NewValue = CheckState.Checked AndAlso Not e.CurrentValue = CheckState.Checked Then
             LibBrabeTro.ClsGlobal.gstatus = "ucPictureListview.ucPictureListview_ItemCheck AddItemToColChecked"
-            col = New LibBrabeTro.clsCol.CheckedItem
+            citem = New LibBrabeTro.clsCol.CheckedItem
             If Me.VirtualMode() Then
-                col.lvItem = CType(Me.myCache(e.Index), ListViewItem)
+                citem.lvItem = CType(Me.myCache(e.Index), ListViewItem)
             Else
-                col.lvItem = Me.Items(e.Index)
+                citem.lvItem = Me.Items(e.Index)
             End If
 
-            If col.lvItem IsNot Nothing Then
+            If citem.lvItem IsNot Nothing Then
                 ' Checked entries are keyed by item Name, so checking an item that is already
                 ' in the collection adds no duplicate.
-                If Not Me.ColChecked.Contains(col.lvItem.Name) Then
+                If Not Me.ColChecked.Contains(citem.lvItem.Name) Then
                     ' Only images above index 1 are copied into the entry; with index 0 or 1
                     ' the entry keeps no thumbnail.
-                    If col.lvItem.ImageIndex > 1 Then
-                        col.smallImage = Me.SmallImageList.Images.Item(col.lvItem.ImageIndex)
-                        col.largeImage = Me.LargeImageList.Images.Item(col.lvItem.ImageIndex)
+                    If citem.lvItem.ImageIndex > 1 Then
+                        citem.smallImage = Me.SmallImageList.Images.Item(citem.lvItem.ImageIndex)
+                        citem.largeImage = Me.LargeImageList.Images.Item(citem.lvItem.ImageIndex)
                     End If
-                    col.lvItemProps = col.lvItem.Tag
-                    col.FileName = col.lvItem.Name
-                    Me.ColChecked.Add(col)
+                    citem.lvItemProps = citem.lvItem.Tag
+                    citem.FileName = citem.lvItem.Name
+                    Me.ColChecked.Add(citem)
                     ' Checked items turn yellow when their name contains the current path and
                     ' violet otherwise. With no current path the colour stays as it is.
                     If Not String.IsNullOrEmpty(Me._Path) Then

@@ -641,10 +641,10 @@ Partial Public Class ucPictureListview
     End Sub
 
     Protected Overridable Sub Listview_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles Me.DragOver
-        Dim ListView_Treeview As ucPictureListview = CType(sender, ucPictureListview)
+        Dim TargetListView As ucPictureListview = CType(sender, ucPictureListview)
 
-        Dim lvPt As Point = ListView_Treeview.PointToClient(New Point(e.X, e.Y))
-        Dim LVItem As ListViewItem = ListView_Treeview.GetItemAt(lvPt.X, lvPt.Y)
+        Dim lvPt As Point = TargetListView.PointToClient(New Point(e.X, e.Y))
+        Dim LVItem As ListViewItem = TargetListView.GetItemAt(lvPt.X, lvPt.Y)
 
         Dim blnCopy As Boolean
 

@@ -131,7 +131,7 @@ Partial Public Class ucPictureListview
         gStatus = "ucPictureListview.InsertLVItemImg Start"
         Dim lastExt As String, lvItem As ListViewItem = Nothing
 
-        Dim newItem As String = ""
+        Dim newFileName As String = ""
         Dim sort_i As Integer
         ' A default name is picked on the calling thread before marshalling, for example
         ' New_ScannedImage000.jpg, then 001 and so on.
@@ -154,10 +154,10 @@ Partial Public Class ucPictureListview
             If Not (Not Me.VirtualMode AndAlso Not Me.Items.ContainsKey(F) AndAlso (_colChecked.Count = 0 OrElse Not _colChecked.Contains(F)) OrElse Me.VirtualMode AndAlso Not Me.myCache.Contains(F) AndAlso (_colSelected.Count = 0 OrElse Not _colSelected.Contains(F))) Then
                 F = GetInsertPath(Me.path, IO.Path.GetFileName(F))
             End If
-            newItem = IO.Path.GetFileName(F)
+            newFileName = IO.Path.GetFileName(F)
             If Not Me.VirtualMode AndAlso Not Me.Items.ContainsKey(F) AndAlso (_colChecked.Count = 0 OrElse Not _colChecked.Contains(F)) OrElse Me.VirtualMode AndAlso Not Me.myCache.Contains(F) AndAlso (_colSelected.Count = 0 OrElse Not _colSelected.Contains(F)) Then
                 SetStatusLabel(GetLang("Insert", "Füge ein", "general") & " " & F)
-                lvItem = New ListViewItem(newItem)
+                lvItem = New ListViewItem(newFileName)
                 ' The file length is 0 while the image exists only in memory.
                 Call SetLVItemProps(lvItem, Img, Img.Size, If(IO.File.Exists(F), FileLen(F), 0L), F, -1, False, False)
                 lvItem.Name = F
@@ -179,7 +179,7 @@ Partial Public Class ucPictureListview
                         ' the new name, or the list is empty, sort_i ends at Count and the item is
                         ' appended.
                         For sort_i = 0 To Me._myCache.Count - 1
-                            If Me._myCache.Item(sort_i).Text > newItem Then
+                            If Me._myCache.Item(sort_i).Text > newFileName Then
                                 Exit For
                             End If
                         Next
@@ -200,7 +200,7 @@ Partial Public Class ucPictureListview
                         End If
                     Else
                         For sort_i = 0 To Me.Items.Count - 1
-                            If Me.Items.Item(sort_i).Text > newItem Then
+                            If Me.Items.Item(sort_i).Text > newFileName Then
                                 Exit For
                             End If
                         Next
@@ -301,7 +301,7 @@ Partial Public Class ucPictureListview
     Public Function InsertLVItem(ByVal F As String, Optional ByVal sort As Boolean = False, Optional ByVal UpdateVCache As Boolean = True, Optional ByVal blnLoadIfvisible As Boolean = False, Optional ByRef LargeImage As Image = Nothing, Optional ByRef SmallImage As Image = Nothing, Optional ByVal blnIsDirectory As Boolean = False, Optional ByVal blnIsFile As Boolean = False) As ListViewItem
         gStatus = "ucPictureListview.InsertLVItem Start"
         Dim lastExt As String, lvItem As ListViewItem = Nothing
-        Dim newItem As String = ""
+        Dim newFileName As String = ""
         Dim sort_i As Integer
 
         ' The trailing dot lets IndexOf(ext & ".") match whole extensions only. ".tif." is found,
@@ -324,7 +324,7 @@ Partial Public Class ucPictureListview
                 ' blnIsFile lets a caller that already knows F is a file skip the disk check.
                 If newF <> "" AndAlso IO.File.Exists(newF) OrElse newF = "" AndAlso (Not blnIsDirectory AndAlso blnIsFile OrElse IO.File.Exists(F)) Then
 
-                    newItem = IO.Path.GetFileName(F)
+                    newFileName = IO.Path.GetFileName(F)
                     ' For a shortcut, the extension comes from the target, so a .lnk to a .jpg
                     ' passes the format check.
                     lastExt = If(newF = "", IO.Path.GetExtension(F).ToLower, IO.Path.GetExtension(newF).ToLower)
@@ -340,7 +340,7 @@ Partial Public Class ucPictureListview
                     If fsi.Length > 0 Then
                         If Not Me.VirtualMode AndAlso Not Me.Items.ContainsKey(F) AndAlso (_colChecked.Count = 0 OrElse Not _colChecked.Contains(F)) OrElse Me.VirtualMode AndAlso Not Me.myCache.Contains(F) AndAlso (_colSelected.Count = 0 OrElse Not _colSelected.Contains(F)) Then
                             SetStatusLabel(GetLang("Insert", "Füge ein", "general") & " " & F)
-                            lvItem = New ListViewItem(newItem)
+                            lvItem = New ListViewItem(newFileName)
                             If newF = "" Then
                                 Call SetLVItemProps(lvItem, Nothing, New Size(0, 0), fsi.Length, F, -1, blnIsDirectory, blnIsFile)
                             Else
@@ -360,7 +360,7 @@ Partial Public Class ucPictureListview
                             Else
                                 If Me.VirtualMode Then
                                     For sort_i = 0 To Me._myCache.Count - 1
-                                        If Me._myCache.Item(sort_i).Text > newItem Then
+                                        If Me._myCache.Item(sort_i).Text > newFileName Then
                                             Exit For
                                         End If
                                     Next
@@ -377,7 +377,7 @@ Partial Public Class ucPictureListview
                                     End If
                                 Else
                                     For sort_i = 0 To Me.Items.Count - 1
-                                        If Me.Items.Item(sort_i).Text > newItem Then
+                                        If Me.Items.Item(sort_i).Text > newFileName Then
                                             Exit For
                                         End If
                                     Next

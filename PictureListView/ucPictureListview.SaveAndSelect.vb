@@ -61,7 +61,7 @@ Partial Public Class ucPictureListview
         If blnPrompt Then
 SavePrompt:
 
-            Dim bmp As Color = DirectCast(LVItem.BackColor, System.Drawing.Color)
+            Dim oldBackColor As Color = DirectCast(LVItem.BackColor, System.Drawing.Color)
             gStatus = "ucPictureListview.SaveLVItem Init cdlg2"
             'Direkt zur zu verändernden Bilddatei wechseln
             LVItem.EnsureVisible()
@@ -78,7 +78,7 @@ SavePrompt:
             gStatus = "ucPictureListview.SaveLVItemShow File-Dialog "
 
             Result = cdlg2.ShowDialog
-            LVItem.BackColor = bmp
+            LVItem.BackColor = oldBackColor
             If Result = DialogResult.OK Then
 
                 strNewFile = cdlg2.FileName
