@@ -32,8 +32,8 @@ Public Class frmEdit
 	''' cancels or leaves every setting at its default.
 	''' </summary>
 	Public Function EditBitmap(ByRef b As Bitmap) As Bitmap
-		Dim set1 As String = ClsGlobal.GetSetting("PhotoPrinter", "Settings", "frmEdit_Bounds", Me.Bounds.ToString, "")
-		Me.Bounds = ClsGlobal.strBoundsToRect(set1)
+		Dim strBounds As String = ClsGlobal.GetSetting("PhotoPrinter", "Settings", "frmEdit_Bounds", Me.Bounds.ToString, "")
+		Me.Bounds = ClsGlobal.strBoundsToRect(strBounds)
 		pBox.SizeMode = PictureBoxSizeMode.Zoom
 
 		_OriginalBitmap = b

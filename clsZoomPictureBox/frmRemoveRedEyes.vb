@@ -45,8 +45,8 @@ Public Class frmRemoveRedEyes
 
 
 		' Restores the window bounds saved in FormClosed, with the current bounds as the default.
-		Dim set1 As String = ClsGlobal.GetSetting("PhotoPrinter", "Settings", "frmRemoveRedEyes_Bounds", Me.Bounds.ToString, "")
-		Dim r As Rectangle = ClsGlobal.strBoundsToRect(set1)
+		Dim strBounds As String = ClsGlobal.GetSetting("PhotoPrinter", "Settings", "frmRemoveRedEyes_Bounds", Me.Bounds.ToString, "")
+		Dim r As Rectangle = ClsGlobal.strBoundsToRect(strBounds)
 		Me.Bounds = r
 		pBox.SizeMode = PictureBoxSizeMode.Zoom
 
@@ -78,11 +78,11 @@ Public Class frmRemoveRedEyes
 		tbarThreshHold.Value = 15
 	End Sub
 
-	Private Sub frmEdit_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+	Private Sub frmRemoveRedEyes_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
 		ClsGlobal.SaveSetting("PhotoPrinter", "Settings", "frmRemoveRedEyes_Bounds", Me.Bounds.ToString)
 	End Sub
 
-  Private Sub frmEdit_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+  Private Sub frmRemoveRedEyes_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
       pBox.DrawCircle = True
       pBox.AutoScroll = False
       pBox.SizeMode = PictureBoxSizeMode.Zoom
