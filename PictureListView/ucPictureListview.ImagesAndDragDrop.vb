@@ -438,9 +438,9 @@ Partial Public Class ucPictureListview
 
         If m_iScrollDir = -1 Then
             ' 0 means no scrolling, so the timer may tick without doing anything.
-            clsApi.SendMessage(Me.Handle, 277, 0, 1) 'WM_VSCROLL, SB_LINEUP
+            clsApi.SendMessage(Me.Handle, clsApi.WM_VSCROLL, clsApi.SB_LINEUP, 1)
         ElseIf m_iScrollDir = 1 Then
-            clsApi.SendMessage(Me.Handle, 277, 1, 1) 'WM_VSCROLL, SB_LINEDOWN
+            clsApi.SendMessage(Me.Handle, clsApi.WM_VSCROLL, clsApi.SB_LINEDOWN, 1)
         End If
     End Sub
 
@@ -474,11 +474,11 @@ Partial Public Class ucPictureListview
 
             ' CopyMove is reset to 0 before the menu opens, and the loop below waits for it to
             ' become non-zero. If it stays 0, nothing is copied or moved.
-            CopyMove = CType(0, ClsGlobal.enumCopyMove)
+            CopyMove = ClsGlobal.enumCopyMove.undefined
             If str.Length > 0 Then
                 cmnuCopyMove.Show(Me, Me.PointToClient(New Point(e.X, e.Y)))
                 'Wait for a CopyMove Menu-item
-                While CopyMove = 0
+                While CopyMove = ClsGlobal.enumCopyMove.undefined
                     DoEvents(0)
                     If clsGlobal.gShutdown Then Exit Sub
                     ' The wait ends after 10 seconds, counted from TimeStart at the start of the
@@ -533,14 +533,14 @@ Partial Public Class ucPictureListview
 
                 ' The bitmap branch shares TimeStart with the file branch, so any seconds already
                 ' spent waiting there count against this 10-second limit.
-                CopyMove = CType(0, ClsGlobal.enumCopyMove)
+                CopyMove = ClsGlobal.enumCopyMove.undefined
                 Dim img As System.Drawing.Image = CType(e.Data.GetData(DataFormats.Bitmap, True), System.Drawing.Bitmap)
                 If Not img Is Nothing Then
                     If img.Width > 0 AndAlso img.Height > 0 Then
 
                         cmnuCopyMove.Show(Me, Me.PointToClient(New Point(e.X, e.Y)))
                         'Wait for a CopyMove Menu-item
-                        While CopyMove = 0
+                        While CopyMove = ClsGlobal.enumCopyMove.undefined
                             DoEvents(0)
                             If clsGlobal.gShutdown Then Exit Sub
                             If (DateAndTime.Timer - TimeStart) > 10 Then Exit While

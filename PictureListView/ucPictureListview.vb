@@ -226,9 +226,9 @@ Partial Public Class ucPictureListview
 
 		Try
 			Select Case m.Msg
-				Case 15 'WM_PAINT
-				Case 522 'WM_MOUSEWHEEL
-				Case 276, 277, 233
+				Case WM.WM_PAINT
+				Case WM.WM_MOUSEWHEEL
+				Case WM.WM_HSCROLL, WM.WM_VSCROLL, WM.SBM_SETSCROLLINFO
 					'=====================================
 					' check for scroll
 					'=====================================
