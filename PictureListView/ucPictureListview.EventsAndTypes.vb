@@ -49,7 +49,7 @@ Partial Public Class ucPictureListview
         End If
         If Me.VirtualMode() Then
 
-            LVI = CType(Me.myCache(e.Index), ListViewItem)
+            LVI = Me.myCache(e.Index)
         Else
             LVI = Me.Items(e.Index)
         End If
@@ -71,7 +71,7 @@ Partial Public Class ucPictureListview
             LibBrabeTro.ClsGlobal.gstatus = "ucPictureListview.ucPictureListview_ItemCheck AddItemToColChecked"
             citem = New LibBrabeTro.clsCol.CheckedItem
             If Me.VirtualMode() Then
-                citem.lvItem = CType(Me.myCache(e.Index), ListViewItem)
+                citem.lvItem = Me.myCache(e.Index)
             Else
                 citem.lvItem = Me.Items(e.Index)
             End If
@@ -104,7 +104,7 @@ Partial Public Class ucPictureListview
             LibBrabeTro.ClsGlobal.gstatus = "ucPictureListview.ucPictureListview_ItemCheck RemoveItemFromColChecked"
 
             If Me.VirtualMode() Then
-                Me.ColChecked.Remove(CType(Me.myCache(e.Index), ListViewItem).Name)
+                Me.ColChecked.Remove(Me.myCache(e.Index).Name)
             Else
                 Me.ColChecked.Remove(Me.Items(e.Index).Name)
             End If

@@ -61,7 +61,7 @@ Partial Public Class ucPictureListview
         If blnPrompt Then
 SavePrompt:
 
-            Dim oldBackColor As Color = DirectCast(LVItem.BackColor, System.Drawing.Color)
+            Dim oldBackColor As Color = LVItem.BackColor
             gStatus = "ucPictureListview.SaveLVItem Init cdlg2"
             'Direkt zur zu verändernden Bilddatei wechseln
             LVItem.EnsureVisible()
