@@ -131,8 +131,7 @@ Class clsThreadGetPics
 CheckIsDir:
             If LVProps.isFolder OrElse System.IO.Directory.Exists(F) Then
               gStatus = ClassName & ".GetPicsForLVItem Load Images Directory: " & F
-              Dim b As Image = clsGrafics.bgImage
-              Using img = GetPictureFolderImage(_Thumbsize, F, b, 4, _Thumbsize \ 20)
+              Using img = GetPictureFolderImage(_Thumbsize, F, clsGrafics.bgImage, 4, _Thumbsize \ 20)
                 If img IsNot Nothing Then
                   GetLargeSmallImage(img, F)
                 End If

@@ -106,8 +106,7 @@ Partial Public Class ucPictureListview
                                         If IO.Directory.Exists(Item.Name) Then
                                             ' The last argument scales with the thumb size, e.g.
                                             ' a 160 pixel thumb gives 160 \ 20 = 8.
-                                            Dim drawImg As Image = GetPictureFolderImage(_ThumbSize, Item.Name, New Bitmap(bgImage), 4, _ThumbSize \ 20)
-                                            Th.img = drawImg
+                                            Th.img = GetPictureFolderImage(_ThumbSize, Item.Name, New Bitmap(bgImage), 4, _ThumbSize \ 20)
                                             ' The folder image is created here for this worker,
                                             ' so it is marked for disposal. The resource image
                                             ' and an image taken from LVItemProps keep the flag
@@ -412,10 +411,9 @@ Partial Public Class ucPictureListview
                                     AddLVSubItems(LVItem, Nothing)
                                     SetLVToolTipText(LVItem)
                                     If VirtualMode Then
-                                        Dim blnRedraw As Rectangle = LVItem.Bounds
                                         ' In VirtualMode only an item inside the client area
                                         ' is repainted.
-                                        If blnRedraw.IntersectsWith(ClientRectangle) Then
+                                        If LVItem.Bounds.IntersectsWith(ClientRectangle) Then
                                             RedrawItems(LVItem.Index, LVItem.Index, False)
                                         End If
                                     End If

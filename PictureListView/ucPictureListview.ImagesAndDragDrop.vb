@@ -771,8 +771,7 @@ Partial Public Class ucPictureListview
 
             For Each LVitem In myCache
 
-                Dim rect As Rectangle = LVitem.Bounds
-                If rect.IntersectsWith(Me.ClientRectangle) Then
+                If LVitem.Bounds.IntersectsWith(Me.ClientRectangle) Then
                     'redraw Items if moved outside the view
                     RedrawItems(LVitem.Index, LVitem.Index, False)
                 End If

@@ -27,8 +27,7 @@ Partial Public Class ucPictureListview
             ' Mono reports the save's rename of a picture to its backup as a deletion, which can
             ' reach the list after the picture is written again: a file on disk stays listed.
             If File.Exists(Path) Then Exit Sub
-            Dim LVItem As ListViewItem = Items(Path)
-            DeleteLVItem(LVItem)
+            DeleteLVItem(Items(Path))
         End If
     End Sub
     ''' <summary>
