@@ -46,8 +46,7 @@ Public Class frmRemoveRedEyes
 
 		' Restores the window bounds saved in FormClosed, with the current bounds as the default.
 		Dim strBounds As String = ClsGlobal.GetSetting("PhotoPrinter", "Settings", "frmRemoveRedEyes_Bounds", Me.Bounds.ToString, "")
-		Dim r As Rectangle = ClsGlobal.strBoundsToRect(strBounds)
-		Me.Bounds = r
+		Me.Bounds = ClsGlobal.strBoundsToRect(strBounds)
 		pBox.SizeMode = PictureBoxSizeMode.Zoom
 
 
