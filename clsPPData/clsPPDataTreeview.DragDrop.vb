@@ -54,11 +54,10 @@ Partial Public Class clsPPDataTreeview
         gStatus = "clsPPDataTreeview.TimerTVScroll_Tick Start"
 
         If m_iScrollDir = -1 Then
-            ' 277 is WM_VSCROLL. wParam 0 scrolls one line up and 1 scrolls one line down, so each
-            ' tick moves the tree by a single line.
-            clsApi.SendMessage(Me.Handle, 277, 0, 1)
+            ' Each tick moves the tree by a single line.
+            clsApi.SendMessage(Me.Handle, clsApi.WM_VSCROLL, clsApi.SB_LINEUP, 1)
         ElseIf m_iScrollDir = 1 Then
-            clsApi.SendMessage(Me.Handle, 277, 1, 1)
+            clsApi.SendMessage(Me.Handle, clsApi.WM_VSCROLL, clsApi.SB_LINEDOWN, 1)
         End If
     End Sub
 
