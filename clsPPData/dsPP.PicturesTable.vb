@@ -9,10 +9,9 @@ Partial Public Class dsPP
 
 
     ''' <summary>
-    ''' Visited-row list for isOnlyOneParent. Inside UpdateDTFavorites a local p of a different type
-    ''' hides this field.
+    ''' Visited-row list for isOnlyOneParent.
     ''' </summary>
-    Private p As Collections.ObjectModel.Collection(Of ParentCategoriesRow)
+    Private _VisitedParentCategories As Collections.ObjectModel.Collection(Of ParentCategoriesRow)
 
 #Region "Methods"
 
@@ -337,9 +336,9 @@ Partial Public Class dsPP
                                      ByVal RootParentCategoriesRow As ParentCategoriesRow, _
                                      Optional ByVal blnInternalRecurse As Boolean = False) _
         As Boolean
-        ' The class field p holds the rows already visited on this walk. It is reset only on the
+        ' _VisitedParentCategories holds the rows already visited on this walk. It is reset only on the
         ' outer call, so a second outer call made during a walk would wipe the first walk's list.
-        If blnInternalRecurse = False Then p = New Collections.ObjectModel.Collection(Of ParentCategoriesRow)
+        If blnInternalRecurse = False Then _VisitedParentCategories = New Collections.ObjectModel.Collection(Of ParentCategoriesRow)
         Dim ParCatCats() As ParentCategoriesRow = _
             ParentCategoriesRow.CategoriesRowByParentCatCat_Cat.GetParentCategoriesRowsByParentCatCat_Cat
         ' The upper bound counts the links found: -1 means none, 0 means exactly one, and anything
@@ -359,10 +358,10 @@ Partial Public Class dsPP
                         End If
                         ' Seeing a row a second time means the chain loops back on itself. The
                         ' walk ends with True here instead of recursing forever.
-                        If p.Contains(ParCatCats(0)) Then
+                        If _VisitedParentCategories.Contains(ParCatCats(0)) Then
                             Return True
                         Else
-                            p.Add(ParCatCats(0))
+                            _VisitedParentCategories.Add(ParCatCats(0))
                             Return isOnlyOneParent(ParCatCats(0), RootParentCategoriesRow, True)
                         End If
                     Case Is > 0
