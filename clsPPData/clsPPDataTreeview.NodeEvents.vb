@@ -541,15 +541,15 @@ Partial Public Class clsPPDataTreeview
 
         Dim tv As clsPPDataTreeview = CType(sender, clsPPDataTreeview)
         Dim pt As Point
-        Dim m_iDragOverNode As TreeNode
+        Dim NodeAtPoint As TreeNode
         With tv
             pt = .PointToClient(New Point(e.X, e.Y))
         End With
-        m_iDragOverNode = tv.HitTest(pt).Node
+        NodeAtPoint = tv.HitTest(pt).Node
 
         ' A node dragged over itself gets no effect from this branch.
         If e.Data.GetDataPresent(DataFormats.FileDrop, True) OrElse _
-           (e.Data.GetDataPresent(GetType(TreeNode)) AndAlso e.Data.GetData(GetType(TreeNode)) IsNot m_iDragOverNode) Then
+           (e.Data.GetDataPresent(GetType(TreeNode)) AndAlso e.Data.GetData(GetType(TreeNode)) IsNot NodeAtPoint) Then
             'Datei oder oder Node und nicht auf eine spezielle Gruppe
             e.Effect = DragDropEffects.Copy Or DragDropEffects.Move Or DragDropEffects.Link
         ElseIf e.Data.GetDataPresent(GetType(clsFTPWebDav.FTPProps)) Then
@@ -557,14 +557,14 @@ Partial Public Class clsPPDataTreeview
         End If
 
         ' Highlight and auto-scroll are only updated when the pointer moves onto a different node.
-        If m_iDragOverNode IsNot mDragOverNode Then
+        If NodeAtPoint IsNot mDragOverNode Then
             If _HighlightedNode IsNot Nothing Then
                 _HighlightedNode.BackColor = Color.White
             End If
 
-            If Not m_iDragOverNode Is Nothing Then
-                m_iDragOverNode.BackColor = Color.Red
-                _HighlightedNode = m_iDragOverNode
+            If Not NodeAtPoint Is Nothing Then
+                NodeAtPoint.BackColor = Color.Red
+                _HighlightedNode = NodeAtPoint
             End If
 
             'Check the coordinates
@@ -579,17 +579,17 @@ Partial Public Class clsPPDataTreeview
             End If
 
             gStatus = "clsPPDataTreeview.clsTVDragOver GetNodeAt"
-            m_iDragOverNode = tv.GetNodeAt(pt)
+            NodeAtPoint = tv.GetNodeAt(pt)
 
-            mDragOverNode = m_iDragOverNode
-            If Not m_iDragOverNode Is Nothing Then
+            mDragOverNode = NodeAtPoint
+            If Not NodeAtPoint Is Nothing Then
                 ' The hover timer starts only for a node whose children are collapsed and that is
                 ' not already the hover node, so a branch opens after a pause over it.
-                If Not m_iDragOverNode.FirstNode Is Nothing AndAlso _
-                    Not m_iDragOverNode.FirstNode.IsVisible _
-                    And Not mHoverNode Is m_iDragOverNode Then
+                If Not NodeAtPoint.FirstNode Is Nothing AndAlso _
+                    Not NodeAtPoint.FirstNode.IsVisible _
+                    And Not mHoverNode Is NodeAtPoint Then
                     mHovercount = 0
-                    mHoverNode = m_iDragOverNode
+                    mHoverNode = NodeAtPoint
                     TimerTVHover.Enabled = True
                 End If
             End If
