@@ -1298,17 +1298,17 @@ Public Class clsPictureDataListview
             X_Pos1 = (item1.Bounds.Left + item1.Bounds.Width + item2.Bounds.Left) / 2
             Y_Pos1 = item1.Bounds.Top
             X_Pos2 = X_Pos1
-            Y_Pos2 = CInt(item1.Bounds.Top + item1.Bounds.Height)
+            Y_Pos2 = item1.Bounds.Top + item1.Bounds.Height
             pevent.Graphics.DrawLine(pen1, X_Pos1, Y_Pos1, X_Pos2, Y_Pos2)
             _Position = CType(item2, DataLVItem).CatOPicsRow.Position
         ElseIf Not item1 Is Nothing Then
             ' With only a left neighbour, the line runs 5 pixels inside its right edge. _Position
             ' is then taken from the next item by index, or from item1 itself when it is the last
             ' item.
-            X_Pos1 = CInt(item1.Bounds.Left + item1.Bounds.Width - 5)
+            X_Pos1 = item1.Bounds.Left + item1.Bounds.Width - 5
             Y_Pos1 = item1.Bounds.Top
             X_Pos2 = X_Pos1
-            Y_Pos2 = CInt(item1.Bounds.Top + item1.Bounds.Height)
+            Y_Pos2 = item1.Bounds.Top + item1.Bounds.Height
             pevent.Graphics.DrawLine(pen1, X_Pos1, Y_Pos1, X_Pos2, Y_Pos2)
             If item1.Index < Items.Count - 1 Then
                 _Position = CType(Items.Item(item1.Index + 1), DataLVItem).CatOPicsRow.Position
@@ -1317,10 +1317,10 @@ Public Class clsPictureDataListview
             End If
         ElseIf Not item2 Is Nothing Then
             ' With only a right neighbour, the line runs 10 pixels inside its left edge.
-            X_Pos1 = CInt(item2.Bounds.Left + 10)
+            X_Pos1 = item2.Bounds.Left + 10
             Y_Pos1 = item2.Bounds.Top
             X_Pos2 = X_Pos1
-            Y_Pos2 = CInt(item2.Bounds.Top + item2.Bounds.Height)
+            Y_Pos2 = item2.Bounds.Top + item2.Bounds.Height
             pevent.Graphics.DrawLine(pen1, X_Pos1, Y_Pos1, X_Pos2, Y_Pos2)
             _Position = CType(item2, DataLVItem).CatOPicsRow.Position
         Else
@@ -2138,7 +2138,7 @@ Public Class clsPictureDataListview
             Dim dLVItem As DataLVItem = CType(Add(text), DataLVItem)
             dLVItem.PictureRow = PictureRow
             dLVItem.CatOPicsRow = CategoryOfPicturesRow
-            Return CType(dLVItem, DataLVItem)
+            Return dLVItem
         End Function
         Public Function AddDataItem(ByVal PictureRow As dsPP.PicturesRow, ByVal CategoryOfPicturesRow As dsPP.CategoriesOfPicturesRow) As DataLVItem
             Dim dLVItem As DataLVItem = CType(Add(PictureRow.Name), DataLVItem)
