@@ -430,7 +430,7 @@ End Sub
 
         ClsGlobal.gStatus = MethodName & " Finished"
 
-        Return CType(Me.Pictures.FindByID(PictureID), dsPP.PicturesRow)
+        Return Me.Pictures.FindByID(PictureID)
 
     End Function
 
