@@ -67,8 +67,8 @@ Public Class clsInsertOrUpdateItem
         End If
         Dim NewPic As Boolean
         Dim NewThumb As Boolean
-        Dim BlockWasDeclared As Boolean = False
-        Dim ConWasOpen As Boolean = False
+        Dim TransCreatedHere As Boolean = False
+        Dim ConOpenedHere As Boolean = False
         Dim Length As Long
         Dim thePic As dsPP.PicturesRow
 
@@ -78,23 +78,23 @@ Public Class clsInsertOrUpdateItem
         ' Otherwise the local file must exist.
         If ftpProps IsNot Nothing AndAlso ftpProps.extFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.File OrElse File.Exists(F) Then
             If Name = "" Then Name = IO.Path.GetFileName(F)
-            ' ConWasOpen is True only when this call opened the connection, so only then is it
+            ' ConOpenedHere is True only when this call opened the connection, so only then is it
             ' closed again at the end.
             If DBPP.ConPP.State = ConnectionState.Closed Then
                 DBPP.ConPP.Open()
-                ConWasOpen = True
+                ConOpenedHere = True
             End If
 
 
             Dim scalImg As System.Drawing.Image = Nothing
             Try
                 Dim result As dsPP.PicturesRow
-                ' A transaction is created only when the caller passed none. BlockWasDeclared then
+                ' A transaction is created only when the caller passed none. TransCreatedHere then
                 ' makes this call the owner of commit, rollback and dispose. A caller's
                 ' transaction is left for the caller to finish.
                 If Dtrans Is Nothing Then
                     Dtrans = DBPP.ConPP.BeginTransaction()
-                    BlockWasDeclared = True
+                    TransCreatedHere = True
                 End If
                 ' This is a substring search of the lowercased extension in the list, not an exact
                 ' match. Other files go to the raw branch or produce no row.
@@ -380,22 +380,22 @@ Public Class clsInsertOrUpdateItem
                 ' The list view item is inserted before the commit, so it refers to rows of the
                 ' still-open transaction.
                 If Not _lvData Is Nothing Then InsertDataLVItemCallBack(RootDaten, result)
-                If BlockWasDeclared Then Dtrans.Commit()
+                If TransCreatedHere Then Dtrans.Commit()
 
                 thePic = result
             Catch ex As Exception
                 ' Only a transaction owned by this call is rolled back. The error is rethrown
                 ' wrapped, with the original as InnerException.
-                If BlockWasDeclared Then Dtrans.Rollback()
+                If TransCreatedHere Then Dtrans.Rollback()
                 Throw New ApplicationException("Error in clsInsertOrUpdateItem.InsertOrUpdateItem", ex)
             Finally
                 ' Dtrans is ByRef, so the caller's variable becomes Nothing after an owned
                 ' transaction is disposed.
-                If BlockWasDeclared Then
+                If TransCreatedHere Then
                     Dtrans.Dispose()
                     Dtrans = Nothing
                 End If
-                If ConWasOpen Then DBPP.ConPP.Close()
+                If ConOpenedHere Then DBPP.ConPP.Close()
                 If scalImg IsNot Nothing Then scalImg.Dispose()
             End Try
         Else
