@@ -137,12 +137,12 @@ Partial Public Class frmMain
         End If
     End Sub
     Private Sub SubRedo2(ByRef clsRedo As clsUndo, ByVal parent As clsUndo)
-        Dim Stat As String
+        Dim tmpBackPath As String
         Dim deleted As Boolean
         gStatus = "frmMain.SubRedo2 Start"
         ' The multi-thread flags are turned off for the whole redo. The Finally block puts the
         ' saved value back, even after an error handled below.
-        Dim MT As Boolean = Listview.MultiThread
+        Dim prevMultiThread As Boolean = Listview.MultiThread
         Try
             Dim Pic As Image
             Listview.MultiThread = False
@@ -162,9 +162,9 @@ Partial Public Class frmMain
             If clsRedo.ImgCreated = False Then
                 'sollte niemals auftreten!
                 gStatus = "frmMain.SubRedo2 ImgCreated = false"
-                ' Stat is the backup path. The current file or folder is renamed to it, so the
+                ' tmpBackPath is the backup path. The current file or folder is renamed to it, so the
                 ' redo can be undone again.
-                Stat = GetBackPath(clsRedo.OrigPath)
+                tmpBackPath = GetBackPath(clsRedo.OrigPath)
                 If File.Exists(clsRedo.OrigPath) AndAlso Not clsRedo.ActionType = clsUndo.EnumActionType.Rename AndAlso Not clsRedo.ActionType = clsUndo.EnumActionType.Move Then
                     gStatus = "frmMain.SubRedo2 File.exists Origpath"
                     CheckIfLVItemExists(clsRedo)
@@ -187,12 +187,12 @@ Partial Public Class frmMain
                     ' directly instead. The event args give the new name before the old one.
                     DisableWatchers(Path.GetDirectoryName(clsRedo.OrigPath))
                     Try
-                        My.Computer.FileSystem.RenameFile(clsRedo.OrigPath, Path.GetFileName(Stat))
-                        FSWatcher_Renamed(Me, New RenamedEventArgs(IO.WatcherChangeTypes.Renamed, Path.GetDirectoryName(clsRedo.OrigPath), Path.GetFileName(Stat), Path.GetFileName(clsRedo.OrigPath)))
+                        My.Computer.FileSystem.RenameFile(clsRedo.OrigPath, Path.GetFileName(tmpBackPath))
+                        FSWatcher_Renamed(Me, New RenamedEventArgs(IO.WatcherChangeTypes.Renamed, Path.GetDirectoryName(clsRedo.OrigPath), Path.GetFileName(tmpBackPath), Path.GetFileName(clsRedo.OrigPath)))
                     Finally
                         EnableWatchers(Path.GetDirectoryName(clsRedo.OrigPath))
                     End Try
-                    AddToUndo(clsRedo.OrigPath, Stat, clsRedo.Action, clsRedo.ActionType, clsRedo.SelLVItem, Listview.SelImagePath, parent, False, Pic, clsRedo.OldName)
+                    AddToUndo(clsRedo.OrigPath, tmpBackPath, clsRedo.Action, clsRedo.ActionType, clsRedo.SelLVItem, Listview.SelImagePath, parent, False, Pic, clsRedo.OldName)
                     If parent Is Nothing AndAlso _frmViewer IsNot Nothing AndAlso Not String.IsNullOrEmpty(clsRedo.SelPath) AndAlso clsRedo.BakPath = "" AndAlso File.Exists(clsRedo.SelPath) Then
                         _frmViewer.GetImage(clsRedo.SelPath, Nothing)
                     End If
@@ -204,12 +204,12 @@ Partial Public Class frmMain
                     End If
 
                     DisableWatchers(clsRedo.OrigPath, True)
-                    My.Computer.FileSystem.RenameDirectory(clsRedo.OrigPath, Path.GetFileName(Stat))
+                    My.Computer.FileSystem.RenameDirectory(clsRedo.OrigPath, Path.GetFileName(tmpBackPath))
                     ' A folder rename waits until it is done, then moves the watchers from the
                     ' old path to the new one.
                     WaitForRenameReady()
-                    AddToUndo(clsRedo.OrigPath, Stat, clsRedo.Action, clsRedo.ActionType, Nothing, Nothing, parent, False, Nothing)
-                    UpdateWatchers(clsRedo.OrigPath, Stat)
+                    AddToUndo(clsRedo.OrigPath, tmpBackPath, clsRedo.Action, clsRedo.ActionType, Nothing, Nothing, parent, False, Nothing)
+                    UpdateWatchers(clsRedo.OrigPath, tmpBackPath)
                 ElseIf DirectoryExists(clsRedo.OrigPath) AndAlso clsRedo.ActionType = clsUndo.EnumActionType.Move Then
                     'kann bei RedoFunction nicht mehr rückgäng gemacht werden sondern nur remove from list
                     My.Computer.FileSystem.MoveDirectory(clsRedo.OrigPath, clsRedo.OldName)
@@ -320,8 +320,8 @@ Partial Public Class frmMain
         Catch ex As Exception
             HandleError(ex, "frmMain.SubRedo2")
         Finally
-            Listview.MultiThread = MT
-            blnMultiThread = MT
+            Listview.MultiThread = prevMultiThread
+            blnMultiThread = prevMultiThread
         End Try
         gStatus = "frmMain.SubRedo2 Finished"
     End Sub

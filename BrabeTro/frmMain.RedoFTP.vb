@@ -52,10 +52,10 @@ Partial Public Class frmMain
                 If Not clsRedo.ImgCreated Then
                     gStatus = "frmMain.SubRedo2 ImgCreated = false"
                     Dim ftpPropsTo As clsFTPWebDav.FTPProps = clsFTPWebDav.GetFTPBackPath(clsRedo.ftpPropsOrig)
-                    Dim ext As clsFTPWebDav.ExtFileInfo = clsFTPWebDav.FileExistsExt(clsRedo.ftpPropsOrig, "")
+                    Dim origFileInfo As clsFTPWebDav.ExtFileInfo = clsFTPWebDav.FileExistsExt(clsRedo.ftpPropsOrig, "")
                     ' The original exists as a file and the action is neither a delete nor a list
                     ' move, so the change is reapplied by moving the file to its back path.
-                    If ext IsNot Nothing AndAlso ext.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.File AndAlso clsRedo.ActionType <> clsUndo.EnumActionType.Rename AndAlso clsRedo.ActionType <> clsUndo.EnumActionType.Move Then
+                    If origFileInfo IsNot Nothing AndAlso origFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.File AndAlso clsRedo.ActionType <> clsUndo.EnumActionType.Rename AndAlso clsRedo.ActionType <> clsUndo.EnumActionType.Move Then
                         gStatus = "frmMain.SubRedo2 File.exists Origpath"
                         CheckIfLVItemExists(clsRedo)
                         ' The image is captured before the rename, so the undo entry keeps it even
@@ -95,14 +95,14 @@ Partial Public Class frmMain
 
                         ' A non-file entry is treated as a directory. Its tree node is removed,
                         ' and its list item too when subfolders are shown in the list.
-                        If ext IsNot Nothing AndAlso clsRedo.ActionType <> clsUndo.EnumActionType.Rename AndAlso clsRedo.ActionType <> clsUndo.EnumActionType.Move Then
+                        If origFileInfo IsNot Nothing AndAlso clsRedo.ActionType <> clsUndo.EnumActionType.Rename AndAlso clsRedo.ActionType <> clsUndo.EnumActionType.Move Then
                             gStatus = "frmMain.SubRedo2 directory.exists Origpath"
                             clsFTPWebDav.RenameFile(clsRedo.ftpPropsOrig, ftpPropsTo)
                             clsTV.RemoveNodeByKey(clsRedo.ftpPropsOrig.Credentials.UserName & "@" & clsRedo.ftpPropsOrig.FullUri.ToString, False)
                             If Listview.ShowSubFolders Then Listview.RemoveByKey(clsRedo.ftpPropsOrig.Credentials.UserName & "@" & clsRedo.ftpPropsOrig.FullUri.ToString)
 
                             AddToUndo(clsRedo.ftpPropsOrig, ftpPropsTo, clsRedo.Action, clsRedo.ActionType, Nothing, Nothing, parent, False, Nothing, "")
-                        ElseIf ext IsNot Nothing AndAlso clsRedo.ActionType = clsUndo.EnumActionType.Move Then
+                        ElseIf origFileInfo IsNot Nothing AndAlso clsRedo.ActionType = clsUndo.EnumActionType.Move Then
 
                             ' Moves go through the WebDAV client only. For FTP this throws, which
                             ' ends in HandleError with nothing changed.
@@ -161,8 +161,8 @@ Partial Public Class frmMain
                         End If
                         If clsRedo.ftpPropsBak Is Nothing Then
                         Else
-                            Dim exists As clsFTPWebDav.ExtFileInfo = clsFTPWebDav.FileExistsExt(clsRedo.ftpPropsBak, "")
-                            If exists IsNot Nothing AndAlso exists.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.File Then
+                            Dim bakFileInfo As clsFTPWebDav.ExtFileInfo = clsFTPWebDav.FileExistsExt(clsRedo.ftpPropsBak, "")
+                            If bakFileInfo IsNot Nothing AndAlso bakFileInfo.FileType = clsFTPWebDav.ExtFileInfo.ExtFileType.File Then
                                 gStatus = "frmMain.SubRedo2 File.exists BakPath"
                                 ftpProps = clsRedo.ftpPropsBak
                                 ' Records an entry only if no earlier branch did, so the same step
@@ -201,7 +201,7 @@ Partial Public Class frmMain
                                     End If
                                 End If
 
-                            ElseIf Not exists Is Nothing Then
+                            ElseIf Not bakFileInfo Is Nothing Then
 
                                 gStatus = "frmMain.SubRedo2 Rename directory"
                                 AddToUndoIfNoOrig(blnNoOrig, clsRedo, parent)

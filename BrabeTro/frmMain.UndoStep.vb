@@ -26,18 +26,18 @@ Partial Public Class frmMain
         ClsGlobal.gStatus = "frmMain.SubUndo2 Start"
         ' The undo runs single-threaded. The previous setting is captured here and restored in
         ' Finally, even after an error.
-        Dim CloneMulti As Boolean = Listview.MultiThread
+        Dim prevMultiThread As Boolean = Listview.MultiThread
         Try
-            Dim isNewRowParent As Boolean = False
+            Dim isTopLevel As Boolean = False
             Listview.MultiThread = False
             ClsGlobal.blnMultiThread = False
             If Not clsUndo.Subitems Is Nothing AndAlso clsUndo.Subitems.Count > 0 Then
                 ' This must be read before Parent is replaced. A top-level group then refreshes
                 ' the viewer once, after all children are done, instead of once per child.
-                isNewRowParent = Parent Is Nothing
+                isTopLevel = Parent Is Nothing
                 Parent = ClsGlobal.AddToRedo(clsUndo.OrigPath, "", clsUndo.Action, clsUndo.ActionType, clsUndo.SelLVItem, clsUndo.SelPath, Parent, clsUndo.LastImage, "")
                 SubUndo(clsUndo.Subitems, Parent)
-                If isNewRowParent AndAlso _frmViewer IsNot Nothing AndAlso Not String.IsNullOrEmpty(clsUndo.SelPath) AndAlso File.Exists(clsUndo.SelPath) Then _frmViewer.GetImage(clsUndo.SelPath, Nothing, Nothing)
+                If isTopLevel AndAlso _frmViewer IsNot Nothing AndAlso Not String.IsNullOrEmpty(clsUndo.SelPath) AndAlso File.Exists(clsUndo.SelPath) Then _frmViewer.GetImage(clsUndo.SelPath, Nothing, Nothing)
             Else
                 Listview.SelImagePath = clsUndo.OrigPath
                 Dim tmpBackPath = ""
@@ -238,8 +238,8 @@ Partial Public Class frmMain
         Catch ex As Exception
             clsErrorHandling.HandleError(ex, "frmMain.SubUndo2")
         Finally
-            Listview.MultiThread = CloneMulti
-            ClsGlobal.blnMultiThread = CloneMulti
+            Listview.MultiThread = prevMultiThread
+            ClsGlobal.blnMultiThread = prevMultiThread
         End Try
         ' This is reached after errors too, because the Catch does not rethrow.
         ClsGlobal.gStatus = "frmMain.SubUndo2 Finished"
