@@ -62,8 +62,8 @@ Partial Public Class frmMain
         End If
 
 
-        Dim PrintWidth As Single
-        Dim PrintHeight As Single
+        Dim cellWidth As Single
+        Dim cellHeight As Single
 
         GetNumPages(False)
         Dim columns As Integer = _Columns
@@ -72,20 +72,20 @@ Partial Public Class frmMain
         If _picsPerPage > 0 Then
             ' PrintableArea is in hundredths of an inch and CInt rounds each cell side, e.g. 800 /
             ' 3 columns = 266.67 -> 267.
-            PrintWidth = CInt(PageSetupDialog1.PageSettings.PrintableArea.Width / columns)
-            PrintHeight = CInt(PageSetupDialog1.PageSettings.PrintableArea.Height / rows)
+            cellWidth = CInt(PageSetupDialog1.PageSettings.PrintableArea.Width / columns)
+            cellHeight = CInt(PageSetupDialog1.PageSettings.PrintableArea.Height / rows)
 
         Else
-            PrintHeight = _PrintHeight
-            PrintWidth = _PrintWidth
+            cellHeight = _PrintHeight
+            cellWidth = _PrintWidth
         End If
 
         ' Long side over short side, so the ratio is always at least 1 and is the same for
         ' portrait and landscape cells, e.g. 267 x 350 -> 1.31.
-        If PrintWidth > PrintHeight Then
-            Return PrintWidth / PrintHeight
+        If cellWidth > cellHeight Then
+            Return cellWidth / cellHeight
         Else
-            Return PrintHeight / PrintWidth
+            Return cellHeight / cellWidth
         End If
     End Function
 

@@ -43,7 +43,7 @@ Partial Public Class frmMain
         Dim blnOrgNeedsDispose As Boolean = _blnImageLoaded
         Dim blnprint As Boolean
         Dim blnLoadImage As Boolean
-        Dim PicPerPage As Integer = _Columns
+        Dim intColumns As Integer = _Columns
         Dim c As Integer
         Dim Index As Integer
         Dim curLVItem As ListViewItem
@@ -55,7 +55,7 @@ Partial Public Class frmMain
         Dim width As Single
         Dim height As Single
         Dim DestRect As RectangleF
-        Dim PrintRow As Integer = Me._Rows
+        Dim intRows As Integer = Me._Rows
         Dim SrcHeight As Integer
         Dim SrcRect As RectangleF
         Dim SrcUnit As GraphicsUnit
@@ -63,11 +63,11 @@ Partial Public Class frmMain
         Dim SrcX As Integer
         Dim SrcY As Integer
         Static RotRatio As Double
-        Dim ColumnWidth As Single
-        Dim Thumbheight As Single
+        Dim cellLeft As Single
+        Dim cellTop As Single
 
-        Dim gPageWidth As Single
-        Dim gPageHeight As Single
+        Dim cellWidth As Single
+        Dim cellHeight As Single
 
         ' The layout assumes portrait pages, and QueryPageSettings forces portrait for this
         ' document.
@@ -82,8 +82,8 @@ Partial Public Class frmMain
             blnprint = True
 
             For p As Integer = 1 To PrintPage - 1
-                For w As Integer = 0 To PicPerPage - 1
-                    For h As Integer = 0 To PrintRow - 1
+                For w As Integer = 0 To intColumns - 1
+                    For h As Integer = 0 To intRows - 1
                         With gStatusProgressbar
                             ' Progress counts every cell, including the skipped ones.
                             .Value += 1
@@ -116,9 +116,9 @@ Partial Public Class frmMain
         curLVItem = Nothing
 
         ' Cells are filled column by column: w picks the column and h the row. Each cell is
-        ' gPageWidth by gPageHeight, placed from the graphics origin.
-        For w As Integer = 0 To PicPerPage - 1
-            For h As Integer = 0 To PrintRow - 1
+        ' cellWidth by cellHeight, placed from the graphics origin.
+        For w As Integer = 0 To intColumns - 1
+            For h As Integer = 0 To intRows - 1
                 Try
                     With gStatusProgressbar
                         .Value += 1
@@ -200,13 +200,13 @@ Partial Public Class frmMain
                             If _lPrintImg Is Nothing = False Then
                                 ' In metric regions the configured size is multiplied by 10;
                                 ' otherwise it is used as entered.
-                                gPageWidth = If(Globalization.RegionInfo.CurrentRegion.IsMetric, _PrintWidth * 10, _PrintWidth)
-                                gPageHeight = If(Globalization.RegionInfo.CurrentRegion.IsMetric, _PrintHeight * 10, _PrintHeight)
+                                cellWidth = If(Globalization.RegionInfo.CurrentRegion.IsMetric, _PrintWidth * 10, _PrintWidth)
+                                cellHeight = If(Globalization.RegionInfo.CurrentRegion.IsMetric, _PrintHeight * 10, _PrintHeight)
                                 ' Rotate 90 degrees when picture and cell differ in orientation,
                                 ' so the long side of the picture follows the long side of the
                                 ' cell.
-                                If _lPrintImg.Width > _lPrintImg.Height AndAlso gPageHeight > gPageWidth OrElse _
-                                    _lPrintImg.Height > _lPrintImg.Width AndAlso gPageWidth > gPageHeight Then
+                                If _lPrintImg.Width > _lPrintImg.Height AndAlso cellHeight > cellWidth OrElse _
+                                    _lPrintImg.Height > _lPrintImg.Width AndAlso cellWidth > cellHeight Then
                                     _lPrintImg.RotateFlip(RotateFlipType.Rotate90FlipNone)
                                 End If
                                 Ratio = _lPrintImg.Width / _lPrintImg.Height
@@ -216,25 +216,25 @@ Partial Public Class frmMain
                         End If
 
                         If _lPrintImg Is Nothing = False Then
-                            gPageWidth = If(Globalization.RegionInfo.CurrentRegion.IsMetric, _PrintWidth * 10, _PrintWidth)
-                            gPageHeight = If(Globalization.RegionInfo.CurrentRegion.IsMetric, _PrintHeight * 10, _PrintHeight)
-                            ColumnWidth = w * gPageWidth
-                            Thumbheight = h * gPageHeight
-                            width = gPageWidth
+                            cellWidth = If(Globalization.RegionInfo.CurrentRegion.IsMetric, _PrintWidth * 10, _PrintWidth)
+                            cellHeight = If(Globalization.RegionInfo.CurrentRegion.IsMetric, _PrintHeight * 10, _PrintHeight)
+                            cellLeft = w * cellWidth
+                            cellTop = h * cellHeight
+                            width = cellWidth
                             If _blnFitToPage = False Then
                                 ' Scale to the cell width, then shrink to the cell height if too
                                 ' tall. Example: a cell of 100 x 120 with Ratio 0.75 gives height
                                 ' 133, which is clamped to 120, and width becomes 90.
                                 height = CInt(width / Ratio)
-                                If height > gPageHeight Then
-                                    height = gPageHeight
+                                If height > cellHeight Then
+                                    height = cellHeight
                                     width = CInt(height * Ratio)
                                 End If
                             Else
-                                height = gPageHeight
+                                height = cellHeight
                             End If
                             If _blnFitToPage = False Then
-                                DestRect = New RectangleF(ColumnWidth, Thumbheight, width, height)
+                                DestRect = New RectangleF(cellLeft, cellTop, width, height)
 RetryPrint:
                                 Try
                                     gStatus = "frmMain.PrintPageSqareNumbersPrint Image " & If(Not curLVItem Is Nothing, curLVItem.Name, "")
@@ -255,7 +255,7 @@ RetryPrint:
 
                                 End Try
                             Else
-                                DestRect = New RectangleF(ColumnWidth, Thumbheight, width, height)
+                                DestRect = New RectangleF(cellLeft, cellTop, width, height)
                                 ' Fit to page fills the whole cell, so Ratio becomes the cell's
                                 ' ratio and the source is cropped around its centre to match.
                                 ' Example: a 150 x 100 cell (1.5) and a 4000 x 3000 image (1.333)

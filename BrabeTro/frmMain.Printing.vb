@@ -144,7 +144,7 @@ Partial Public Class frmMain
 
     Private Sub PrintPageLandScape(ByVal e As System.Drawing.Printing.PrintPageEventArgs, ByVal PrintPage As Integer)
         Dim blnReprint As Boolean
-        Dim blnLandScape As Boolean = _blnImageLoaded
+        Dim blnImageLoaded As Boolean = _blnImageLoaded
         Dim blnLastPage As Boolean
 
         If e.PageSettings.Landscape Then
@@ -232,7 +232,7 @@ Partial Public Class frmMain
 
                         If blnAgain Then
                             'Image holen
-                            If blnLandScape Then
+                            If blnImageLoaded Then
                                 If _lPrintImg IsNot Nothing Then
                                     _lPrintImg.Dispose()
                                     _lPrintImg = Nothing
@@ -262,26 +262,26 @@ Partial Public Class frmMain
 
                             If t.Img IsNot Nothing Then
                                 _lPrintImg = t.Img
-                                blnLandScape = False
-                                ' A portrait image is copied into a new bitmap, and blnLandScape marks
+                                blnImageLoaded = False
+                                ' A portrait image is copied into a new bitmap, and blnImageLoaded marks
                                 ' the copy for disposal.
                                 If _lPrintImg.Width < _lPrintImg.Height Then
                                     _lPrintImg = New Bitmap(_lPrintImg)
-                                    blnLandScape = True
+                                    blnImageLoaded = True
                                 End If
                             ElseIf _frmViewer.PicPath = t.Path Then
                                 _lPrintImg = _frmViewer.UcpB.Image
-                                blnLandScape = False
+                                blnImageLoaded = False
                                 If _lPrintImg.Width < _lPrintImg.Height Then
                                     _lPrintImg = New Bitmap(_lPrintImg)
-                                    blnLandScape = True
+                                    blnImageLoaded = True
                                 End If
                             ElseIf TypeOf currentItemB Is FTPLVItem Then
                                 _lPrintImg = DownloadImage(CType(currentItemB, FTPLVItem).FTPProps, 0)
-                                blnLandScape = True
+                                blnImageLoaded = True
                             ElseIf File.Exists(t.Path) AndAlso (".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm.".IndexOf(IO.Path.GetExtension(t.Path) & ".", StringComparison.CurrentCultureIgnoreCase) <> -1) Then
                                 _lPrintImg = Image.FromFile(t.Path, UseEmbeddedColorProfile)
-                                blnLandScape = True
+                                blnImageLoaded = True
                             ElseIf currentItemB.ImageIndex > 0 Then
                                 _lPrintImg = currentItemB.ListView.LargeImageList.Images(currentItemB.ImageIndex)
                             End If
@@ -306,25 +306,25 @@ Partial Public Class frmMain
                                 ' the origin was moved to the margin corner. A 600 x 900 margin
                                 ' with 2 columns and 4 rows gives 300 x 225 cells; cell j=1, k=2
                                 ' starts at 300, 450.
-                                Dim zx = e.MarginBounds.Width \ Columns
-                                Dim zy = e.MarginBounds.Height \ Rows
-                                imgLF = j * zx
-                                imgTP = k * zy
-                                imgWD = zx
+                                Dim cellWidth = e.MarginBounds.Width \ Columns
+                                Dim cellHeight = e.MarginBounds.Height \ Rows
+                                imgLF = j * cellWidth
+                                imgTP = k * cellHeight
+                                imgWD = cellWidth
                                 If Not _blnFitToPage Then
                                     ' Without fit, the picture takes the cell width and keeps its
                                     ' ratio, and shrinks to the cell height when too tall. In a
                                     ' 300 x 225 cell with ratio 1.0, height 300 exceeds 225, so
                                     ' the picture becomes 225 x 225.
                                     imgHT = imgWD / ImgWDHT
-                                    If imgHT > zy Then
-                                        imgHT = zy
+                                    If imgHT > cellHeight Then
+                                        imgHT = cellHeight
                                         imgWD = imgHT * ImgWDHT
                                     End If
                                 Else
                                     ' With fit, the picture fills the whole cell and the source is
                                     ' cropped below instead.
-                                    imgHT = zy
+                                    imgHT = cellHeight
                                 End If
                             End If
 
@@ -406,11 +406,11 @@ Partial Public Class frmMain
                 Exit For
             End If
         Next
-        ' blnLandScape is true when the last image was made here as a copy or loaded from file.
+        ' blnImageLoaded is true when the last image was made here as a copy or loaded from file.
         ' EndPrint disposes the leftover image only in that case, so images borrowed from the list
         ' tag or the viewer stay usable.
-        _blnImageLoaded = blnLandScape
-        If blnLandScape Then
+        _blnImageLoaded = blnImageLoaded
+        If blnImageLoaded Then
             'nur beim letzen Inage löschen
             If _lPrintImg IsNot Nothing AndAlso _iPrint <= 0 Then
                 _lPrintImg.Dispose()
@@ -425,7 +425,7 @@ Partial Public Class frmMain
 
     Private Sub PrintPageSqareNumbers(ByVal e As System.Drawing.Printing.PrintPageEventArgs, ByVal PrintPage As Integer)
         Dim blnReprint As Boolean
-        Dim blnLandScape As Boolean = _blnImageLoaded
+        Dim blnImageLoaded As Boolean = _blnImageLoaded
         Dim blnLastPage As Boolean
 
         Dim imgHT As Integer
@@ -506,7 +506,7 @@ Partial Public Class frmMain
 
                         If blnAgain Then
                             'Image holen
-                            If blnLandScape Then
+                            If blnImageLoaded Then
                                 If _lPrintImg IsNot Nothing Then
                                     _lPrintImg.Dispose()
                                     _lPrintImg = Nothing
@@ -534,29 +534,29 @@ Partial Public Class frmMain
 
                             If t.Img IsNot Nothing Then
                                 _lPrintImg = t.Img
-                                blnLandScape = False
+                                blnImageLoaded = False
                                 ' RotateFlip below changes a wide image in place, so it is copied
                                 ' first. The list tag and the viewer keep their image unrotated,
-                                ' and blnLandScape marks the copy for disposal.
+                                ' and blnImageLoaded marks the copy for disposal.
                                 If _lPrintImg.Width > _lPrintImg.Height Then
                                     _lPrintImg = New Bitmap(_lPrintImg)
-                                    blnLandScape = True
+                                    blnImageLoaded = True
                                 End If
                             ElseIf ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm.".IndexOf(IO.Path.GetExtension(t.Path).ToLower & ".") <> -1 Then 'nur .jpg.jpe.tif....
                                 ' The viewer's image is reused only while it has a stream.
                                 If _frmViewer.PicPath = t.Path AndAlso _frmViewer.UcpB.Stream IsNot Nothing Then
                                     _lPrintImg = _frmViewer.UcpB.Image
-                                    blnLandScape = False
+                                    blnImageLoaded = False
                                     If _lPrintImg.Width > _lPrintImg.Height Then
                                         _lPrintImg = New Bitmap(_lPrintImg)
-                                        blnLandScape = True
+                                        blnImageLoaded = True
                                     End If
                                 ElseIf TypeOf currentItemB Is FTPLVItem Then
                                     _lPrintImg = DownloadImage(CType(currentItemB, FTPLVItem).FTPProps, 0)
-                                    blnLandScape = True
+                                    blnImageLoaded = True
                                 ElseIf File.Exists(t.Path) Then
                                     _lPrintImg = Image.FromFile(t.Path, UseEmbeddedColorProfile)
-                                    blnLandScape = True
+                                    blnImageLoaded = True
                                 ElseIf currentItemB.ImageIndex > 0 Then
                                     _lPrintImg = currentItemB.ListView.LargeImageList.Images(currentItemB.ImageIndex)
                                 End If
@@ -579,19 +579,19 @@ Partial Public Class frmMain
 
                         If _lPrintImg IsNot Nothing Then
                             If _picsPerPage > 1 Then
-                                Dim zx = e.MarginBounds.Width \ Columns
-                                Dim zy = e.MarginBounds.Height \ Columns
-                                imgLF = j * zx
-                                imgTP = k * zy
-                                imgWD = zx
+                                Dim cellWidth = e.MarginBounds.Width \ Columns
+                                Dim cellHeight = e.MarginBounds.Height \ Columns
+                                imgLF = j * cellWidth
+                                imgTP = k * cellHeight
+                                imgWD = cellWidth
                                 If Not _blnFitToPage Then
                                     imgHT = imgWD / ImgWDHT
-                                    If imgHT > zy Then
-                                        imgHT = zy
+                                    If imgHT > cellHeight Then
+                                        imgHT = cellHeight
                                         imgWD = imgHT * ImgWDHT
                                     End If
                                 Else
-                                    imgHT = zy
+                                    imgHT = cellHeight
                                 End If
                             Else
                                 ' A single picture takes the margin width and is centred along the
@@ -685,8 +685,8 @@ Partial Public Class frmMain
                 Exit For
             End If
         Next
-        _blnImageLoaded = blnLandScape
-        If blnLandScape Then
+        _blnImageLoaded = blnImageLoaded
+        If blnImageLoaded Then
             'nur beim letzen Inage löschen
             If _lPrintImg IsNot Nothing AndAlso _iPrint <= 0 Then
                 _lPrintImg.Dispose()
