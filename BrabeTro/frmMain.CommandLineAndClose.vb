@@ -105,7 +105,7 @@ Partial Public Class frmMain
 #End Region
 
     Private Sub InitFinal()
-        Dim dblStart As Long = Now.Ticks
+        Dim lngStart As Long = Now.Ticks
         Dim sp As TimeSpan
         Dim blnUpdating As Boolean
 
@@ -128,19 +128,19 @@ Partial Public Class frmMain
                 blnUpdating = True
 
 
-                sp = New TimeSpan(Now.Ticks - dblStart)
-                dblStart = Now.Ticks
+                sp = New TimeSpan(Now.Ticks - lngStart)
+                lngStart = Now.Ticks
 
                 'Initialize Treeview and load the INI-file
                 InitData(Nothing)
 
-                sp = New TimeSpan(Now.Ticks - dblStart)
-                dblStart = Now.Ticks
+                sp = New TimeSpan(Now.Ticks - lngStart)
+                lngStart = Now.Ticks
 
                 EvaluateCommandLine(My.Application.CommandLineArgs)
 
-                sp = New TimeSpan(Now.Ticks - dblStart)
-                dblStart = Now.Ticks
+                sp = New TimeSpan(Now.Ticks - lngStart)
+                lngStart = Now.Ticks
 
                 _Initialized = True
 
@@ -158,7 +158,7 @@ Partial Public Class frmMain
                 InitFav()
                 InitFav(Nothing)
 
-                sp = New TimeSpan(Now.Ticks - dblStart)
+                sp = New TimeSpan(Now.Ticks - lngStart)
 
             Catch ex As Exception
                 If blnUpdating Then Listview.EndUpdate()
@@ -174,7 +174,7 @@ Partial Public Class frmMain
     Friend Sub EvaluateCommandLine(ByRef CommandLineArgs As System.Collections.ObjectModel.ReadOnlyCollection(Of String))
         ' An argument that starts with a dash is an option. Options not recognised below are ignored.
         Static r As New Regex("^-\w+")
-        Dim dblStart As Long = Now.Ticks
+        Dim lngStart As Long = Now.Ticks
         Dim sp As TimeSpan
         Dim blnLoadData As Boolean
         Dim blnImportWebCam As Boolean
@@ -246,8 +246,8 @@ Partial Public Class frmMain
                 End Try
             Next
 
-            sp = New TimeSpan(Now.Ticks - dblStart)
-            dblStart = Now.Ticks
+            sp = New TimeSpan(Now.Ticks - lngStart)
+            lngStart = Now.Ticks
 
             Listview.LoadSystemHiddenTemporary = True
             gStatus = "frmMain.Evaluate CommandLine Load Tree"
@@ -298,8 +298,8 @@ Partial Public Class frmMain
             End Try
             DoEvents(0)
 
-            sp = New TimeSpan(Now.Ticks - dblStart)
-            dblStart = Now.Ticks
+            sp = New TimeSpan(Now.Ticks - lngStart)
+            lngStart = Now.Ticks
 
             gStatus = "frmMain.Evaluate CommandLine Load Listview"
 
@@ -344,8 +344,8 @@ Partial Public Class frmMain
 
             Listview.LoadSystemHiddenTemporary = False
 
-            sp = New TimeSpan(Now.Ticks - dblStart)
-            dblStart = Now.Ticks
+            sp = New TimeSpan(Now.Ticks - lngStart)
+            lngStart = Now.Ticks
 
             ' With explicit files loaded, the flag stays set during the focus changes below and is
             ' cleared at the end.

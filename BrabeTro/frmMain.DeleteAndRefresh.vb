@@ -252,7 +252,7 @@ Ende:               If Not _frmViewer Is Nothing Then
         Dim undoP As clsUndo
         Dim thumb As String
         Dim ex As Exception
-        Dim OldDir As String
+        Dim strBakName As String
         Dim item As ListViewItem
 
         BakPath = GetBackPath(path)
@@ -329,10 +329,10 @@ Ende:               If Not _frmViewer Is Nothing Then
                 ' Watchers on the folder are turned off before the rename and moved to the backup
                 ' path afterwards.
                 DisableWatchers(path, True)
-                OldDir = GetFileName(BakPath)
+                strBakName = GetFileName(BakPath)
                 gStatus = "frmMain DeleteDirOrFile Rename Directory"
                 gDelete = True
-                My.Computer.FileSystem.RenameDirectory(path, OldDir)
+                My.Computer.FileSystem.RenameDirectory(path, strBakName)
                 ' The undo entry is only made after the rename succeeded. An exception skips it.
                 AddToUndo(path, BakPath, GetLang("Delete", "Löschen", "general"), clsUndo.EnumActionType.delete, Nothing, Nothing, ParentUndo, False, Nothing, "")
                 UpdateWatchers(path, BakPath)
@@ -352,7 +352,7 @@ Ende:               If Not _frmViewer Is Nothing Then
         Dim tmp() As String
         Dim uri As System.Uri
         Dim P As String
-        Dim d1 As LVItemProps
+        Dim lvProps As LVItemProps
 
         If Not _tvIsSelected Then
             If Listview.VirtualMode Then
@@ -393,10 +393,10 @@ Ende:               If Not _frmViewer Is Nothing Then
 
                 ' With exactly one item, its loaded bitmap is placed on the clipboard as well.
                 If sFiles.Count = 1 AndAlso Not Listview.SelLVItem Is Nothing Then
-                    d1 = Listview.SelLVItem.Tag
-                    If Not d1.Img Is Nothing Then
+                    lvProps = Listview.SelLVItem.Tag
+                    If Not lvProps.Img Is Nothing Then
                         gStatus = "frmMain.CopyToolStripMenuItem_Click SetImage"
-                        Clipboard.SetImage(d1.Img)
+                        Clipboard.SetImage(lvProps.Img)
                     End If
                 End If
 

@@ -299,7 +299,7 @@ Partial Public Class frmMain
         End Try
     End Sub
     Private Sub AddFavorite(ByVal FavRow As dsPP.FavoritesRow, ByVal ParentMenu As System.Windows.Forms.ToolStripMenuItem)
-        Dim ParentID As String = ""
+        Dim strText As String = ""
 
         Dim mnu As System.Windows.Forms.ToolStripMenuItem
         Dim PicRow As dsPP.PicturesRow
@@ -317,11 +317,11 @@ Partial Public Class frmMain
         ' Picture ID -1 marks "no picture", so such favourites are labelled with the file name
         ' instead of a picture name.
         If Not PicRow Is Nothing AndAlso PicRow.ID <> -1 Then
-            ParentID = PicRow.Name
+            strText = PicRow.Name
         Else
-            ParentID = System.IO.Path.GetFileName(FavRow.File)
+            strText = System.IO.Path.GetFileName(FavRow.File)
         End If
-        mnu = CType(ParentMenu.DropDownItems.Add(ParentID), ToolStripMenuItem)
+        mnu = CType(ParentMenu.DropDownItems.Add(strText), ToolStripMenuItem)
         mnu.Tag = New FavoritesProps(FavRow.ID, FavRow)
         mnu.Name = "mnuFavItem" & FavRow.File
         mnu.ImageKey = "ClosedFolder"

@@ -29,11 +29,11 @@ Partial Public Class frmMain
             gStatus = "frmMain.frmMain_Load SetLogfile"
             Try
                 gLog = My.Application.Log
-                Dim blnFristTry As Boolean = True
+                Dim blnFirstTry As Boolean = True
                 Dim strPath As String = Path.Combine(My.Application.Info.DirectoryPath, "BrabeTro")
                 For i As Integer = 0 To 2
-                    If blnFristTry Then
-                        blnFristTry = False
+                    If blnFirstTry Then
+                        blnFirstTry = False
                         Try 'First try
                             If Not Directory.Exists(strPath) Then
                                 Directory.CreateDirectory(strPath)
@@ -48,7 +48,7 @@ Partial Public Class frmMain
                                 My.Computer.FileSystem.CreateDirectory(strPath)
                             End If
                             strPath = Path.Combine(strPath, "BrabeTro")
-                            blnFristTry = True
+                            blnFirstTry = True
 
                             If i = 2 Then 'On 2 trie throw exception
                                 Throw ex
@@ -133,10 +133,10 @@ Partial Public Class frmMain
                 End If
                 If Not File.Exists(LangSettingsPath) OrElse _
                     File.GetCreationTime(LangSettingsPath) < File.GetCreationTime(strOldFile) Then
-                    Dim strOldLangSettigsPath As String = LangSettingsPath
+                    Dim strNewLangSettingsPath As String = LangSettingsPath
                     LangSettingsPath = strOldFile
-                    LangSettings.Save(strOldLangSettigsPath)
-                    LangSettingsPath = strOldLangSettigsPath
+                    LangSettings.Save(strNewLangSettingsPath)
+                    LangSettingsPath = strNewLangSettingsPath
                 End If
 
             End If

@@ -203,15 +203,15 @@ Partial Public Class frmMain
         ' The output name never overwrites a file: the first free one of name.jpg, name0.jpg,
         ' name1.jpg and so on is used. For example, if IMG.jpg and IMG0.jpg exist, the output is
         ' IMG1.jpg.
-        Dim L As String = IO.Path.Combine(IO.Path.GetDirectoryName(F), System.IO.Path.GetFileNameWithoutExtension(F) & ".jpg")
+        Dim strJpgPath As String = IO.Path.Combine(IO.Path.GetDirectoryName(F), System.IO.Path.GetFileNameWithoutExtension(F) & ".jpg")
         Dim i As Integer
-        Do While System.IO.File.Exists(L)
-            L = IO.Path.Combine(IO.Path.GetDirectoryName(F), System.IO.Path.GetFileNameWithoutExtension(F) & i & ".jpg")
+        Do While System.IO.File.Exists(strJpgPath)
+            strJpgPath = IO.Path.Combine(IO.Path.GetDirectoryName(F), System.IO.Path.GetFileNameWithoutExtension(F) & i & ".jpg")
             i += 1
         Loop
         ' Both placeholders are replaced with quoted paths so that paths with spaces reach the
         ' converter as single arguments.
-        s = s.Replace("$Thumb", """" & L & """")
+        s = s.Replace("$Thumb", """" & strJpgPath & """")
         Dim p As Process
 
         Dim psi As New ProcessStartInfo(_RawProgram, s)

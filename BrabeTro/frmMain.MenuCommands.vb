@@ -339,7 +339,7 @@ Partial Public Class frmMain
 
     Private Sub mnuProperties_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuProperties.Click
         If Listview.SelLVItem Is Nothing = False Then
-            Dim p As Integer = 0, props As LVItemProps = CType(Listview.SelLVItem.Tag, LVItemProps)
+            Dim intOpenedHere As Integer = 0, props As LVItemProps = CType(Listview.SelLVItem.Tag, LVItemProps)
             If props.Img Is Nothing Then
                 Dim newimage As System.Drawing.Image = Nothing
                 Dim fstream As FileStream = Nothing
@@ -355,7 +355,7 @@ Partial Public Class frmMain
                             newimage = System.Drawing.Image.FromStream(fstream)
                             ' Marks the image as opened here, so Finally disposes only this one
                             ' and never the viewer's image.
-                            p = 1
+                            intOpenedHere = 1
 
                         Catch ex As Exception
                             fstream.Close()
@@ -392,7 +392,7 @@ Partial Public Class frmMain
                 Catch ex As Exception
                     MsgBox(ex.Message)
                 Finally
-                    If p = 1 Then
+                    If intOpenedHere = 1 Then
                         newimage.Dispose()
                         newimage = Nothing
                         ' SaveImgProperties closes the stream of a saved JPEG and sets it to Nothing.

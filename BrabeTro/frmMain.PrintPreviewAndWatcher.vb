@@ -547,10 +547,10 @@ NextPic:
         Try
             Dim watcher As FileSystemWatcher = CType(sender, FileSystemWatcher)
             gStatus = "frmMain.FSWatcher_Deleted Path: " & watcher.Path & " Fullpath: " & e.FullPath
-            Dim lvItem As System.Windows.Forms.TreeNode()
+            Dim foundNodes As System.Windows.Forms.TreeNode()
             ' Nodes are looked up before the list changes, and the tree is updated only when the
             ' deleted path was a tree node.
-            lvItem = clsTV.Nodes.Find(e.FullPath, True)
+            foundNodes = clsTV.Nodes.Find(e.FullPath, True)
             If gShutdown = False Then
                 gStatus = "frmMain.FSWatcher_Deleted Check Path"
                 If Listview.Category Is Nothing AndAlso Listview.FTPProps Is Nothing Then
@@ -562,7 +562,7 @@ NextPic:
                     ' Assigning Index to itself runs its setter again for the current position.
                     _frmViewer.Index = _frmViewer.Index
                 End If
-                If lvItem Is Nothing = False AndAlso lvItem.GetUpperBound(0) <> -1 Then
+                If foundNodes Is Nothing = False AndAlso foundNodes.GetUpperBound(0) <> -1 Then
                     gStatus = "frmMain.FSWatcher_Deleted UpdateTreeview"
                     clsTV.UpdateTreeview("", e.FullPath, False)
                 End If

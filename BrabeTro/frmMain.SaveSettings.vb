@@ -173,9 +173,9 @@ Partial Public Class frmMain
                 If File.Exists(strOldSettingsFile) Then
                     ' The old install's language is applied before asking, so the question appears
                     ' in that language.
-                    Dim str2 As String = ClsGlobal.GetSetting("PhotoPrinter", "Settings", "Language", "Deutsch", strapppath)
-                    If str2 <> ClsGlobal.Language Then
-                        ClsGlobal.Language(False) = str2
+                    Dim strLanguage As String = ClsGlobal.GetSetting("PhotoPrinter", "Settings", "Language", "Deutsch", strapppath)
+                    If strLanguage <> ClsGlobal.Language Then
+                        ClsGlobal.Language(False) = strLanguage
                     End If
                     If MessageBox.Show(
                         ClsGlobal.GetLang("ImportSettings", "Möchten Sie die Einstellungen aus der letzten Version importieren?", Me),
@@ -196,9 +196,9 @@ Partial Public Class frmMain
                     If Not String.IsNullOrEmpty(strapppath) Then
                         Dim strOldSettingsFile As String = Combine(strapppath, "PhotoPrinterSettings.XML")
                         If File.Exists(strOldSettingsFile) Then
-                            Dim str2 As String = ClsGlobal.GetSetting("PhotoPrinter", "Settings", "Language", "Deutsch", strapppath)
-                            If str2 <> ClsGlobal.Language Then
-                                ClsGlobal.Language(False) = str2
+                            Dim strLanguage As String = ClsGlobal.GetSetting("PhotoPrinter", "Settings", "Language", "Deutsch", strapppath)
+                            If strLanguage <> ClsGlobal.Language Then
+                                ClsGlobal.Language(False) = strLanguage
                             End If
                             If MessageBox.Show(
                                 ClsGlobal.GetLang("ImportSettings", "Möchten Sie die Einstellungen aus der letzten Version importieren?", Me),
