@@ -251,8 +251,7 @@ Partial Public Class frmMain
             Catch ex As System.Runtime.InteropServices.COMException
                 Select Case ex.ErrorCode
 
-                    ' The code reports this COM error code as "no device available".
-                    Case &H80210015
+                    Case WIAErrors.WIA_S_NO_DEVICE_AVAILABLE
                         MessageBox.Show(GetLang("NoDeviceAbailable", "Kein Gerät verfügbar!", Me), "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Case Else
                         Try
