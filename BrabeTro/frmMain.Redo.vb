@@ -48,7 +48,7 @@ Partial Public Class frmMain
             End If
             ' The item is passed on only when the list's item under that key is this same
             ' instance. Otherwise the viewer gets Nothing.
-            _frmViewer.GetImage(clsUndo.SelLVItem.Name, If(CType(Listview.Items(clsUndo.SelLVItem.Name), ListViewItem) Is clsUndo.SelLVItem, clsUndo.SelLVItem, Nothing))
+            _frmViewer.GetImage(clsUndo.SelLVItem.Name, If(Listview.Items(clsUndo.SelLVItem.Name) Is clsUndo.SelLVItem, clsUndo.SelLVItem, Nothing))
             ' An image index above 1 is cleared to -1 and the item redrawn, so the stale
             ' thumbnail is not shown.
             If clsUndo.SelLVItem.ImageIndex > 1 Then
