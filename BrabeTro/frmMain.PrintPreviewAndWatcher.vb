@@ -45,7 +45,6 @@ Partial Public Class frmMain
         Dim blnLoadImage As Boolean
         Dim intColumns As Integer = _Columns
         Dim c As Integer
-        Dim Index As Integer
         Dim curLVItem As ListViewItem
         ' tempitem, Ratio and RotRatio are Static so a picture whose copies continue on the next
         ' page keeps its item and aspect ratio between calls.
@@ -95,8 +94,7 @@ Partial Public Class frmMain
                             Else
                                 curLVItem = Listview.CheckedItems.Item(CurVal - 1)
                             End If
-                            Index = CType(curLVItem.Tag, LVItemProps).Number
-                            _iPrint = Index
+                            _iPrint = CType(curLVItem.Tag, LVItemProps).Number
                             If _iPrint = 0 Then
                                 _iPrint = 1
                             End If
