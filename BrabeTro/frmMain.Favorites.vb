@@ -408,12 +408,12 @@ Partial Public Class frmMain
     End Sub
     Private Sub mnuAddFav_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuAddFav.Click
         Dim im As ToolStripMenuItem = DirectCast(sender, ToolStripMenuItem)
-        Dim FldrRow As FavFolderProps = DirectCast(im.Tag, FavFolderProps)
+        Dim FldrProps As FavFolderProps = DirectCast(im.Tag, FavFolderProps)
         Dim FavRow As dsPP.FavoritesRow = Nothing
-        If FldrRow.FavFolderRow.RowState = DataRowState.Detached Then
-            FldrRow.FavFolderRow = clsTVData.DBPP.FavFolder.FindByID(FldrRow.FavFolderID)
+        If FldrProps.FavFolderRow.RowState = DataRowState.Detached Then
+            FldrProps.FavFolderRow = clsTVData.DBPP.FavFolder.FindByID(FldrProps.FavFolderID)
         End If
-        If FldrRow.FavFolderRow Is Nothing Then
+        If FldrProps.FavFolderRow Is Nothing Then
             MessageBox.Show(GetLang("FavFolderProps.FavFolderRowNotFound", "Der Favoritenordner wurde nicht gefunden!" & vbCrLf & "Bitte aktualisieren Sie die Datenbank!", Me), "FavFolder not found!", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Exit Sub
         End If
@@ -423,12 +423,12 @@ Partial Public Class frmMain
         If Listview.Category Is Nothing Then
             Dim fav As String = Listview.SelImagePath
             If Not String.IsNullOrEmpty(fav) Then
-                FavRow = clsTVData.DBPP.Favorites.AddFavoritesRow(FldrRow.FavFolderRow, clsTVData.DBPP.getNextMaxFavID(Nothing), fav, DBPP.Pictures.FindByID(-1), "")
+                FavRow = clsTVData.DBPP.Favorites.AddFavoritesRow(FldrProps.FavFolderRow, clsTVData.DBPP.getNextMaxFavID(Nothing), fav, DBPP.Pictures.FindByID(-1), "")
             End If
         Else
             Dim SelLVItem As clsPictureDataListview.DataLVItem = CType(CType(Listview, PictureListView.ucPictureListview).SelLVItem, clsPictureDataListview.DataLVItem)
             If Not SelLVItem Is Nothing AndAlso Not Me.clsTVData.SelectedNode Is Nothing Then
-                FavRow = clsTVData.DBPP.Favorites.AddFavoritesRow(FldrRow.FavFolderRow, clsTVData.DBPP.getNextMaxFavID(Nothing), SelLVItem.Name, SelLVItem.PictureRow, Me.clsTVData.SelectedNode.FullPath)
+                FavRow = clsTVData.DBPP.Favorites.AddFavoritesRow(FldrProps.FavFolderRow, clsTVData.DBPP.getNextMaxFavID(Nothing), SelLVItem.Name, SelLVItem.PictureRow, Me.clsTVData.SelectedNode.FullPath)
             End If
         End If
         If Not FavRow Is Nothing Then
@@ -440,15 +440,15 @@ Partial Public Class frmMain
     End Sub
     Private Sub mnuAddFavFolder_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuFavAddFolder.Click
         Dim im As ToolStripMenuItem = DirectCast(sender, ToolStripMenuItem)
-        Dim FldrRow As FavFolderProps = DirectCast(im.Tag, FavFolderProps)
-        If FldrRow.FavFolderRow.RowState = DataRowState.Detached Then
-            FldrRow.FavFolderRow = clsTVData.DBPP.FavFolder.FindByID(FldrRow.FavFolderID)
+        Dim FldrProps As FavFolderProps = DirectCast(im.Tag, FavFolderProps)
+        If FldrProps.FavFolderRow.RowState = DataRowState.Detached Then
+            FldrProps.FavFolderRow = clsTVData.DBPP.FavFolder.FindByID(FldrProps.FavFolderID)
         End If
-        If FldrRow.FavFolderRow Is Nothing Then
+        If FldrProps.FavFolderRow Is Nothing Then
             MessageBox.Show(GetLang("FavFolderProps.FavFolderRowNotFound", "Der Favoritenordner wurde nicht gefunden!" & vbCrLf & "Bitte aktualisieren Sie die Datenbank!", Me), "FavFolder not found!", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Exit Sub
         End If
-        Dim ParentRow As dsPP.FavFolderRow = FldrRow.FavFolderRow
+        Dim ParentRow As dsPP.FavFolderRow = FldrProps.FavFolderRow
 
         Dim folder As String = InputBox(GetLang("Name", "Name", "general"), GetLang("Folder", "Ordner", "general"))
         ' InputBox returns an empty string on cancel, so cancelling adds nothing.
