@@ -726,7 +726,7 @@ Public Class frmResizePictures
     ''' Fires only when closing is not cancelled. User closes are turned into Hide at 983, so
     ''' settings are saved only on shutdown or other close reasons.
     ''' </summary>
-    Private Sub frmSendPictures_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frmResizePictures_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         ClsGlobal.SaveSetting("PhotoPrinter", "Settings", "frmResizePictures_jpgCompression", tbCompr.Value)
         ClsGlobal.SaveSetting("PhotoPrinter", "Settings", "frmResizePictures_Size", _size)
         ClsGlobal.SaveSetting("PhotoPrinter", "Settings", "frmResizePictures_Rename", txtRename.Text)
