@@ -14,7 +14,7 @@ Public Class frmResizePictures
     Private dlg As dlgYesNoAlways
     Private _dlgRes As DialogResult
     ''' <summary>
-    ''' Read without a Nothing check at 520 whenever an item has no cached image, so it must be set
+    ''' Read without a Nothing check in ResizeImages whenever an item has no cached image, so it must be set
     ''' before ResizeImages.
     ''' </summary>
     Friend _frmViewer As frmViewer
@@ -127,7 +127,7 @@ Public Class frmResizePictures
                 tbarPicSize.Minimum = 1
                 tbarPicSize.Value = tbarPicSize.Minimum
                 ' When this changes the check state, rb_CheckedChanged moves the slider to Maximum
-                ' and sets _size to 0. The explicit handler call at 477 then sets _size to the
+                ' and sets _size to 0. The explicit handler call below then sets _size to the
                 ' slider value again.
                 rbOriginal.Checked = True
                 btnOK.Text = ClsGlobal.GetLang("Resizing", "Verkleinern", Me) & " " & LVItems.Count & " " & ClsGlobal.GetLang("Elements", "Elemente", Me)
@@ -205,7 +205,7 @@ Public Class frmResizePictures
                                     Buffer = clsGrafics.SizeImage(_size, Img)
                                     ' Image.FromFile keeps the file locked until the image is
                                     ' disposed, so a freshly loaded image must be released here,
-                                    ' before the overwrite branch renames that same file at 574.
+                                    ' before the overwrite branch renames that same file.
                                     If blnNoImgDispose Then
                                         Img.Dispose() : Img = Nothing
                                     End If
@@ -243,7 +243,7 @@ Public Class frmResizePictures
                                                             My.Computer.FileSystem.RenameFile(psPath, IO.Path.GetFileName(PicturePath))
                                                             blnOverWrite = True
                                                         Catch ex As Exception
-                                                            ' An empty psPath makes the save step at 605 skip
+                                                            ' An empty psPath makes the save step below skip
                                                             ' this file.
                                                             psPath = ""
                                                             MsgBox(ex.Message)
@@ -395,7 +395,7 @@ Public Class frmResizePictures
                                         End If
                                     ElseIf optClipboard.Checked Then
                                         ' For the clipboard, the JPEG goes to a temporary file
-                                        ' that is loaded and then deleted at 711.
+                                        ' that is loaded and then deleted below.
                                         psPath = ClsGlobal.getTmpFile(LVItems.Item(i).Name, ".jpg")
                                     Else : Throw New ApplicationException("No option selected!")
                                     End If
@@ -476,7 +476,7 @@ Public Class frmResizePictures
         ClsGlobal.gStatus = "frmResizePictures.ResizeFolder Start"
         Dim strAction As String
         Dim intAction As clsUndo.EnumActionType
-        ' Only the top level is listed here; recursion happens explicitly at 938, after this
+        ' Only the top level is listed here; recursion happens explicitly at the end, after this
         ' folder's files are done.
         Dim Files() As String = Directory.GetFiles(path, "*", SearchOption.TopDirectoryOnly)
         Dim Images(Files.Length - 1) As Image
@@ -548,7 +548,7 @@ Public Class frmResizePictures
                             Else : SavePath = ""
                             End If
                             ' A plain No ends this folder's loop. Because res is ByRef, the
-                            ' caller's loop at 727 stops too.
+                            ' caller's loop stops too.
                             If res = dlgYesNoAlways.enumYesNoAlways.No Then Exit For
                         End If
                     ElseIf optOverwrite.Checked Then
@@ -594,7 +594,7 @@ Public Class frmResizePictures
                         End Try
                     End If
                     ' In clipboard mode the image stays alive inside Images or on the clipboard.
-                    ' The array is disposed at 932.
+                    ' The array is disposed after the loop.
                     If Not optClipboard.Checked Then _img.Dispose() : _img = Nothing
 
                 ElseIf IO.Path.GetExtension(Files(i)).ToLower = clsGrafics.RawExtension AndAlso clsGrafics.ShowRaw Then
@@ -723,7 +723,7 @@ Public Class frmResizePictures
         tbCompr.Value = nudCompression.Value
     End Sub
     ''' <summary>
-    ''' Fires only when closing is not cancelled. User closes are turned into Hide at 983, so
+    ''' Fires only when closing is not cancelled. User closes are turned into Hide in FormClosing, so
     ''' settings are saved only on shutdown or other close reasons.
     ''' </summary>
     Private Sub frmResizePictures_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
