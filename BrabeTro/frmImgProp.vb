@@ -24,7 +24,7 @@ Public Class frmImgProp
         If NewInit = False Then
             ClsGlobal.InitLang(Me, 0, "")
             ' "Deutsch" gives "BrabeTro.chm"; "English" gives "BrabeTroEnglish.chm".
-            Me.Help.HelpNamespace = "BrabeTro" & If(CStr(ClsGlobal.Language(True)) = "Deutsch", ".", CStr(ClsGlobal.Language(True)) & ".") & "chm"
+            Me.Help.HelpNamespace = "BrabeTro" & If(ClsGlobal.Language(True) = "Deutsch", ".", ClsGlobal.Language(True) & ".") & "chm"
             NewInit = True
         End If
 

@@ -1056,7 +1056,7 @@ Public Class frmViewer
         _SlideShowTimerMS = CInt(CDbl(itm.Text) * 1000)
         UnCheckSlideShowMenus()
         itm.Checked = True
-        TimerSlideShow.Interval = CInt(_SlideShowTimerMS)
+        TimerSlideShow.Interval = _SlideShowTimerMS
     End Sub
 
     Private Sub UnCheckSlideShowMenus()
@@ -1081,7 +1081,7 @@ Public Class frmViewer
         ' shows the invalid value message. The default answer "100" gives 100000 ms.
         If IsNumeric(sb) AndAlso CDbl(sb) > 0 AndAlso CDbl(sb) <= 100 Then Value = CInt(CDbl(sb) * 1000)
         If Value > 0 AndAlso Value <= 100000 Then
-            TimerSlideShow.Interval = CInt(Value)
+            TimerSlideShow.Interval = Value
             UnCheckSlideShowMenus()
             _SlideShowTimerMS = Value
             mnuSlideShowSecsFree.Text = GetLang("FreeValue", "Freier Wert", Me) & " " & sb
