@@ -117,9 +117,7 @@ Public Class frmPrintPreview
         PPC.AutoZoom = True
         ' The default is the current bounds, so the first opening keeps the designer size; the
         ' string comes from Rectangle.ToString in FormClosed.
-        Dim sb As String = ClsGlobal.GetSetting("PhotoPrinter", "Settings", "PreviewBounds", Me.Bounds.ToString, "")
-        Dim r As Rectangle = ClsGlobal.strBoundsToRect(sb)
-        Me.Bounds = r
+        Me.Bounds = ClsGlobal.strBoundsToRect(ClsGlobal.GetSetting("PhotoPrinter", "Settings", "PreviewBounds", Me.Bounds.ToString, ""))
         PPC.InvalidatePreview()
         PPC.StartPage = 0
         SetPageCaption()
