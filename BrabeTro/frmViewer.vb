@@ -1073,18 +1073,18 @@ Public Class frmViewer
         End If
     End Sub
     Private Sub mnuSlideShowSecsFree_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuSlideShowSecsFree.Click
-        Dim sb As String = InputBox(GetLang("PauseSecs", "Pause in Sekunden?", Me), GetLang("SlideShow", "Dia Show", Me), "100")
+        Dim strSecs As String = InputBox(GetLang("PauseSecs", "Pause in Sekunden?", Me), GetLang("SlideShow", "Dia Show", Me), "100")
         ' Cancel in the InputBox returns an empty string.
-        If String.IsNullOrEmpty(sb) Then Exit Sub
+        If String.IsNullOrEmpty(strSecs) Then Exit Sub
         Dim Value As Integer = 0
         ' Only 0 < seconds <= 100 is accepted. Text that is not a number leaves Value at 0 and
         ' shows the invalid value message. The default answer "100" gives 100000 ms.
-        If IsNumeric(sb) AndAlso CDbl(sb) > 0 AndAlso CDbl(sb) <= 100 Then Value = CInt(CDbl(sb) * 1000)
+        If IsNumeric(strSecs) AndAlso CDbl(strSecs) > 0 AndAlso CDbl(strSecs) <= 100 Then Value = CInt(CDbl(strSecs) * 1000)
         If Value > 0 AndAlso Value <= 100000 Then
             TimerSlideShow.Interval = Value
             UnCheckSlideShowMenus()
             _SlideShowTimerMS = Value
-            mnuSlideShowSecsFree.Text = GetLang("FreeValue", "Freier Wert", Me) & " " & sb
+            mnuSlideShowSecsFree.Text = GetLang("FreeValue", "Freier Wert", Me) & " " & strSecs
             mnuSlideShowSecsFree.Checked = True
         Else
             MsgBox(GetLang("InvalidValue", "Ungültiger Wert!", Me))
@@ -1170,8 +1170,8 @@ Public Class frmViewer
     End Sub
 
     Private Sub mnuUseEmbeddedColorProfile_Click(sender As System.Object, e As System.EventArgs) Handles mnuUseEmbeddedColorProfile.Click
-        Dim blnMarkAutoStart As Boolean = True
-        Me.mnuUseEmbeddedColorProfile.Checked = Me.mnuUseEmbeddedColorProfile.Checked Xor blnMarkAutoStart
+        Dim blnToggle As Boolean = True
+        Me.mnuUseEmbeddedColorProfile.Checked = Me.mnuUseEmbeddedColorProfile.Checked Xor blnToggle
         LibBrabeTro.clsGrafics.UseEmbeddedColorProfile = Me.mnuUseEmbeddedColorProfile.Checked
         ' Reloads from the file so the new color profile setting takes effect.
         Me.UcpB.Load(Me.UcpB.path, Nothing, Nothing)
