@@ -35,20 +35,20 @@ Public Class frmSendPictures
         rb1024.CheckedChanged, rb640.CheckedChanged, rb800.CheckedChanged, rbCustom.CheckedChanged, _
         rbOriginal.CheckedChanged
 
-        Dim cb As RadioButton = CType(sender, RadioButton)
-        If cb.Checked Then
-            If cb.Name <> rbOriginal.Name AndAlso cb.Name <> rbCustom.Name Then
-                _size = CInt(cb.Text)
+        Dim rb As RadioButton = CType(sender, RadioButton)
+        If rb.Checked Then
+            If rb.Name <> rbOriginal.Name AndAlso rb.Name <> rbCustom.Name Then
+                _size = CInt(rb.Text)
                 ' A preset larger than the picture is cut to Maximum. For example, with Maximum
                 ' 900, choosing 1024 sets Value 900, ValueChanged checks Original, and _size ends
                 ' at 0.
                 tbarPicSize.Value = If(_size <= tbarPicSize.Maximum, _size, tbarPicSize.Maximum)
-            ElseIf cb.Name = rbOriginal.Name Then
+            ElseIf rb.Name = rbOriginal.Name Then
                 tbarPicSize.Value = tbarPicSize.Maximum
                 ' 0 marks "send unchanged"; the send loop resizes only when _size > 0 and Original
                 ' is not checked.
                 _size = 0
-            ElseIf cb.Name = rbCustom.Name Then
+            ElseIf rb.Name = rbCustom.Name Then
                 _size = tbarPicSize.Value
             End If
         End If
@@ -232,8 +232,8 @@ Public Class frmSendPictures
             ' Temporary files are deleted after the send call returns, and also when an exception
             ' occurred.
             If isTmp Then
-                For Each foldr As String In tmpfiles
-                    IO.File.Delete(foldr)
+                For Each tmpfile As String In tmpfiles
+                    IO.File.Delete(tmpfile)
                 Next
             End If
 
