@@ -11,7 +11,7 @@ Public Class frmImgProp
     Dim lbls As Label()
     Dim tboxes As TextBox()
     Dim _img As Image
-    Dim _F As String
+    Dim _FileName As String
     Dim _Changed As Boolean
 #Region "Multilanguage"
     Public Sub Initlang(Optional ByVal Language As String = "") Implements IFrmLang.initlang
@@ -30,7 +30,7 @@ Public Class frmImgProp
 
     End Sub
 #End Region
-    Friend Function ShowPictureProperties(ByRef img As Image, ByVal F As String) As Boolean
+    Friend Function ShowPictureProperties(ByRef img As Image, ByVal FileName As String) As Boolean
         Dim N As Integer = 1
         Dim Exif As New clsExif
         ReDim lbls(N - 1)
@@ -39,7 +39,7 @@ Public Class frmImgProp
         Initlang()
 
 
-        Me.Text = System.IO.Path.GetFileName(F)
+        Me.Text = System.IO.Path.GetFileName(FileName)
         _Changed = False
 
         lbls(N - 1) = Me.lblProp1
@@ -48,7 +48,7 @@ Public Class frmImgProp
         ' Without properties the dialog is never shown and False is returned.
         If Not Exif.ExifProperties Is Nothing Then
             _img = img
-            _F = F
+            _FileName = FileName
             ' Appended after reading, so the size is always the last row; ID -1 marks it as a row
             ' that is shown but never saved.
             Exif.ExifProperties.Add(New clsExif.ExifProperty("Size", img.Size.ToString, -1, clsExif.ExifDataType.Undefined))
