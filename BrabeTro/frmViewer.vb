@@ -183,7 +183,7 @@ Public Class frmViewer
 
         ClsGlobal.InitLang(Me, 0, "")
         Dim lang As String
-        ' "Deutsch" gives "BrabeTro.chm", and "English" gives "BrabeTro.English.chm".
+        ' "Deutsch" gives "BrabeTro.chm", and "English" gives "BrabeTroEnglish.chm".
         If LibBrabeTro.ClsGlobal.Language(True) = "Deutsch" Then
             lang = "."
         Else
