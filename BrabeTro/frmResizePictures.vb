@@ -68,7 +68,7 @@ Public Class frmResizePictures
         Dim blnOverWrite As Boolean
         Dim strAction As String
         Dim intAction As clsUndo.EnumActionType
-        Dim PicturePath As String = ""
+        Dim BackPath As String = ""
         Dim Images() As Image
         ClsGlobal.gStatus = "frmResizePictures.ResizeImages Start Resizing Count: " & LVItems.Count
         Dim ext As String
@@ -211,7 +211,7 @@ Public Class frmResizePictures
                                     End If
                                     If blnImageCreated Then
                                         Try
-                                            PicturePath = ""
+                                            BackPath = ""
                                             If optNewName.Checked Then
                                                 ClsGlobal.gStatus = "frmResizePictures.ResizeImages New Name"
                                                 strAction = ClsGlobal.GetLang("ResizeNewName", "Verkleinern in neue Datei", Me)
@@ -234,13 +234,13 @@ Public Class frmResizePictures
                                                         ' The existing target is renamed to a backup name,
                                                         ' not deleted. The backup path goes to the undo
                                                         ' entry.
-                                                        PicturePath = ClsGlobal.GetBackPath(psPath)
+                                                        BackPath = ClsGlobal.GetBackPath(psPath)
                                                         Try
-                                                            ClsGlobal.gStatus = "frmResizePictures.ResizeImages Renaming File " & psPath & " to: " & PicturePath
+                                                            ClsGlobal.gStatus = "frmResizePictures.ResizeImages Renaming File " & psPath & " to: " & BackPath
                                                             ' RenameFile accepts only a bare file name as the
                                                             ' new name, so the backup always stays in the same
                                                             ' folder as the file.
-                                                            My.Computer.FileSystem.RenameFile(psPath, IO.Path.GetFileName(PicturePath))
+                                                            My.Computer.FileSystem.RenameFile(psPath, IO.Path.GetFileName(BackPath))
                                                             blnOverWrite = True
                                                         Catch ex As Exception
                                                             ' An empty psPath makes the save step below skip
@@ -258,11 +258,11 @@ Public Class frmResizePictures
                                                 ' Overwrite mode moves the original aside to its
                                                 ' backup name. The resized image is then saved under
                                                 ' the original name, and undo receives both paths.
-                                                PicturePath = ClsGlobal.GetBackPath(LVItems.Item(i).Name)
+                                                BackPath = ClsGlobal.GetBackPath(LVItems.Item(i).Name)
                                                 Try
-                                                    ClsGlobal.gStatus = "frmResizePictures.ResizeImages Renaming File " & LVItems.Item(i).Name & " to: " & PicturePath
+                                                    ClsGlobal.gStatus = "frmResizePictures.ResizeImages Renaming File " & LVItems.Item(i).Name & " to: " & BackPath
                                                     ClsGlobal.WaitForReadWritable(LVItems.Item(i).Name, 2000)
-                                                    My.Computer.FileSystem.RenameFile(LVItems.Item(i).Name, IO.Path.GetFileName(PicturePath))
+                                                    My.Computer.FileSystem.RenameFile(LVItems.Item(i).Name, IO.Path.GetFileName(BackPath))
                                                     psPath = LVItems.Item(i).Name
                                                     blnOverWrite = True
                                                 Catch ex As Exception
@@ -307,8 +307,8 @@ Public Class frmResizePictures
                                                     ClsGlobal.gStatus = "frmResizePictures.ResizeImages Saving NewImage to File " & psPath
                                                     clsGrafics.SaveImg(Buffer, psPath, tbCompr.Value)
                                                     ' Undo is recorded only after the save succeeds.
-                                                    ' PicturePath is empty when no backup was made.
-                                                    ClsGlobal.AddToUndo(psPath, PicturePath, strAction, intAction, Nothing, Nothing, undo)
+                                                    ' BackPath is empty when no backup was made.
+                                                    ClsGlobal.AddToUndo(psPath, BackPath, strAction, intAction, Nothing, Nothing, undo)
                                                 Catch ex As Exception
                                                     MsgBox(ex.Message)
                                                 End Try
@@ -358,10 +358,10 @@ Public Class frmResizePictures
                                                 res = dlg.Alert(String.Format(ClsGlobal.GetLang("Overwrite", "Soll ich die Datei {0} überschreiben?", "general"), psPath))
                                             End If
                                             If res = dlgYesNoAlways.enumYesNoAlways.Yes Or res = dlgYesNoAlways.enumYesNoAlways.alwaysyes Then
-                                                PicturePath = ClsGlobal.GetBackPath(psPath)
+                                                BackPath = ClsGlobal.GetBackPath(psPath)
                                                 Try
-                                                    ClsGlobal.gStatus = "frmResizePictures.ResizeImages Renaming File " & psPath & " to: " & PicturePath
-                                                    My.Computer.FileSystem.RenameFile(psPath, IO.Path.GetFileName(PicturePath))
+                                                    ClsGlobal.gStatus = "frmResizePictures.ResizeImages Renaming File " & psPath & " to: " & BackPath
+                                                    My.Computer.FileSystem.RenameFile(psPath, IO.Path.GetFileName(BackPath))
                                                     blnOverWrite = True
                                                 Catch ex As Exception
                                                     psPath = ""
@@ -381,10 +381,10 @@ Public Class frmResizePictures
                                                 res = dlg.Alert(String.Format(ClsGlobal.GetLang("Overwrite", "Soll ich die Datei {0} überschreiben?", "general"), psPath))
                                             End If
                                             If res = dlgYesNoAlways.enumYesNoAlways.Yes Or res = dlgYesNoAlways.enumYesNoAlways.alwaysyes Then
-                                                PicturePath = ClsGlobal.GetBackPath(psPath)
+                                                BackPath = ClsGlobal.GetBackPath(psPath)
                                                 Try
-                                                    ClsGlobal.gStatus = "frmResizePictures.ResizeImages Renaming File " & psPath & " to: " & PicturePath
-                                                    My.Computer.FileSystem.RenameFile(psPath, IO.Path.GetFileName(PicturePath))
+                                                    ClsGlobal.gStatus = "frmResizePictures.ResizeImages Renaming File " & psPath & " to: " & BackPath
+                                                    My.Computer.FileSystem.RenameFile(psPath, IO.Path.GetFileName(BackPath))
                                                     blnOverWrite = True
                                                 Catch ex As Exception
                                                     psPath = ""
@@ -424,7 +424,7 @@ Public Class frmResizePictures
                                                 End If
                                                 IO.File.Delete(psPath)
                                             Else
-                                                ClsGlobal.AddToUndo(psPath, PicturePath, strAction, intAction, Nothing, Nothing, undo)
+                                                ClsGlobal.AddToUndo(psPath, BackPath, strAction, intAction, Nothing, Nothing, undo)
                                             End If
                                         Catch ex As Exception
                                             MsgBox(ex.Message)
