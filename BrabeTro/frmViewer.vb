@@ -99,7 +99,7 @@ Public Class frmViewer
             Dim d As New IndexCallback(AddressOf SetIndex)
             Me.Invoke(d, New Object() {value})
         Else
-            Dim lv As ListViewItem
+            Dim lvi As ListViewItem
             ' The step between old and new index sets the skip direction, one item at a time. A
             ' jump from 2 to 7 that lands on a folder tries 8 next. A step of 0, as when the same
             ' index is assigned again, skips forward.
@@ -111,11 +111,11 @@ Public Class frmViewer
                 ' If every item in the step direction is skipped, the loop ends with _Index at -1
                 ' or at the item count, and no new picture is loaded.
                 Do While _Index < GetLVItemCount() AndAlso _Index >= 0
-                    lv = _frmMain.Listview.GetItems(_Index)
+                    lvi = _frmMain.Listview.GetItems(_Index)
                     ' This is a substring test on the list, so a partial extension such as ".jp"
                     ' also passes. The test in GetImage appends a dot and accepts whole extensions
                     ' only. Tag must hold an LVItemProps.
-                    If DirectoryExists(lv.Name) OrElse lv.ImageIndex = 1 OrElse ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm".IndexOf(System.IO.Path.GetExtension(DirectCast(lv.Tag, LibBrabeTro.LVItemProps).Path).ToLower) = -1 Then
+                    If DirectoryExists(lvi.Name) OrElse lvi.ImageIndex = 1 OrElse ".jpg.jpe.tif.bmp.pcx.jpeg.tiff.png.gif.wmf.ppm".IndexOf(System.IO.Path.GetExtension(DirectCast(lvi.Tag, LibBrabeTro.LVItemProps).Path).ToLower) = -1 Then
                         If Increment = 0 Then
                             If _Index < GetLVItemCount() Then
                                 Increment = 1
@@ -125,7 +125,7 @@ Public Class frmViewer
                         End If
                         _Index += Increment
                     Else
-                        _SelLVItem = lv
+                        _SelLVItem = lvi
                         GetImage(DirectCast(_SelLVItem.Tag, LibBrabeTro.LVItemProps).Path, _SelLVItem, Nothing)
                         Exit Do
                     End If
