@@ -1,7 +1,8 @@
 ' Plain stand-in for ClickOnce (System.Deployment.Application.ApplicationDeployment), which Mono does
 ' not have. Written from its callers: BrabeTro reaches it as My.Application.Deployment (CheckForUpdate in
-' frmMain.20.vb, Update in frmMain.22.vb). A program on these machines is never installed by ClickOnce,
-' so, as for any such install, CurrentDeployment throws and the update check takes its HTTP route.
+' frmMain.LoadAndUpdateCheck.vb, Update in frmMain.ShellAndUpdate.vb). A program on these machines is never
+' installed by ClickOnce, so, as for any such install, CurrentDeployment throws and the update check takes its
+' HTTP route.
 Namespace System.Deployment.Application
 
     Public Class ApplicationDeployment
