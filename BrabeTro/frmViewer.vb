@@ -583,12 +583,11 @@ Public Class frmViewer
     End Sub
 
     Private Sub mnuDefaultApp_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles mnuDefaultApp.MouseDown
-        Dim blnMarkAutoStart As Boolean = True
         If e.Button = Windows.Forms.MouseButtons.Right Then
             If Not mnuDefaultApp.Checked Then SetOpenWithMenuItemsUnchecked()
             ' Xor True toggles the check. Other items are unchecked only when turning on, so at
             ' most one item is checked. Turning off leaves _OpenWithAutoMenu at its old name.
-            mnuDefaultApp.Checked = mnuDefaultApp.Checked Xor blnMarkAutoStart
+            mnuDefaultApp.Checked = mnuDefaultApp.Checked Xor True
             If mnuDefaultApp.Checked Then
                 _OpenWithAutoMenu = mnuDefaultApp.Name
                 _OpenWithDefaultApp = "Default"
@@ -599,14 +598,13 @@ Public Class frmViewer
     End Sub
 
     Friend Sub mnuOpenWithApp_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
-        Dim blnMarkAutoStart As Boolean = True
         Dim mnu As System.Windows.Forms.ToolStripMenuItem = CType(sender, ToolStripMenuItem)
         frmMain.LastMouseEvent = e
         If e.Button = Windows.Forms.MouseButtons.Right Then
             ' Same toggle rule as for mnuDefaultApp: at most one item is checked, and turning off
             ' keeps _OpenWithAutoMenu.
             If Not mnu.Checked Then SetOpenWithMenuItemsUnchecked()
-            mnu.Checked = mnu.Checked Xor blnMarkAutoStart
+            mnu.Checked = mnu.Checked Xor True
             If mnu.Checked Then
                 _OpenWithDefaultApp = CStr(mnu.Tag)
                 _OpenWithAutoMenu = mnu.Name
@@ -1170,8 +1168,7 @@ Public Class frmViewer
     End Sub
 
     Private Sub mnuUseEmbeddedColorProfile_Click(sender As System.Object, e As System.EventArgs) Handles mnuUseEmbeddedColorProfile.Click
-        Dim blnToggle As Boolean = True
-        Me.mnuUseEmbeddedColorProfile.Checked = Me.mnuUseEmbeddedColorProfile.Checked Xor blnToggle
+        Me.mnuUseEmbeddedColorProfile.Checked = Me.mnuUseEmbeddedColorProfile.Checked Xor True
         LibBrabeTro.clsGrafics.UseEmbeddedColorProfile = Me.mnuUseEmbeddedColorProfile.Checked
         ' Reloads from the file so the new color profile setting takes effect.
         Me.UcpB.Load(Me.UcpB.path, Nothing, Nothing)
