@@ -1015,6 +1015,8 @@ addDummy:
         Dim strPath As String
         Dim ChildNode As TreeNode
         For Each ChildNode In n.Nodes
+            ' The Dummy placeholder of an unloaded folder holds no path.
+            If ChildNode.Name = "Dummy" Then Continue For
             strPath = DirectCast(ChildNode.Tag, String)
             strPath = strPath.Replace(OldPath, NewPath)
             ChildNode.Tag = strPath

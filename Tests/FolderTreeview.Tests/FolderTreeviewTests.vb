@@ -52,6 +52,16 @@ Public Class FolderTreeviewTests
     End Sub
 
     <Fact>
+    Public Sub RenamingAFolder_RenamesItsLoadedSubfolders()
+        ' After the expand, d still holds its Dummy placeholder.
+        Node("c").Expand()
+        Directory.Move(Path.Combine(base, "c"), Path.Combine(base, "e"))
+        tv.UpdateTreeview(Path.Combine(base, "e"), Path.Combine(base, "c"))
+        Assert.Equal(Path.Combine(base, "e", "d"), CStr(Node("e").Nodes(0).Tag))
+        Assert.Same(Node(Path.Combine("e", "d")), Node("e").Nodes(0))
+    End Sub
+
+    <Fact>
     Public Sub SelectingAFolder_RaisesFolderSelectedAndAVetoKeepsTheOldOne()
         Dim folders As New List(Of String)
         AddHandler tv.FolderSelected, Sub(s, e)
