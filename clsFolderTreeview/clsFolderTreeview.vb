@@ -738,7 +738,7 @@ addDummy:
             End If
 
         End If
-        If start > 0 AndAlso last > 0 Then
+        If start > -1 AndAlso last > 0 Then
             Return word.Substring(start, last - start)
         End If
         Return Nothing

@@ -62,6 +62,16 @@ Public Class FolderTreeviewTests
     End Sub
 
     <Fact>
+    Public Sub GetWordAt_ReturnsTheWordUnderThePointer()
+        Dim n = Node("c")
+        n.Text = "one two,three"
+        Dim at = Function(i As Integer) New Point(n.Bounds.Left + TextRenderer.MeasureText(n.Text.Substring(0, i), n.NodeFont).Width - 1, n.Bounds.Top + 2)
+        Assert.Equal("one", tv.GetWordAt(at(2)))
+        Assert.Equal("two", tv.GetWordAt(at(6)))
+        Assert.Equal("three", tv.GetWordAt(at(12)))
+    End Sub
+
+    <Fact>
     Public Sub SelectingAFolder_RaisesFolderSelectedAndAVetoKeepsTheOldOne()
         Dim folders As New List(Of String)
         AddHandler tv.FolderSelected, Sub(s, e)
