@@ -253,7 +253,7 @@ Partial Class frmPictureProps
         '
         Me.nudPosition.AutoSize = True
         Me.nudPosition.Location = New System.Drawing.Point(77, 251)
-        Me.nudPosition.Maximum = New Decimal(New Integer() {1000, 0, 0, 0})
+        Me.nudPosition.Maximum = New Decimal(New Integer() {-1, 2147483647, 0, 0})
         Me.nudPosition.Name = "nudPosition"
         Me.nudPosition.Size = New System.Drawing.Size(47, 20)
         Me.nudPosition.TabIndex = 33

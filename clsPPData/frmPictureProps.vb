@@ -53,8 +53,8 @@ Public Class frmPictureProps
             txtName.Text = .Name
             dtCreated.Value = .DateCreated
             dtLastChange.Value = .DateLastChange
-            ' The value is set while the designer range 0 to 1000 still applies, so a stored
-            ' position above 1000 would throw. Raising Minimum to 1 afterwards lifts a null
+            ' The value is set while the designer range 0 to Long.MaxValue still applies, so
+            ' any stored position fits. Raising Minimum to 1 afterwards lifts a null
             ' position from 0 to 1.
             nudPosition.Value = If(CatOPicsRow.IsPositionNull, 0, CatOPicsRow.Position)
             nudPosition.Minimum = 1

@@ -234,6 +234,14 @@ Public Class CatalogueTests
             Assert.True(usable, "the form is disabled")
             Assert.Equal("edited", CStr(c.Scalar("SELECT Comment FROM Pictures WHERE ID = " & item.PictureRow.ID)))
             Assert.Equal("Pier.jpg", CStr(c.Scalar("SELECT Name FROM Pictures WHERE ID = " & item.PictureRow.ID)))
+            ' A stored position above 1000 is shown.
+            c.DB.ExecuteCommand("UPDATE CategoriesOfPictures SET Position = 1500 WHERE ID = " & item.CatOPicsRow.ID, Nothing)
+            item.CatOPicsRow.Position = 1500
+            item.CatOPicsRow.AcceptChanges()
+            Dim shown As Decimal
+            Catalogue.Answer("frmPictureProps", DialogResult.Cancel, Sub(f) shown = CType(Catalogue.Ctl(f, "nudPosition"), NumericUpDown).Value)
+            Catalogue.Invoke(c.List, "cmnuProperties_Click", c.List, EventArgs.Empty)
+            Assert.Equal(1500D, shown)
         End Using
     End Sub
 
