@@ -455,7 +455,6 @@ Partial Public Class dsPP
             If blnCommit Then
                 dTrans.Rollback()
             End If
-            Categories.RejectChanges()
             ' The original error is kept as the inner exception.
             Throw New System.ApplicationException("dsPP.UpdateDTFavorites Error!", ex)
         Finally

@@ -134,9 +134,6 @@ Partial Public Class dsPP
             ' Rollback happens only for a transaction begun here. If Open or BeginTransaction
             ' failed, there is nothing to undo.
             If blnTransSetHere Then dTrans.Rollback()
-            ' On any failure, all pending Categories changes are discarded as well, not only
-            ' Favorites.
-            Categories.RejectChanges()
             ' The original exception is kept as the inner exception.
             Throw New ApplicationException("dsPP.UpdateDTFavorites Error!", ex)
         Finally

@@ -214,6 +214,14 @@ Public Class CatalogueTests
             fav.NodePath = "Trip"
             c.DB.UpdateDTFavorites(Nothing, New dsPP.FavoritesRow() {fav}, True)
             Assert.Equal("Trip", CStr(c.Scalar("SELECT NodePath FROM Favorites WHERE ID = " & fav.ID)))
+            ' A failed save (its ID taken in the file meanwhile) keeps a pending category edit.
+            Dim cat = c.DB.Categories.FindByID(0)
+            cat.Name = "Renamed"
+            Dim id = c.DB.getNextMaxFavID(Nothing)
+            c.Scalar("INSERT INTO Favorites (ID, File) VALUES (" & id & ", '/pics/b.jpg')")
+            Dim twin = c.DB.Favorites.AddFavoritesRow(folder, id, "/pics/b.jpg", c.DB.Pictures.FindByID(-1), "")
+            Assert.Throws(Of ApplicationException)(Sub() c.DB.UpdateDTFavorites(Nothing, New dsPP.FavoritesRow() {twin}, True))
+            Assert.Equal("Renamed", cat.Name)
         End Using
     End Sub
 
