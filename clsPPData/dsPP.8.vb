@@ -208,9 +208,10 @@ Partial Public Class dsPP
                         ' values instead of being saved.
                         R.RejectChanges()
                     Else
-                        ' An unchanged row is only marked deleted. The delete reaches the database
-                        ' on the next adapter update.
-                        R.Delete()
+                        ' An unchanged row is only marked deleted, and only when a stored twin has a
+                        ' lower ID, so of two stored twins the first is kept. The delete reaches the
+                        ' database on the next adapter update.
+                        If ExecuteScalarInt(sqlCmd & " AND ID < " & CStr(R.ID), DTrans) > 0 Then R.Delete()
                     End If
                 End If
             End If
