@@ -63,8 +63,8 @@ Partial Public Class clsPictureFTPListview
                 ListView.Invoke(x)
             Else
                 ' Reads _FTPProps directly, so FTPProps must have been set or read beforehand.
-                ' Items with fewer than five sub-items are left unchanged.
-                If Me.SubItems.Count < 5 Then Exit Sub
+                ' Items with fewer than six sub-items are left unchanged.
+                If Me.SubItems.Count < 6 Then Exit Sub
                 ' Replaces the short name set by the constructor with the full URI.
                 Text = _FTPProps.FullUri.ToString
                 ' A missing file info counts as size 0.
