@@ -519,6 +519,12 @@ Public Class frmSRFiles
                             ' Both renames take only the new name, not a path. The shown path is
                             ' rebuilt below from the old folder plus the new name.
                             My.Computer.FileSystem.RenameDirectory(_fFind(I), strnewFilname)
+                            ' Entries inside the renamed folder now lie under its new name.
+                            For J As Integer = 0 To _fFind.GetUpperBound(0)
+                                If _fFind(J) IsNot Nothing AndAlso _fFind(J).StartsWith(_fFind(I) & Path.DirectorySeparatorChar, StringComparison.Ordinal) Then
+                                    _fFind(J) = Path.Combine(Path.GetDirectoryName(_fFind(I)), strnewFilname) & _fFind(J).Substring(_fFind(I).Length)
+                                End If
+                            Next
                         Else
                             My.Computer.FileSystem.RenameFile(_fFind(I), strnewFilname)
                         End If

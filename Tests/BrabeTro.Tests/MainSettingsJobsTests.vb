@@ -162,5 +162,17 @@ Partial Public Class FrmMainTests
         sr.btnSRAll.PerformClick()
         sr.Hide()
         Assert.Equal({"Urlaub_0001.txt", "Urlaub_0002.txt", "notes.txt"}, Directory.GetFiles(folder).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f, StringComparer.Ordinal).ToArray)
+        ' Recursive, files and folders: the folder comes first in the list, and the file inside it is renamed after it.
+        Directory.CreateDirectory(Path.Combine(folder, "IMG_trip"))
+        System.IO.File.WriteAllText(Path.Combine(folder, "IMG_trip", "IMG_0003.txt"), "3")
+        sr.Show()
+        CType(Mb(sr, "chkRekursive"), CheckBox).Checked = True
+        CType(Mb(sr, "mnuSearchFilesAndFolders"), ToolStripMenuItem).PerformClick()
+        sr.txtSearch.Text = ""
+        sr.txtSearch.Text = "IMG_"
+        sr.btnSearch.PerformClick()
+        sr.btnSRAll.PerformClick()
+        sr.Hide()
+        Assert.True(System.IO.File.Exists(Path.Combine(folder, "Urlaub_trip", "Urlaub_0003.txt")))
     End Sub
 End Class
