@@ -1975,7 +1975,8 @@ Public Class clsFTPWebDav
                         End While
 
                         If haveData Then
-                            DownloadImage = Bitmap.FromStream(Fs)
+                            ' The image decodes from a copy read from its start, which stays open for the image's lifetime.
+                            DownloadImage = Bitmap.FromStream(New MemoryStream(Fs.ToArray))
                             ' Number of bytes downloaded.
                             length = Fs.Length
                         Else

@@ -1230,7 +1230,8 @@ Public Class clsFTPWebDav
                         bytesRead = FTPStream.Read(buffer, 0, bufferLen)
                     End While
                     If DataRead Then
-                        DownloadImage = Image.FromStream(oMemoryStream)
+                        ' The image decodes from a copy read from its start, which stays open for the image's lifetime.
+                        DownloadImage = Image.FromStream(New MemoryStream(oMemoryStream.ToArray))
                         ' length receives the number of bytes downloaded.
                         length = oMemoryStream.Length
                         Exit Function
