@@ -1260,8 +1260,11 @@ Public Class clsFTPWebDav
         ' count of 1, only one thread builds thumbnails at a time. Any other caller waits up to
         ' 100 seconds before the timeout exception.
         Static ThreadGetThumbsOfFTPProps As New Semaphore(1, 10)
+        ' Only a caller that got the slot gives it back.
+        Dim Entered As Boolean = False
         Try
-            If ThreadGetThumbsOfFTPProps.WaitOne(100000) Then
+            Entered = ThreadGetThumbsOfFTPProps.WaitOne(100000)
+            If Entered Then
 
                 gStatus = "clsFTPWebDav.GetThumbsOfFTPProps Start"
                 ' Folders and non-file entries get no thumbnails, and ThumbLarge and ThumbSmall
@@ -1398,7 +1401,7 @@ Public Class clsFTPWebDav
                 Throw New ApplicationException("GetThumbsOfFTPProps Timeout!")
             End If
         Finally
-            ThreadGetThumbsOfFTPProps.Release()
+            If Entered Then ThreadGetThumbsOfFTPProps.Release()
         End Try
     End Sub
     ''' <summary>
