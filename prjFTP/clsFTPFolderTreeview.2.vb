@@ -680,6 +680,9 @@ Public Class clsFTPFolderTreeview
                                         Undo.RemoveAt(Undo.Count - 1)
                                         Throw ex1
                                     End Try
+                                Else
+                                    MsgBox(ex.Message)
+                                    Continue For
                                 End If
                             Catch ex2 As Exception
                                 MsgBox(ex2.Message)

@@ -714,6 +714,9 @@ Public Class clsFTPFolderTreeview
                                         ClsGlobal.Undo.RemoveAt(ClsGlobal.Undo.Count - 1)
                                         Throw ex1
                                     End Try
+                                Else
+                                    MsgBox(ex.Message)
+                                    Continue For
                                 End If
                             Catch
                                 MsgBox(ex.Message)

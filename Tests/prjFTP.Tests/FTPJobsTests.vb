@@ -158,6 +158,15 @@ Public Class FTPJobsTests
             AddHandler h.LV.StartViewer, Sub() opened = h.LV.SelLVItem
             h.LV.DoubleClickItem()
             Assert.Same(item, opened)
+            ' A move whose download fails, of a listed item without a cached picture, shows the error and keeps the remote file.
+            Dim keep As FTPProps = FTPHost.PutPicture(root, "keep.jpg")
+            h.LV.LoadFTPDir(root, True)
+            data.SetData(GetType(FTPProps), New List(Of FTPProps) From {keep})
+            Using FTPHost.Answer(Of dlgYesNoAlways)(Sub(d) FTPHost.Ctl(Of Button)(d, "btnYes").PerformClick())
+                h.TV.InsertDataObject(data, ClsGlobal.enumCopyMove.Move, Path.Combine(dir, "missing"))
+            End Using
+            Assert.True(FileExists(keep, ""))
+            Assert.Equal(1, h.Messages.Count) : h.Messages.Clear()
         End Using
     End Sub
 
