@@ -268,9 +268,10 @@ Partial Public Class frmMain
                     ' branch.
                     If ftpLVItem.FTPProps.File <> "" Then
                         Try
-                            Download(IO.Path.Combine(Listview.path,
+                            ' A download that returns False failed too, and goes to the same fallback.
+                            If Not Download(IO.Path.Combine(Listview.path,
                                                 ftpLVItem.FTPProps.GetFile),
-                                                ftpLVItem.FTPProps)
+                                                ftpLVItem.FTPProps) Then Throw New WebException("Download failed!")
                             AddToUndo(IO.Path.Combine(Listview.path, ftpLVItem.FTPProps.GetFile()),
                                     "",
                                     GetLang("Create", "Erstellen",

@@ -695,7 +695,8 @@ Public Class clsFTPFolderTreeview
                 For Each ftp As FTPProps In lvFTPItems
                     If ftp.File <> "" Then
                         Try
-                            clsFTPWebDav.Download(IO.Path.Combine(path, ftp.GetFile), ftp)
+                            ' A download that returns False failed too, and goes to the same fallback.
+                            If Not clsFTPWebDav.Download(IO.Path.Combine(path, ftp.GetFile), ftp) Then Throw New WebException("Download failed!")
                             ClsGlobal.AddToUndo(IO.Path.Combine(path, ftp.GetFile), "", ClsGlobal.GetLang("Create", "Erstellen", "general"), clsUndo.EnumActionType.Create, lvFTP.SelLVItem, lvFTP.SelImagePath, Nothing, False, Nothing, "")
                         Catch ex As Exception
                             Try

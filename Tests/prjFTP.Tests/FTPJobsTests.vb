@@ -167,6 +167,15 @@ Public Class FTPJobsTests
             End Using
             Assert.True(FileExists(keep, ""))
             Assert.Equal(1, h.Messages.Count) : h.Messages.Clear()
+            ' So does one whose download the server refuses, which returns False without throwing.
+            Dim locked As FTPProps = FTPHost.PutPicture(root, "locked.jpg")
+            Process.Start("chmod", "000 " & Path.Combine(FTPHost.Env("DAV_ROOT"), h.Run, "locked.jpg")).WaitForExit()
+            data.SetData(GetType(FTPProps), New List(Of FTPProps) From {locked})
+            Using FTPHost.Answer(Of dlgYesNoAlways)(Sub(d) FTPHost.Ctl(Of Button)(d, "btnYes").PerformClick())
+                h.TV.InsertDataObject(data, ClsGlobal.enumCopyMove.Move, dir)
+            End Using
+            Assert.True(FileExists(locked, ""))
+            Assert.Equal(1, h.Messages.Count) : h.Messages.Clear()
         End Using
     End Sub
 
