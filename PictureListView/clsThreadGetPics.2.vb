@@ -635,7 +635,7 @@ isDirOrNothing:
         X = Height - 1
         Y = Height - 1
         gStatus = "clsThreadGetPics.GetPictureFolderImage Draw Images"
-        Using gr As Graphics = Graphics.FromImage(BackImage)
+        Using gr As Graphics = Graphics.FromImage(GetPictureFolderImage)
             For iLast = 0 To X
                 For i = 0 To Y
                     ' For the default 2 x 2 grid, iLast is the column and i the row, so im =
@@ -650,7 +650,7 @@ isDirOrNothing:
                 Next
             Next
         End Using
-        Return BackImage
+        Return GetPictureFolderImage
     End Function
 
     Private Function GetPictureFiles(ByVal files() As String, ByVal PicExt As String) As System.Collections.Specialized.StringCollection

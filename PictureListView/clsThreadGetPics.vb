@@ -588,8 +588,8 @@ CheckIsDir:
     x1 = Max - 1
     y1 = Max - 1
     gStatus = ClassName & ".GetPictureFolderImage Draw Images"
-    ' Tiles are painted straight onto BackImage, and that same object is returned.
-    Using g = Graphics.FromImage(BackImage)
+    ' Tiles are painted onto imgF, BackImage scaled to Size, and imgF is returned.
+    Using g = Graphics.FromImage(imgF)
       For x = 0 To x1
         For y = 0 To y1
           NewPicIdx = x * (Number \ 2) + y
@@ -602,7 +602,7 @@ CheckIsDir:
         Next
       Next
     End Using
-    Return BackImage
+    Return imgF
   End Function
   Private Function GetPictureFiles(files() As String, PicExt As String) As StringCollection
     Dim ListImage As New StringCollection

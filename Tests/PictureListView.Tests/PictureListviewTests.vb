@@ -92,6 +92,24 @@ Public Class PictureListviewTests
     End Sub
 
     <Fact>
+    Public Sub FolderPreviewInWorker_IsLaidOutOnThisListsThumbSize()
+        ' Another list left the shared thumb size at 160; this list's worker still fills its own 64.
+        LV.MultiThread = True
+        LV.FileMulti = True
+        clsGrafics.ThumbSize = 160
+        Load()
+        Dim until As Date = Now.AddSeconds(20)
+        While Now < until AndAlso Item("sub").ImageIndex < 3
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+        Using b As New Bitmap(LV.LargeImageList.Images(Item("sub").ImageIndex))
+            Dim c As Color = b.GetPixel(40, 40)
+            Assert.True(c.R > 200 AndAlso c.G < 60, "the red picture does not fill the preview: " & c.ToString)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SortByColumn_FolderFirstThenBySizeAndBack()
         Load()
         Dim sorted As New List(Of String)
