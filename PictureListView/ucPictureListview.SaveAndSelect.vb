@@ -474,13 +474,14 @@ SavePrompt:
                             ' Files opened elsewhere are asked to close before the rename; the
                             ' event carries the file being renamed.
                             RaiseEvent CloseAllOpenFiles(Me, New CloseAllOpenFilesEventArgs(ColIgnore))
-                            RemoveFromRedo(_SelLVItem)
 
 
                             ' RenameFile accepts a plain name only. A name that contains a path
                             ' throws, and the Catch cancels the edit.
                             My.Computer.FileSystem.RenameFile(_SelLVItem.Name, strNewName)
-                            ' The undo entry is recorded once the rename on disk succeeded.
+                            ' Redo is cleared and the undo entry recorded once the rename on disk
+                            ' succeeded.
+                            RemoveFromRedo(_SelLVItem)
                             AddToUndo(_SelLVItem.Name, IO.Path.Combine(IO.Path.GetDirectoryName(_SelLVItem.Name), strNewName),
                                       GetLang("Rename", "Umbenennen", Me),
                                    clsUndo.EnumActionType.Rename, _SelLVItem, _SelImagePath, Nothing, False, Nothing, "")

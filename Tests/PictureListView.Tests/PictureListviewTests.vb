@@ -187,6 +187,29 @@ Public Class PictureListviewTests
     End Sub
 
     <Fact>
+    Public Sub RenameByLabelEdit_OntoTakenName_KeepsUndoAndRedo()
+        Load()
+        Dim closed As Integer = 0
+        Dim t As New Timer With {.Interval = 100}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToArray
+                                   closed += 1
+                                   f.Close()
+                               Next
+                           End Sub
+        t.Start()
+        For Each name As String In {"c.jpg"}
+            Dim r As clsUndo = AddToRedo(Item(name).Name, "", "Edit", clsUndo.EnumActionType.Edit, Item(name))
+            ' The file is renamed onto a name that is taken, so the rename fails.
+            LV.ucPictureListview_AfterLabelEdit(LV, New LabelEditEventArgs(Item(name).Index, "b.jpg"))
+            Assert.Contains(r, Redo)
+            Assert.Empty(Undo)
+        Next
+        t.Stop()
+        Assert.Equal(1, closed)
+    End Sub
+
+    <Fact>
     Public Sub SaveEditedPicture_WritesItKeepsBackupForUndo()
         Load()
         Dim f As String = Path.Combine(Dir, "c.jpg")
