@@ -545,8 +545,8 @@ SavePrompt:
                     ' The watchers for the folder are disabled before it is renamed. On failure
                     ' they are updated back to the unchanged path.
                     DisableWatchers(_SelLVItem.Name, True)
-                    RemoveFromRedo(_SelLVItem.Name)
                     My.Computer.FileSystem.RenameDirectory(_SelLVItem.Name, strNewName)
+                    RemoveFromRedo(_SelLVItem.Name)
                     AddToUndo(_SelLVItem.Name, IO.Path.Combine(IO.Path.GetDirectoryName(_SelLVItem.Name), strNewName),
                               GetLang("Rename", "Umbenennen", Me),
                                clsUndo.EnumActionType.Rename, _SelLVItem, _SelImagePath, Nothing, False, Nothing, "")

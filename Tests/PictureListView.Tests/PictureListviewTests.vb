@@ -198,15 +198,15 @@ Public Class PictureListviewTests
                                Next
                            End Sub
         t.Start()
-        For Each name As String In {"c.jpg"}
+        For Each name As String In {"c.jpg", "sub"}
             Dim r As clsUndo = AddToRedo(Item(name).Name, "", "Edit", clsUndo.EnumActionType.Edit, Item(name))
-            ' The file is renamed onto a name that is taken, so the rename fails.
-            LV.ucPictureListview_AfterLabelEdit(LV, New LabelEditEventArgs(Item(name).Index, "b.jpg"))
+            ' The file and the folder are renamed onto a name that is taken, so both renames fail.
+            LV.ucPictureListview_AfterLabelEdit(LV, New LabelEditEventArgs(Item(name).Index, If(name = "sub", "a.jpg", "b.jpg")))
             Assert.Contains(r, Redo)
             Assert.Empty(Undo)
         Next
         t.Stop()
-        Assert.Equal(1, closed)
+        Assert.Equal(2, closed)
     End Sub
 
     <Fact>
