@@ -350,11 +350,13 @@ Retry:
                                     Dim newFn As String = fileName
                                     newFn = InputBox(GetLang("EnterNewFileName", "Neuer Dateiname: ", Me), "New Filename", newFn)
                                     File.Move(fileName, newFn)
+                                    fileName = newFn
                                 Catch ex2 As Exception
                                     MsgBox(ex2.Message)
                                 End Try
-                                ' The same file is tried again. The loop ends only when the user
-                                ' answers No or the attempt stops throwing PathTooLongException.
+                                ' The file is tried again, under its new name once the move
+                                ' succeeded. The loop ends only when the user answers No or the
+                                ' attempt stops throwing PathTooLongException.
                                 GoTo Retry
                             End If
                         Catch ex As Exception
