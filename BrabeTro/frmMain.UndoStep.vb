@@ -144,13 +144,6 @@ Partial Public Class frmMain
                         ElseIf ClsGlobal.DirectoryExists(clsUndo.BakPath) Then
                             AddToRedoIfNoOrig(isNoOrig, clsUndo, Parent)
                             ClsGlobal.gStatus = "frmMain.SubUndo2 Rename directory"
-                            If isNoOrig Then
-                                If clsUndo.ActionType = LibBrabeTro.clsUndo.EnumActionType.Move Then
-                                    ClsGlobal.AddToRedo(clsUndo.BakPath, clsUndo.OrigPath, clsUndo.Action, clsUndo.ActionType, Nothing, Nothing, Parent, Nothing, clsUndo.OldName)
-                                Else
-                                    ClsGlobal.AddToRedo(clsUndo.OrigPath, "", clsUndo.Action, clsUndo.ActionType, Nothing, Nothing, Parent, Nothing, clsUndo.OldName)
-                                End If
-                            End If
                             ClsGlobal.DisableWatchers(clsUndo.BakPath, True)
                             My.Computer.FileSystem.RenameDirectory(clsUndo.BakPath, Path.GetFileName(clsUndo.OrigPath))
                             WaitForRenameReady(5000)

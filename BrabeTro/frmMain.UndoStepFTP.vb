@@ -177,13 +177,6 @@ Partial Public Class frmMain
 
                             AddToRedoIfNoOrig(blnNoOrig, clsUndo, Parent)
                             gStatus = ("frmMain.SubUndo2 Rename directory")
-                            If blnNoOrig Then
-                                If clsUndo.ActionType = EnumActionType.Rename Then
-                                    AddToRedo(clsUndo.ftpPropsBak, clsUndo.ftpPropsOrig, clsUndo.Action, clsUndo.ActionType, Nothing, Nothing, Parent, Nothing, clsUndo.OldName)
-                                Else
-                                    AddToRedo(clsUndo.ftpPropsOrig, Nothing, clsUndo.Action, clsUndo.ActionType, Nothing, Nothing, Parent, Nothing, clsUndo.OldName)
-                                End If
-                            End If
 
                             RenameFile(ftpPropsBak, clsUndo.ftpPropsOrig)
 

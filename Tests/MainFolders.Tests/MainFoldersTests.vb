@@ -173,6 +173,27 @@ Public Class MainFoldersTests
     End Sub
 
     <Fact>
+    Public Sub RenamedFolderUndo_RecordsOneRedoStep_RedoRenamesItAgain()
+        LoadDir()
+        Undo.Clear()
+        Redo.Clear()
+        Dim old As String = Path.Combine(Dir, "old"), renamed As String = Path.Combine(Dir, "renamed")
+        Directory.CreateDirectory(old)
+        AddToUndo(old, renamed, "Umbenennen", clsUndo.EnumActionType.Rename, Nothing, "", Nothing, False, Nothing, "")
+        Directory.Move(old, renamed)
+        _main.UndoToolStripMenuItem_Click(_main, EventArgs.Empty)
+        Pump(800)
+        Assert.True(Directory.Exists(old))
+        Assert.Equal(1, Redo.Count)
+        _main.RedoToolStripMenuItem_Click(_main, EventArgs.Empty)
+        Pump(800)
+        Assert.True(Directory.Exists(renamed))
+        Assert.False(Directory.Exists(old))
+        Directory.Delete(renamed)
+        Pump(800)
+    End Sub
+
+    <Fact>
     Public Sub CopyAndPaste_CopiesThePictureIntoTheOtherFolder_UndoRemovesIt()
         LoadDir()
         Undo.Clear()
