@@ -33,7 +33,7 @@ Partial Public Class frmMain
             ' not usable and the Catch tries to register it.
             Dim Tst = New WIA.CommonDialogClass
         Catch ex As Exception
-            If My.Computer.Info.OSVersion >= "6" OrElse My.User.IsInRole(ApplicationServices.BuiltInRole.Administrator) Then
+            If New Version(My.Computer.Info.OSVersion).Major >= 6 OrElse My.User.IsInRole(ApplicationServices.BuiltInRole.Administrator) Then
 
                 Dim WIAAutDLL As String = IO.Path.Combine(My.Application.Info.DirectoryPath, "wiaaut.dll")
                 If System.IO.File.Exists(WIAAutDLL) Then
