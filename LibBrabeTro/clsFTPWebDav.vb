@@ -907,7 +907,8 @@ Public Class clsFTPWebDav
                     If Not IsInsideFolder(newPath, IO.Path.Combine(newPath, tmpFileExt.Name)) Then
                         gLog.WriteEntry("Skipped entry outside of " & newPath & ": " & tmpFileExt.Name)
                     ElseIf tmpFileExt.FileType = ExtFileInfo.ExtFileType.Normal Then
-                        Download(IO.Path.Combine(newPath, tmpFileExt.Name), tmpFileExt.Name, FTPProps.ServerUri, FTPProps.Folder, FTPProps.Credentials, FTPProps.Passive)
+                        ' A file that fails stops the folder's download, so a move keeps the remote folder.
+                        If Not Download(IO.Path.Combine(newPath, tmpFileExt.Name), tmpFileExt.Name, FTPProps.ServerUri, FTPProps.Folder, FTPProps.Credentials, FTPProps.Passive) Then Throw New WebException("Download failed!")
                     ElseIf Recursive Then
                         ' Folders whose names start with "." are not entered, which also excludes
                         ' "." and "..".

@@ -176,6 +176,15 @@ Public Class FTPJobsTests
             End Using
             Assert.True(FileExists(locked, ""))
             Assert.Equal(1, h.Messages.Count) : h.Messages.Clear()
+            ' A folder that holds such a file stops with the error, and the remote folder is kept.
+            MakeDir(root.FullUri, "lockdir", root.Credentials, True)
+            Dim inLocked As FTPProps = FTPHost.PutPicture(FTPHost.Child(root, "lockdir", False), "x.jpg")
+            Process.Start("chmod", "000 " & Path.Combine(FTPHost.Env("DAV_ROOT"), h.Run, "lockdir", "x.jpg")).WaitForExit()
+            data.SetData(GetType(FTPProps), New List(Of FTPProps) From {FTPHost.Child(root, "lockdir", False)})
+            Using FTPHost.Answer(Of dlgYesNoAlways)(Sub(d) FTPHost.Ctl(Of Button)(d, "btnYes").PerformClick())
+                Assert.ThrowsAny(Of Net.WebException)(Sub() h.TV.InsertDataObject(data, ClsGlobal.enumCopyMove.Move, dir))
+            End Using
+            Assert.True(FileExists(inLocked, ""))
         End Using
     End Sub
 
