@@ -900,6 +900,8 @@ Public Class frmSRFiles
                 End If
             End If
         Catch ex As Exception
+            ' Items may be gone already, so the results are dropped here too.
+            ResetSearch()
             MsgBox(ex.Message)
         End Try
     End Sub

@@ -174,5 +174,27 @@ Partial Public Class FrmMainTests
         sr.btnSRAll.PerformClick()
         sr.Hide()
         Assert.True(System.IO.File.Exists(Path.Combine(folder, "Urlaub_trip", "Urlaub_0003.txt")))
+        ' Deleting the matches stops at a folder with a file in it, after the first was deleted: the results are dropped, so no replace goes by the shifted list.
+        Directory.CreateDirectory(Path.Combine(folder, "Leer_a"))
+        Directory.CreateDirectory(Path.Combine(folder, "Leer_b"))
+        sr.Show()
+        CType(Mb(sr, "mnuSearchFoldersOnly"), ToolStripMenuItem).PerformClick()
+        sr.txtSearch.Text = "Leer_"
+        sr.btnSearch.PerformClick()
+        Dim found As ListView = CType(Mb(sr, "lvSearch"), ListView)
+        System.IO.File.WriteAllText(Path.Combine(found.Items(1).Name, "x.txt"), "x")
+        For Each item As ListViewItem In found.Items
+            item.Selected = True
+        Next
+        Answer = Function(f As Form)
+                     Dim yes As Button = FindButton(f, DialogResult.None)
+                     If yes IsNot Nothing Then yes.PerformClick()
+                     Return yes IsNot Nothing
+                 End Function
+        Run(sr, "mnuDelete_Click", sr, EventArgs.Empty)
+        Answer = Nothing
+        sr.Hide()
+        Assert.Equal(1, found.Items.Count)
+        Assert.False(sr.btnSRAll.Enabled)
     End Sub
 End Class
