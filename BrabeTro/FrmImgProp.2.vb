@@ -118,7 +118,10 @@ Public Class frmImgProp
         Dim prop As clsExif.ExifProperty
         tb = sender
         prop = tb.Tag
-        ' Answering No leaves the image and _Changed untouched.
+        ' Only a box edited since it was filled or last left asks, once per edit; answering No
+        ' leaves the image and _Changed untouched.
+        If Not tb.Modified Then Exit Sub
+        tb.Modified = False
         If MsgBox(String.Format(ClsGlobal.GetLang("SaveProperty", "Möchten Sie die Eigenschaft {0} speichern?", Me), prop.Name), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
             Dim pi As System.Drawing.Imaging.PropertyItem
             Dim t As clsExif.ExifDataType

@@ -124,7 +124,10 @@ Public Class frmImgProp
     Private Sub txtProp1_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtProp1.Validated
         Dim txt As TextBox = DirectCast(sender, TextBox)
         Dim prop As clsExif.ExifProperty = DirectCast(txt.Tag, clsExif.ExifProperty)
-        ' Any answer but Yes leaves the image and _Changed untouched.
+        ' Only a box edited since it was filled or last left asks, once per edit; any answer but Yes
+        ' leaves the image and _Changed untouched.
+        If Not txt.Modified Then Exit Sub
+        txt.Modified = False
         If MsgBox(String.Format(GetLang("SaveProperty", "Möchten Sie die Eigenschaft {0} speichern?", Me), prop.Name), MsgBoxStyle.YesNo) <> MsgBoxResult.Yes Then Exit Sub
         Dim value As Byte()
         Dim type As clsExif.ExifDataType

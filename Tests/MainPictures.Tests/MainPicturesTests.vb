@@ -147,22 +147,36 @@ Public Class MainPicturesTests
         File.Copy(Path.Combine(Path.GetDirectoryName(GetType(MainPicturesTests).Assembly.Location), "..", "..", "..", "Data", "exif.jpg"), Path.Combine(Dir, "exif.jpg"))
         Folder("exif.jpg")
         Dim values As New List(Of String)
+        Dim asked As Integer
         Answer = Function(f As Form)
                      If TypeOf f Is BrabeTro.frmImgProp Then
-                         ' Closed once, from the message loop: the close validates the text boxes, whose questions are answered No.
+                         ' Gone through once, from the message loop: moving through the boxes without typing asks nothing;
+                         ' leaving an edited box asks to save it, answered No. Then the dialog is closed.
                          If values.Count = 0 Then
                              values.AddRange(f.Controls.OfType(Of TextBox).Select(Function(t) t.Text))
-                             f.BeginInvoke(New MethodInvoker(AddressOf f.Close))
+                             Dim boxes As TextBox() = f.Controls.OfType(Of TextBox).Where(Function(t) Not t.ReadOnly).ToArray
+                             f.BeginInvoke(New MethodInvoker(Sub()
+                                                                 For Each t As TextBox In boxes
+                                                                     t.Focus()
+                                                                 Next
+                                                                 boxes(0).Focus()
+                                                                 boxes(0).Text = "Edited"
+                                                                 boxes(0).Modified = True
+                                                                 boxes(1).Focus()
+                                                                 f.Close()
+                                                             End Sub))
                          End If
                          Return True
                      End If
-                     Dim no As Button = FindButton(f, DialogResult.No)
-                     If no IsNot Nothing Then no.PerformClick()
+                     ' The buttons of Mono's message box carry no DialogResult, so No is found by its text.
+                     Dim no As Button = f.Controls.OfType(Of Button).FirstOrDefault(Function(b) {"No", "Nein"}.Contains(b.Text.Replace("&", "")))
+                     If no IsNot Nothing Then no.PerformClick() : asked += 1
                      Return no IsNot Nothing
                  End Function
         Click(Main(), "mnuProperties_Click")
         Assert.Contains("TestMake", values)
         Assert.Contains("Testkommentar", values)
+        Assert.Equal(1, asked)
     End Sub
 
     <Fact>

@@ -23,6 +23,7 @@ Partial Public Class MainViewerTests
                          ' Posted, so that the save questions (also the one that closing raises) come outside this timer's tick and the timer can answer them.
                          frm.BeginInvoke(New Action(Sub()
                                                         tb.Text = "Hallo"
+                                                        tb.Modified = True ' as typing sets it
                                                         Run(frm, "txtProp1_Validated", tb, EventArgs.Empty)
                                                         comment = CType(Mb(frm, "_img"), Image).GetPropertyItem(37510).Value
                                                         state = 2
