@@ -2197,10 +2197,9 @@ Public Class clsFTPWebDav
         Dim request As FtpWebRequest = CType(FtpWebRequest.Create(ftpProps.FullUri), FtpWebRequest)
         request.Method = WebRequestMethods.Ftp.AppendFile
 
-        ' The content is decoded as text and re-encoded as UTF-8, so it is meant for text
-        ' files; the byte count sent is the UTF-8 length.
+        ' The file's bytes are sent as they are; the byte count sent is the file size.
         Dim reader As StreamReader = New StreamReader(fileName)
-        Dim fileContents As Byte() = System.Text.Encoding.UTF8.GetBytes(reader.ReadToEnd())
+        Dim fileContents As Byte() = New BinaryReader(reader.BaseStream).ReadBytes(CInt(reader.BaseStream.Length))
         reader.Close()
 
         request.ContentLength = fileContents.Length
@@ -2224,8 +2223,8 @@ Public Class clsFTPWebDav
             " StatusDescription:" & response.StatusDescription & _
             " StatusCode" & System.Enum.GetName(response.StatusCode.GetType, response.StatusCode)
 
-            ' Only FileActionOK (250) counts as success here.
-            If response.StatusCode = FtpStatusCode.FileActionOK Then
+            ' ClosingData (226), as for an upload, or FileActionOK (250) counts as success here.
+            If response.StatusCode = FtpStatusCode.ClosingData OrElse response.StatusCode = FtpStatusCode.FileActionOK Then
                 Return True
             Else
                 MsgBox(response.ExitMessage & vbCrLf & response.StatusDescription)

@@ -1427,9 +1427,8 @@ Public Class clsFTPWebDav
         Dim contents As Byte()
 
         Using fs As StreamReader = New StreamReader(fileName)
-            ' The file is read as text and sent as UTF-8, so ContentLength is the UTF-8 byte
-            ' count, not necessarily the file size on disk.
-            contents = System.Text.Encoding.UTF8.GetBytes(fs.ReadToEnd)
+            ' The file's bytes are sent as they are, so ContentLength is the file size on disk.
+            contents = New BinaryReader(fs.BaseStream).ReadBytes(CInt(fs.BaseStream.Length))
             fs.Close()
         End Using
 
@@ -1450,8 +1449,8 @@ Public Class clsFTPWebDav
         Try
             gStatus = "clsFTPWebDav.AppendFileOnServer ExitMessage:" & response.ExitMessage & " StatusDescription:" & response.StatusDescription & " StatusCode" & [Enum].GetName(GetType(FtpStatusCode), response.StatusCode)
 
-            ' Success is FileActionOK only.
-            If response.StatusCode = FtpStatusCode.FileActionOK Then Return True
+            ' Success is ClosingData (226), as for an upload, or FileActionOK (250).
+            If response.StatusCode = FtpStatusCode.ClosingData OrElse response.StatusCode = FtpStatusCode.FileActionOK Then Return True
             MsgBox(response.ExitMessage & vbCrLf & response.StatusDescription)
             Return False
         Finally
